@@ -1,0 +1,3 @@
+' Placeholder until the ReportViewer stand-in is written.
+Friend Module Placeholder
+End Module
