@@ -1,0 +1,27 @@
+' The start: does the Systems host's part and no more. It opens the document given on the command
+' line (or makes a new one), creates the wizard, hands it the document and launches it.
+Imports System.IO
+
+Namespace Example
+    Public Module Program
+        <STAThread()> _
+        Public Sub Main(ByVal args() As String)
+            Dim path As String
+            Dim doc As New TPD.TPDDoc
+            If args.Length > 0 Then
+                path = System.IO.Path.GetFullPath(args(0))
+                If Not doc.Open(path) Then
+                    Console.Error.WriteLine("Cannot open " & path)
+                    Environment.Exit(1)
+                End If
+            Else
+                path = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Untitled.tpd")
+                doc.Create(path)
+            End If
+
+            Dim host As New TPDx.frmHost
+            host.SetPointer(doc, path)
+            host.Launch()
+        End Sub
+    End Module
+End Namespace
