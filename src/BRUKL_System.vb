@@ -43,7 +43,7 @@ Public Class BRUKL_System
     Private HVACTypeField As BRUKLHVACType = Nothing
     Property HVACType() As BRUKLHVACType
         Get
-            If HVACTypeField Is Nothing Then HVACTypeField = New BRUKLHVACType(hvacType.NHC)
+            If HVACTypeField Is Nothing Then HVACTypeField = New BRUKLHVACType(Global.TPDx.hvacType.NHC)
             Return HVACTypeField
         End Get
         Set(ByVal value As BRUKLHVACType)

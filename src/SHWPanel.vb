@@ -354,7 +354,7 @@ Public Class SHWPanel
 
         Return Result
     End Function
-    Public Overrides Function Export(plnt As PlantRoom, offset As Point) As PlantComponent
+    Public Overrides Function Export(plnt As TPD.PlantRoom, offset As Point) As PlantComponent
         Dim SP As SolarPanel = plnt.AddSolarPanel
         SP.Name = Name
         SP.AlphaOne = AlphaOne
@@ -388,7 +388,7 @@ Public Class SHWPanel
     ''' </summary>
     Public Overrides Function RetrieveResults(doc As TPDDoc) As ResultContainer
         Dim ec As EnergyCentre = doc.EnergyCentre
-        Dim pr As PlantRoom = ec.GetPlantRoom(1)
+        Dim pr As TPD.PlantRoom = ec.GetPlantRoom(1)
         Dim SP As SolarPanel = Nothing
         For k = 1 To pr.GetComponentCount
             Dim xPC As PlantComponent = pr.GetComponent(k)

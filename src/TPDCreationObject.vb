@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports CYDAFEN.Controls
+Imports EDSL.Controls
 Imports System.Runtime.InteropServices
 
 ''' <summary>
@@ -189,7 +189,7 @@ Imports System.Runtime.InteropServices
             Dim timeoutCtr As Integer = 0
 
             'wait til the TSD is no longer in use by TPS if it is being used
-            While CYDAFEN.Controls.FileAccess.IsFileOpen(CStr(e.Argument))
+            While EDSL.Controls.FileAccess.IsFileOpen(CStr(e.Argument))
 
                 System.Threading.Thread.Sleep(1000)
                 timeoutCtr += 1

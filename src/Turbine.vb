@@ -224,7 +224,7 @@ Public Class Turbine
 
         Return Result
     End Function
-	Public Overrides Function Export(plnt As PlantRoom, offset As Point) As PlantComponent
+	Public Overrides Function Export(plnt As TPD.PlantRoom, offset As Point) As PlantComponent
 		Dim Turb As WindTurbine = plnt.AddWindTurbine
 		Turb.SetPosition(offset.X, offset.Y)
 
@@ -263,7 +263,7 @@ Public Class Turbine
     ''' fuel source.
     ''' </summary>
     Public Overrides Function RetrieveResults(doc As TPDDoc) As ResultContainer
-        Dim ec As EnergyCentre = doc.EnergyCentre, pr As PlantRoom = ec.GetPlantRoom(1), TB As WindTurbine = Nothing
+        Dim ec As EnergyCentre = doc.EnergyCentre, pr As TPD.PlantRoom = ec.GetPlantRoom(1), TB As WindTurbine = Nothing
         For k = 1 To pr.GetComponentCount
             Dim xPC As PlantComponent = pr.GetComponent(k)
             Dim g As String = ""

@@ -425,7 +425,7 @@ Public Class XmlWrapperReader
         If list.Count = 0 Then
             Dim child As XmlNode = node.FirstChild
             While Not child Is Nothing
-                Dim i As Integer = XmlConvert.ToInt32(child.Attributes.Item("Index").Value)
+                Dim i As Integer = XmlConvert.ToInt32(child.Attributes.GetNamedItem("Index").Value)
                 Dim c As New XmlWrapperDelayLoadList(Of T)
                 c.index = i
                 c.list = list
@@ -436,7 +436,7 @@ Public Class XmlWrapperReader
         Else
             Dim child As XmlNode = node.FirstChild
             While Not child Is Nothing
-                Dim i As Integer = XmlConvert.ToInt32(child.Attributes.Item("Index").Value)
+                Dim i As Integer = XmlConvert.ToInt32(child.Attributes.GetNamedItem("Index").Value)
                 TasAssert(i >= 0 And i < list.Count)
                 val.Add(list(i))
                 child = child.NextSibling

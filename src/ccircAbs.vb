@@ -126,14 +126,14 @@ Public Class ccircAbs
     ''' chiller, cooling group, and back to the pump.
     ''' </summary>
     Public Overrides Sub Export(ByVal plnt As TPD.PlantRoom, ByVal offset As System.Drawing.Point)
-        Dim ac As TPD.AbsorptionChiller = CType(Chiller.Export(plnt), TPD.AbsorptionChiller)
-        Dim bc As TPD.MultiChiller = CType(BackupChiller.Export(plnt), TPD.MultiChiller)
+        Dim ac As TPD.AbsorptionChiller = CType(Chiller.Export(plnt, True), TPD.AbsorptionChiller)
+        Dim bc As TPD.MultiChiller = CType(BackupChiller.Export(plnt, True), TPD.MultiChiller)
         ' Both chillers are sized by flow.
         CType(CType(ac, TPD.IAbsorptionChiller).Duty, TPD.ISizedVariable).Method = TPD.tpdSizeMethod.tpdSM_Flow
         CType(CType(bc, TPD.IMultiChiller).Duty, TPD.ISizedVariable).Method = TPD.tpdSizeMethod.tpdSM_Flow
 
         Dim cg As TPD.CoolingGroup = CType(CoolGroup.TPDObject, TPD.CoolingGroup)
-        Dim sp As TPD.Pump = CType(Pump.Export(plnt), TPD.Pump)
+        Dim sp As TPD.Pump = CType(Pump.Export(plnt, True), TPD.Pump)
 
         ac.SetPosition(offset.X + 130, offset.Y + 310)
         bc.SetPosition(offset.X + 230, offset.Y + 310)

@@ -317,10 +317,10 @@ Public Class compSlinky
 	''' InvalidCastException.
 	''' </summary>
 	Public Overrides Function Export(obj As Object, bAdd As Boolean) As Object
-		Dim plt As PlantRoom
+		Dim plt As TPD.PlantRoom
 		Dim tpd_slinky As SlinkyCoil
 		If bAdd Then
-			plt = CType(obj, PlantRoom)
+			plt = CType(obj, TPD.PlantRoom)
 			tpd_slinky = plt.AddSlinkyCoil()
 		Else
 			tpd_slinky = CType(obj, SlinkyCoil)

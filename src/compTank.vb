@@ -244,7 +244,7 @@ Public Class compTank
 	Public Overrides Function Export(obj As Object, bAdd As Boolean) As Object
 		Dim tpd_tank As Tank
 		If bAdd Then
-			Dim plt = CType(obj, PlantRoom)
+			Dim plt = CType(obj, TPD.PlantRoom)
 			tpd_tank = plt.AddTank()
 		Else
 			tpd_tank = CType(obj, Tank)

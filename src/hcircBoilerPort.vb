@@ -160,8 +160,8 @@ Public Class hcircBoilerPort
         rv.HeatGroup.RegsObject = rbnh
         Return rv
     End Function
-    Public Overrides Sub Serialise(node As Macros.Serialisation.XmlWrapper)
-        If node.Type = Macros.Serialisation.XmlWrapper.WRType.Write Then
+    Public Overrides Sub Serialise(node As XmlWrapper)
+        If node.Type = XmlWrapper.WRType.Write Then
             ' Before writing, the base list is rebuilt from Boiler and Pump. The port is saved on
             ' its own.
             MyBase.Components.Clear()

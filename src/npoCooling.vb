@@ -210,7 +210,7 @@ Public Class npoCooling
         End Set
     End Property
 
-    Public Overrides Sub Export(ByVal plnt As PlantRoom, ByVal offset As Point)
+    Public Overrides Sub Export(ByVal plnt As TPD.PlantRoom, ByVal offset As Point)
         ' Requires CoolGroup to be set and its TPDObject already created, because the group is not
         ' exported here. Names are set before the component exports so the exported objects carry
         ' them.
@@ -339,7 +339,7 @@ Public Class npoCooling
     Public Overrides Function RetrieveResults(ByVal doc As TPD.TPDDoc) As System.Collections.ObjectModel.Collection(Of ResultContainer)
         ' Rebinds each component to its object in plant room 1 by GUID, so results are read from
         ' this document rather than from the export-time objects.
-        Dim plnt As PlantRoom = CType(doc.EnergyCentre.GetPlantRoom(1), PlantRoom)
+        Dim plnt As TPD.PlantRoom = CType(doc.EnergyCentre.GetPlantRoom(1), TPD.PlantRoom)
         For c As Integer = 1 To plnt.GetComponentCount
             Dim pc As PlantComponent = plnt.GetComponent(c)
             Dim guid As String = GetComponentGUID(pc)

@@ -31,7 +31,7 @@ Public Class npoHeating
         End Set
     End Property
 
-    Public Overrides Sub Export(ByVal plnt As PlantRoom, ByVal offset As Point)
+    Public Overrides Sub Export(ByVal plnt As TPD.PlantRoom, ByVal offset As Point)
         HeatGroup.Name = String.Format(rm.GetString("FMT_NameHeatingCollection"), Me.Name)
         Pump.Name = String.Format(rm.GetString("FMT_NamePump"), Me.Name)
         Boiler.Name = String.Format(rm.GetString("FMT_NameBoiler"), Me.Name)

@@ -245,10 +245,10 @@ Public Class compChiller
 
     Public Overrides Function Export(ByVal obj As Object, ByVal bAdd As Boolean) As Object
         Dim ch As MultiChiller
-        Dim plantroom As PlantRoom
+        Dim plantroom As TPD.PlantRoom
 
         If bAdd Then
-            plantroom = DirectCast(obj, PlantRoom)
+            plantroom = DirectCast(obj, TPD.PlantRoom)
             ch = plantroom.AddMultiChiller()
         Else
             ch = DirectCast(obj, MultiChiller)

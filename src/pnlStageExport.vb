@@ -118,7 +118,7 @@ Public Class pnlStageExport
                 ' is tried instead, and the project entry is rewritten if it exists. Otherwise the
                 ' original path is kept.
                 Dim shortName As String = System.IO.Path.GetFileName(tsdName)
-                Dim TestName As String = ProjectDirectory & "\" & shortName
+                Dim TestName As String = Model.ProjectDirectory & "\" & shortName
                 If System.IO.File.Exists(TestName) Then
                     tsdName = TestName
                     TheProject.TSDs(i) = tsdName

@@ -23,16 +23,16 @@ Partial Class pnlStageRenewables
         Me.tlpStage3 = New System.Windows.Forms.TableLayoutPanel()
         Me.grpComponents = New System.Windows.Forms.GroupBox()
         Me.tlpZones = New System.Windows.Forms.TableLayoutPanel()
-        Me.tvwComponents = New CYDAFEN.Controls.Tree.TreeViewAdv()
-        Me.tcComps = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.tcArea = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.tcBEName = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.nodZonIcon = New CYDAFEN.Controls.Tree.NodeControls.NodeIcon()
-        Me.nodZonText = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodPV = New CYDAFEN.Controls.Tree.NodeControls.NodeIcon()
-        Me.nodSHW = New CYDAFEN.Controls.Tree.NodeControls.NodeIcon()
-        Me.nodArea = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodBE = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
+        Me.tvwComponents = New EDSL.Controls.Tree.TreeViewAdv()
+        Me.tcComps = New EDSL.Controls.Tree.TreeColumn()
+        Me.tcArea = New EDSL.Controls.Tree.TreeColumn()
+        Me.tcBEName = New EDSL.Controls.Tree.TreeColumn()
+        Me.nodZonIcon = New EDSL.Controls.Tree.NodeControls.NodeIcon()
+        Me.nodZonText = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodPV = New EDSL.Controls.Tree.NodeControls.NodeIcon()
+        Me.nodSHW = New EDSL.Controls.Tree.NodeControls.NodeIcon()
+        Me.nodArea = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodBE = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
         Me.tsComponents = New System.Windows.Forms.ToolStrip()
         Me.btnExpandComps = New System.Windows.Forms.ToolStripButton()
         Me.btnCollapseComps = New System.Windows.Forms.ToolStripButton()
@@ -49,38 +49,38 @@ Partial Class pnlStageRenewables
         Me.btnCircCollapse = New System.Windows.Forms.ToolStripButton()
         Me.stSepSys2 = New System.Windows.Forms.ToolStripSeparator()
         Me.btnCircRefresh = New System.Windows.Forms.ToolStripButton()
-        Me.tvwCircuits = New CYDAFEN.Controls.Tree.TreeViewAdv()
-        Me.tcCircName = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.tcCircType = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.TreeColumn1 = New CYDAFEN.Controls.Tree.TreeColumn()
+        Me.tvwCircuits = New EDSL.Controls.Tree.TreeViewAdv()
+        Me.tcCircName = New EDSL.Controls.Tree.TreeColumn()
+        Me.tcCircType = New EDSL.Controls.Tree.TreeColumn()
+        Me.TreeColumn1 = New EDSL.Controls.Tree.TreeColumn()
         Me.mnuCircuits = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.ElectricalToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.PVPanelToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.TurbineToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
         Me.btnRemoveSystem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.nodCircIcon = New CYDAFEN.Controls.Tree.NodeControls.NodeIcon()
-        Me.nodCircName = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodDetails = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodDetails2 = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodZoneName = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodType = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodBE2 = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodCircIcon = New EDSL.Controls.Tree.NodeControls.NodeIcon()
+        Me.nodCircName = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodDetails = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodDetails2 = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodZoneName = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodType = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodBE2 = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
         Me.imgs = New System.Windows.Forms.ImageList(Me.components)
         Me.spltStg3 = New System.Windows.Forms.SplitContainer()
         Me.spltCirc = New System.Windows.Forms.SplitContainer()
         Me.circPanel = New SystemPanel()
         Me.pgCircuit = New System.Windows.Forms.PropertyGrid()
-        Me.tcPVIrr = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.tcPVEff = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.nodPVIrra = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodPVEffi = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.tcTurbSpeed = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.tcTurbEff = New CYDAFEN.Controls.Tree.TreeColumn()
-        Me.nodTurbSpeed = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodTurbEff = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodPVIrr = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
-        Me.nodPVEff = New CYDAFEN.Controls.Tree.NodeControls.NodeTextBox()
+        Me.tcPVIrr = New EDSL.Controls.Tree.TreeColumn()
+        Me.tcPVEff = New EDSL.Controls.Tree.TreeColumn()
+        Me.nodPVIrra = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodPVEffi = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.tcTurbSpeed = New EDSL.Controls.Tree.TreeColumn()
+        Me.tcTurbEff = New EDSL.Controls.Tree.TreeColumn()
+        Me.nodTurbSpeed = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodTurbEff = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodPVIrr = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
+        Me.nodPVEff = New EDSL.Controls.Tree.NodeControls.NodeTextBox()
         Me.tlpStage3.SuspendLayout()
         Me.grpComponents.SuspendLayout()
         Me.tlpZones.SuspendLayout()
@@ -402,7 +402,7 @@ Partial Class pnlStageRenewables
         Me.tvwCircuits.NodeControls.Add(Me.nodType)
         Me.tvwCircuits.NodeControls.Add(Me.nodBE2)
         Me.tvwCircuits.SelectedNode = Nothing
-        Me.tvwCircuits.SelectionMode = CYDAFEN.Controls.Tree.TreeSelectionMode.Multi
+        Me.tvwCircuits.SelectionMode = EDSL.Controls.Tree.TreeSelectionMode.Multi
         Me.tvwCircuits.Size = New System.Drawing.Size(446, 410)
         Me.tvwCircuits.TabIndex = 1
         Me.tvwCircuits.UseColumns = True
@@ -700,7 +700,7 @@ Partial Class pnlStageRenewables
 
     End Sub
 
-    Friend WithEvents tvwComponents As CYDAFEN.Controls.Tree.TreeViewAdv
+    Friend WithEvents tvwComponents As EDSL.Controls.Tree.TreeViewAdv
     Friend WithEvents tlpStage3 As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents grpComponents As System.Windows.Forms.GroupBox
     Friend WithEvents tlpZones As System.Windows.Forms.TableLayoutPanel
@@ -710,15 +710,15 @@ Partial Class pnlStageRenewables
     Friend WithEvents grpCircuits As System.Windows.Forms.GroupBox
     Friend WithEvents tlpSystems As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents tsCircuits As System.Windows.Forms.ToolStrip
-    Friend WithEvents tvwCircuits As CYDAFEN.Controls.Tree.TreeViewAdv
-    Friend WithEvents tcComps As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents nodZonIcon As CYDAFEN.Controls.Tree.NodeControls.NodeIcon
-    Friend WithEvents nodZonText As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents tcCircName As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents tcCircType As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents nodCircIcon As CYDAFEN.Controls.Tree.NodeControls.NodeIcon
-    Friend WithEvents nodCircName As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents nodDetails As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents tvwCircuits As EDSL.Controls.Tree.TreeViewAdv
+    Friend WithEvents tcComps As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents nodZonIcon As EDSL.Controls.Tree.NodeControls.NodeIcon
+    Friend WithEvents nodZonText As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents tcCircName As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents tcCircType As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents nodCircIcon As EDSL.Controls.Tree.NodeControls.NodeIcon
+    Friend WithEvents nodCircName As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodDetails As EDSL.Controls.Tree.NodeControls.NodeTextBox
     Friend WithEvents imgs As System.Windows.Forms.ImageList
     Friend WithEvents stSepZones2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents btnRefreshComps As System.Windows.Forms.ToolStripButton
@@ -733,32 +733,32 @@ Partial Class pnlStageRenewables
     Friend WithEvents spltStg3 As System.Windows.Forms.SplitContainer
     Friend WithEvents ElectricalToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents nodDetails2 As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodDetails2 As EDSL.Controls.Tree.NodeControls.NodeTextBox
     Friend WithEvents btnNewTurbine As System.Windows.Forms.ToolStripButton
-    Friend WithEvents tcArea As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents tcBEName As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents nodPV As CYDAFEN.Controls.Tree.NodeControls.NodeIcon
-    Friend WithEvents nodSHW As CYDAFEN.Controls.Tree.NodeControls.NodeIcon
+    Friend WithEvents tcArea As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents tcBEName As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents nodPV As EDSL.Controls.Tree.NodeControls.NodeIcon
+    Friend WithEvents nodSHW As EDSL.Controls.Tree.NodeControls.NodeIcon
     Friend WithEvents tsPVAdd As System.Windows.Forms.ToolStripButton
     Friend WithEvents PVPanelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents TurbineToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents nodZoneName As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents nodType As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents nodPVIrr As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents nodPVEff As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents tcPVIrr As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents tcPVEff As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents nodPVIrra As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents nodPVEffi As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents tcTurbSpeed As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents tcTurbEff As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents nodTurbSpeed As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents nodTurbEff As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodZoneName As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodType As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodPVIrr As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodPVEff As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents tcPVIrr As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents tcPVEff As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents nodPVIrra As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodPVEffi As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents tcTurbSpeed As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents tcTurbEff As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents nodTurbSpeed As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodTurbEff As EDSL.Controls.Tree.NodeControls.NodeTextBox
     Friend WithEvents spltCirc As SplitContainer
     Friend WithEvents circPanel As SystemPanel
     Friend WithEvents pgCircuit As PropertyGrid
-    Friend WithEvents nodArea As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents nodBE As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
-    Friend WithEvents TreeColumn1 As CYDAFEN.Controls.Tree.TreeColumn
-    Friend WithEvents nodBE2 As CYDAFEN.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodArea As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents nodBE As EDSL.Controls.Tree.NodeControls.NodeTextBox
+    Friend WithEvents TreeColumn1 As EDSL.Controls.Tree.TreeColumn
+    Friend WithEvents nodBE2 As EDSL.Controls.Tree.NodeControls.NodeTextBox
 End Class

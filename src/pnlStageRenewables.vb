@@ -1,5 +1,5 @@
 Imports System.Collections.ObjectModel
-Imports CYDAFEN.Controls.Tree
+Imports EDSL.Controls.Tree
 
 <System.Runtime.InteropServices.ComVisible(False)> Partial Public Class pnlStageRenewables
     Inherits pnlBase

@@ -1,5 +1,5 @@
 Option Explicit On
-Imports CYDAFEN.Controls
+Imports EDSL.Controls
 
 Public Class sysCAVReheatMember
     Inherits HVACSystemMember

@@ -38,11 +38,11 @@ Public Class sysCAVRooftop
 #End Region
 
     <OurCategory("LBL_System"), Browsable(False)> _
-    Public Overrides Property Zones() As System.Collections.ObjectModel.Collection(Of Base.Zone)
+    Public Overrides Property Zones() As System.Collections.ObjectModel.Collection(Of Zone)
         Get
             Return ZonesField
         End Get
-        Set(ByVal Value As System.Collections.ObjectModel.Collection(Of Base.Zone))
+        Set(ByVal Value As System.Collections.ObjectModel.Collection(Of Zone))
             MyBase.Zones = Value
 
             'Delete any members whose zones are not in Zones 
@@ -581,7 +581,7 @@ Public Class sysCAVRooftop
     ''' Every zone of this system must be a key in zones by its GUID, or the lookup below throws.
     ''' The clone keeps this system's GUID.
     ''' </summary>
-    Public Overrides Function Clone(ByVal zones As System.Collections.Generic.Dictionary(Of String, Base.Zone), ByVal grps As System.Collections.Generic.Dictionary(Of Base.BaseGroup, Base.BaseGroup), ByVal dcs As System.Collections.Generic.Dictionary(Of Base.DesignCondition, Base.DesignCondition)) As Base.HVACSystem
+    Public Overrides Function Clone(ByVal zones As System.Collections.Generic.Dictionary(Of String, Zone), ByVal grps As System.Collections.Generic.Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As System.Collections.Generic.Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
         Dim newSystem As New sysCAVRooftop
         With newSystem
             .Description = Me.Description
@@ -591,7 +591,7 @@ Public Class sysCAVRooftop
             .ExcludeFromExport = ExcludeFromExport
 
             ' Copy zones
-            Dim newZones As New System.Collections.ObjectModel.Collection(Of Base.Zone)
+            Dim newZones As New System.Collections.ObjectModel.Collection(Of Zone)
             For Each zone As Zone In Me.Zones
                 newZones.Add(zones(zone.GUID))
             Next
@@ -685,7 +685,7 @@ Public Class sysCAVRooftop
         End Try
     End Sub
 #End Region
-    Public Overrides Sub Serialise(ByVal node As Serialisation.XmlWrapper)
+    Public Overrides Sub Serialise(ByVal node As XmlWrapper)
         MyBase.Serialise(node)
         ' Components are initialised only after a read, once the base has loaded the members.
         If node.Type = XmlWrapper.WRType.Read Then

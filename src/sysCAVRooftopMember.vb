@@ -50,7 +50,7 @@ Public Class sysCAVRooftopMember
 
     End Sub
     Public Overrides Sub InitBRUKL()
-        HVACType.Type = hvacType.Cvsffar
+        HVACType.Type = Global.TPDx.hvacType.Cvsffar
         PumpConfigType.Type = enumPumpConfig.CSP
         Me.DemandControlType.Type = Global.TPDx.DemandControlType.None
         CoolingConfigType.Type = hvacTypeCooling.Pacsdt

@@ -224,7 +224,7 @@ Public Class sysCAVTerminal
     ''' before anything is exported, so supply and extract stay balanced. This changes the model
     ''' itself, not only the export.
     ''' </summary>
-    Public Overrides Sub Export(ByVal doc As TPDDoc, ByVal plant As PlantRoom)
+    Public Overrides Sub Export(ByVal doc As TPDDoc, ByVal plant As TPD.PlantRoom)
         ExtractFan.FlowRate = FreshAirFan.FlowRate
         Optimiser.MaxFreshAir = FreshAirFan.FlowRate
         Dim ca1, ca2, ca3, ca4, ca5, ca7, ca9 As ControlArc

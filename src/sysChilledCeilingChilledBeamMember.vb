@@ -64,7 +64,7 @@ Public Class sysChilledCeilingChilledBeamMember
     End Sub
 
     Public Overrides Sub InitBRUKL()
-        HVACType.Type = hvacType.Acb
+        HVACType.Type = Global.TPDx.hvacType.Acb
         PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
         DemandControlType.Type = Global.TPDx.DemandControlType.None
         CoolingConfigType.Type = hvacTypeCooling.VCccac

@@ -76,7 +76,7 @@ Public Class sysDisplacementVentMember
     End Sub
 
     Public Overrides Sub InitBRUKL()
-        Me.HVACType.Type = hvacType.Ccpcbdv
+        Me.HVACType.Type = Global.TPDx.hvacType.Ccpcbdv
         Me.PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
         Me.DemandControlType.Type = TPDx.DemandControlType.None
         Me.CoolingConfigType.Type = hvacTypeCooling.VCccwc

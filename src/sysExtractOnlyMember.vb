@@ -39,7 +39,7 @@ Public Class sysExtractOnlyMember
     End Sub
 
     Public Overrides Sub InitBRUKL()
-        Me.HVACType.Type = hvacType.Chuwr
+        Me.HVACType.Type = Global.TPDx.hvacType.Chuwr
         Me.PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
         Me.DemandControlType.Type = TPDx.DemandControlType.None
         Me.CoolingConfigType.Type = hvacTypeCooling.Pacsdt

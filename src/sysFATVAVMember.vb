@@ -55,7 +55,7 @@ Public Class sysFATVAVMember
        End Sub
 
        Public Overrides Sub InitBRUKL()
-           Me.HVACType.Type = hvacType.SdVAV
+           Me.HVACType.Type = Global.TPDx.hvacType.SdVAV
            Me.PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
            Me.DemandControlType.Type = TPDx.DemandControlType.None
            Me.CoolingConfigType.Type = hvacTypeCooling.VCccac

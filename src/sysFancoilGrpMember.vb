@@ -57,7 +57,7 @@ Public Class sysFancoilGrpMember
     End Sub
 
     Public Overrides Sub InitBRUKL() ' FCS 
-        HVACType.Type = hvacType.Fcs
+        HVACType.Type = Global.TPDx.hvacType.Fcs
         PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
         DemandControlType.Type = TPDx.DemandControlType.None
         CoolingConfigType.Type = hvacTypeCooling.Pacsdt

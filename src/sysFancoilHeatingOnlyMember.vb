@@ -66,7 +66,7 @@ Public Class sysFancoilHeatingOnlyMember
     End Sub
 
     Public Overrides Sub InitBRUKL()
-        Me.HVACType.Type = hvacType.Fcs
+        Me.HVACType.Type = Global.TPDx.hvacType.Fcs
         Me.PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
         Me.DemandControlType.Type = TPDx.DemandControlType.None
         Me.DHWConfigType.Type = hvacTypeDHW.DFng

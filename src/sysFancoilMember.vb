@@ -74,7 +74,7 @@ Public Class sysFancoilMember
     End Sub
 
     Public Overrides Sub InitBRUKL()
-        Me.HVACType.Type = hvacType.Fcs
+        Me.HVACType.Type = Global.TPDx.hvacType.Fcs
         Me.PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
         Me.DemandControlType.Type = TPDx.DemandControlType.None
         Me.CoolingConfigType.Type = hvacTypeCooling.Pacsdt

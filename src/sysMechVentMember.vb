@@ -51,9 +51,9 @@ Public Class sysMechVentMember
     End Sub
 
     Public Overrides Sub InitBRUKL()
-        Me.HVACType.Type = hvacType.Chuwr                    ' L1 Plant type
+        Me.HVACType.Type = Global.TPDx.hvacType.Chuwr                    ' L1 Plant type
         Me.PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem '3) L4 Pump Control
-        Me.DemandControlType.Type = DemandControlType.None
+        Me.DemandControlType.Type = Global.TPDx.DemandControlType.None
         Me.CoolingConfigType.Type = hvacTypeCooling.VCccac
         Me.DHWConfigType.Type = hvacTypeDHW.DFng
         Me.HeatingConfigType.Type = hvacTypeHeating.BNBNG

@@ -45,7 +45,7 @@ Public Class sysVAVMember
     ''' </summary>
     Public Overrides Sub InitBRUKL()
 
-        HVACType.Type = hvacType.SdVAV
+        HVACType.Type = Global.TPDx.hvacType.SdVAV
 
         'Pump config - Hardcoded
         PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem

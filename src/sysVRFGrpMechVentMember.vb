@@ -58,7 +58,7 @@ Public Class sysVRFGrpMechVentMember
 
     End Sub
     Public Overrides Sub InitBRUKL()
-        HVACType.Type = hvacType.Chuad 'Other
+        HVACType.Type = Global.TPDx.hvacType.Chuad 'Other
         PumpConfigType.Type = enumPumpConfig.VSPMultipleSensorsInSystem
 
         DemandControlType.Type = Global.TPDx.DemandControlType.None

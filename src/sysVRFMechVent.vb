@@ -1,4 +1,4 @@
-Imports TPD = Interop.TPD
+Imports TPD
 Public Class sysVRFMechVent
     Inherits HVACSystem
 

@@ -78,7 +78,7 @@ Public Class sysVRFMechVentMember
     End Sub
 
     Public Overrides Sub InitBRUKL()
-        HVACType.Type = hvacType.Smss
+        HVACType.Type = Global.TPDx.hvacType.Smss
         PumpConfigType.Type = enumPumpConfig.CSP
         Me.DemandControlType.Type = TPDx.DemandControlType.None
         CoolingConfigType.Type = hvacTypeCooling.SmsaciVRF

@@ -74,7 +74,7 @@ Public Class sysVRFMember
   ''' </summary>
   Public Overrides Sub InitBRUKL()
     ' These assignments overwrite any compliance settings the member already had.
-    Me.HVACType.Type = hvacType.Smss ' t1128: set type to SMSS to ensure that component SIs aren't forced to NULL values
+    Me.HVACType.Type = Global.TPDx.hvacType.Smss ' t1128: set type to SMSS to ensure that component SIs aren't forced to NULL values
     Me.PumpConfigType.Type = enumPumpConfig.CSP ' t1128: pipework is shown on model for fan coils
     Me.DemandControlType.Type = Global.TPDx.DemandControlType.None
     Me.CoolingConfigType.Type = hvacTypeCooling.SmsaciVRF ' t1178: new DX option has been produced

@@ -137,7 +137,7 @@ Module tpdxGlobals
         'now read the tbd file so we can import all of the other info: zones, ics, surfaces
         Dim tbdDoc As TBD.TBDDocument = New TBD.TBDDocumentClass
         ' If the file cannot be opened read-only, the import stops here without a message.
-        If CYDAFEN.Controls.FileAccess.TryOpenFileReadOnly(tbdFullPath) = False Then
+        If EDSL.Controls.FileAccess.TryOpenFileReadOnly(tbdFullPath) = False Then
             Return False
         End If
         tbdDoc.openReadOnly(tbdFullPath)
@@ -157,8 +157,8 @@ Module tpdxGlobals
         If ImportDesignDays(tbdDoc) = False Then Return False
 
         'now finalize
-        CYDAFEN.Controls.FileAccess.ClearCOMObject(tbdDoc)
-        CYDAFEN.Controls.FileAccess.ClearCOMObject(tsdDoc)
+        EDSL.Controls.FileAccess.ClearCOMObject(tbdDoc)
+        EDSL.Controls.FileAccess.ClearCOMObject(tsdDoc)
 
         _thread.ReportProgress(6, rm.GetString("LBL_SavingDotDotDot"))
         ' The project is saved only when all three import steps return True. Changes made before
