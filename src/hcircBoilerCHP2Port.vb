@@ -102,12 +102,12 @@ Public Class hcircBoilerCHP2Port
     ''' </summary>
     Public Overrides Sub Export(ByVal plnt As TPD.PlantRoom, ByVal offset As System.Drawing.Point)
         Dim hg As TPD.HeatingGroup = CType(HeatGroup.TPDObject, TPD.HeatingGroup)
-        Dim sp As TPD.Pump = CType(BoilerPump.Export(plnt), TPD.Pump)
-        Dim mb As TPD.MultiBoiler = CType(Boiler.Export(plnt), TPD.MultiBoiler)
+        Dim sp As TPD.Pump = CType(BoilerPump.Export(plnt, True), TPD.Pump)
+        Dim mb As TPD.MultiBoiler = CType(Boiler.Export(plnt, True), TPD.MultiBoiler)
         CType(CType(mb, TPD.IMultiBoiler).Duty, TPD.ISizedVariable).Method = TPD.tpdSizeMethod.tpdSM_Flow
-        Dim hx As TPD.HeatExchanger = CType(HeatExchanger.Export(plnt), TPD.HeatExchanger)
-        Dim cp As TPD.Pump = CType(CHPPump.Export(plnt), TPD.Pump)
-        Dim mc As TPD.CHP = CType(CHP.Export(plnt), TPD.CHP)
+        Dim hx As TPD.HeatExchanger = CType(HeatExchanger.Export(plnt, True), TPD.HeatExchanger)
+        Dim cp As TPD.Pump = CType(CHPPump.Export(plnt, True), TPD.Pump)
+        Dim mc As TPD.CHP = CType(CHP.Export(plnt, True), TPD.CHP)
         Dim tcon As TPD.PlantComponent = CType(Port.Parent.TPDObject, TPD.PlantComponent)
         Dim tcon2 As TPD.PlantComponent = CType(Port2.Parent.TPDObject, TPD.PlantComponent)
         hg.SetPosition(offset.X + 130, offset.Y)

@@ -91,11 +91,11 @@ Public Class sysMechVent
             If Members.Count > 0 Then
                 Dim firstMember As sysMechVentMember = Members.First
                 newSysMechVentMember.Description = firstMember.Description
-                newSysMechVentMember.ExtractFan = firstMember.ExtractFan.Clone(Me)
-                newSysMechVentMember.FreshAirFan = firstMember.FreshAirFan.Clone(Me)
-                newSysMechVentMember.Exchanger = firstMember.Exchanger.Clone(Me)
-                newSysMechVentMember.ZoneHeating = firstMember.ZoneHeating.Clone(Me)
-                newSysMechVentMember.PreHeatCoil = firstMember.PreHeatCoil.Clone(Me)
+                newSysMechVentMember.ExtractFan = firstMember.ExtractFan.Clone(Me, Nothing, Nothing, Nothing)
+                newSysMechVentMember.FreshAirFan = firstMember.FreshAirFan.Clone(Me, Nothing, Nothing, Nothing)
+                newSysMechVentMember.Exchanger = firstMember.Exchanger.Clone(Me, Nothing, Nothing, Nothing)
+                newSysMechVentMember.ZoneHeating = firstMember.ZoneHeating.Clone(Me, Nothing, Nothing, Nothing)
+                newSysMechVentMember.PreHeatCoil = firstMember.PreHeatCoil.Clone(Me, Nothing, Nothing, Nothing)
                 ' Groups are assigned only when the first member has one, so both members refer to
                 ' the same group objects.
                 If (firstMember.ExtractFan.ElecGroup IsNot Nothing) Then
@@ -184,10 +184,10 @@ Public Class sysMechVent
             ej = sys.AddJunction
             fj = sys.AddJunction
 
-            ahu = member.Exchanger.Export(sys)
-            exch = member.FreshAirFan.Export(sys)
-            ef = member.ExtractFan.Export(sys)
-            zone = member.Zone.Export(sys)
+            ahu = member.Exchanger.Export(sys, True)
+            exch = member.FreshAirFan.Export(sys, True)
+            ef = member.ExtractFan.Export(sys, True)
+            zone = member.Zone.Export(sys, True)
 
             ej.SetPosition(100, 110)
             fj.SetPosition(100, 190)
@@ -202,7 +202,7 @@ Public Class sysMechVent
             ' The coil sits at x 130, between the junction (100) and the exchanger (160), on the
             ' fresh air path.
             If member.PreHeatCoil.Enabled Then
-                coil = member.PreHeatCoil.Export(sys)
+                coil = member.PreHeatCoil.Export(sys, True)
                 coil.SetPosition(130, 100)
 
                 sys.AddDuct(ej, 1, coil, 1)
@@ -225,7 +225,7 @@ Public Class sysMechVent
             ducts.AddNode(730, 110)
             ducts.AddNode(730, 210)
 
-            member.ZoneHeating.Export(zone)
+            member.ZoneHeating.Export(zone, True)
 
             For i As Integer = 1 To doc.EnergyCentre.GetCalendar.GetDayTypeCount
                 dayType = doc.EnergyCentre.GetCalendar.GetDayType(i)
@@ -273,7 +273,7 @@ Public Class sysMechVent
         fj = sys.AddJunction
 
         ' Export the exchanger of the first member as a template
-        ahu = member.Exchanger.Export(sys)
+        ahu = member.Exchanger.Export(sys, True)
         ' Add placeholder fans
         exch = sys.AddFan
         ef = sys.AddFan
@@ -290,7 +290,7 @@ Public Class sysMechVent
         fj.SetDirection(TPD.tpdDirection.tpdDirectionDown)
 
         If member.PreHeatCoil.Enabled Then
-            coil = member.PreHeatCoil.Export(sys)
+            coil = member.PreHeatCoil.Export(sys, True)
             coil.SetPosition(130, 100)
 
             sys.AddDuct(ej, 1, coil, 1)
@@ -356,7 +356,7 @@ Public Class sysMechVent
                                     grpSysComp.GetComponent((Members.IndexOf(member) * leng) + 5), False)
             Dim zoneMem As TPD.SystemZone = member.Zone.Export(
                                     grpSysComp.GetComponent((Members.IndexOf(member) * leng) + 6), False)
-            member.ZoneHeating.Export(zoneMem)
+            member.ZoneHeating.Export(zoneMem, True)
 
             If LaunchClient <> tpdxEnums.LaunchClientType.UKBRStudio Then
                 If member.FreshAirFan.FanType = tpdxEnums.FanType.Sized Then
@@ -406,13 +406,13 @@ Public Class sysMechVent
 
             cloneMember.Description = thisMember.Description
             ' Components take the copy as owner and get the group and design-condition maps.
-            cloneMember.ExtractFan = thisMember.ExtractFan.Clone(copy, , dcs, grps)
-            cloneMember.FreshAirFan = thisMember.FreshAirFan.Clone(copy, , dcs, grps)
-            cloneMember.Exchanger = thisMember.Exchanger.Clone(copy, , dcs, grps)
-            cloneMember.ZoneHeating = thisMember.ZoneHeating.Clone(copy, , dcs, grps)
+            cloneMember.ExtractFan = thisMember.ExtractFan.Clone(copy, Nothing, dcs, grps)
+            cloneMember.FreshAirFan = thisMember.FreshAirFan.Clone(copy, Nothing, dcs, grps)
+            cloneMember.Exchanger = thisMember.Exchanger.Clone(copy, Nothing, dcs, grps)
+            cloneMember.ZoneHeating = thisMember.ZoneHeating.Clone(copy, Nothing, dcs, grps)
             cloneMember.Zone.System = copy
 
-            cloneMember.PreHeatCoil = thisMember.PreHeatCoil.Clone(copy, , dcs, grps)
+            cloneMember.PreHeatCoil = thisMember.PreHeatCoil.Clone(copy, Nothing, dcs, grps)
 
             cloneMember.InitComponents()
         Next member

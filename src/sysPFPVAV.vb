@@ -746,7 +746,7 @@ Public Class sysPFPVAV
                 f1.MinimumFlowType = TPD.tpdFlowRateType.tpdFlowRateCustomSized
             Else
                 DirectCast(f2.MinimumFlowRate, TPD.SizedFlowVariable).Value = DirectCast(opt.MinFreshAirRate, TPD.SizedFlowVariable).Value
-                DirectCast(f1.MinimumFlowRate, TPD.SizedFlowVariable).Value = opt.MinFreshAirRate.Value5
+                DirectCast(f1.MinimumFlowRate, TPD.SizedFlowVariable).Value = opt.MinFreshAirRate.Value
             End If
 
             If Me.FreshAirFan.FanType = tpdxEnums.FanType.Sized Then

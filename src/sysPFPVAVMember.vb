@@ -33,7 +33,7 @@ Public Class sysPFPVAVMember
 
     Private Sub Init()
         RadiatorField = New compHeatCoil(Me)
-        TerminalFanField = New compFan(Me, True)
+        TerminalFanField = New compFan(Me, True, False, False)
         DamperField = New compDamper
 
         Radiator.Name = rm.GetString("LBL_ZoneHeating")

@@ -7,6 +7,7 @@ Imports System.Collections.ObjectModel
 Module tpdxGlobals
 
 #Region "Variables"
+    Public Const c_Months As Integer = 12
     Private activeGridField As PropertyGrid
     Public activeDoc As TPD.TPDDoc
     Public activePath As String
