@@ -169,9 +169,9 @@
 
     Public Overridable Sub InitComponents()
         ' Sets each component's parent back-reference. Call again after components are added or
-        ' loaded.
+        ' loaded. A member being read still has empty slots for the components not yet loaded.
         For Each comp As compBase In Me.Components
-            comp.ParentObject = Me
+            If comp IsNot Nothing Then comp.ParentObject = Me
         Next
     End Sub
 

@@ -35,8 +35,8 @@ Public Class compBoiler
     Protected Overrides Sub Init()
         SupplyTempResetField = False
         Setpoint = 60
-        ' Duty goes through the string setter, so the value stored depends on LaunchClient.
-        Duty = -1
+        ' -1: the duty is sized.
+        DutyField = -1
         PressureDropField = 25
         DesignDeltaT = 11
         ControlStrategy = TPDx.tpdxEnums.BoilerControlStrategy.Parallel

@@ -1,0 +1,80 @@
+' Issue 5: the project file (.tpdx) made, saved and opened through tpdxGlobals, and frmHost.Export's zipped XML read back through XmlWrapperReader.
+Imports System.IO
+Imports TPDx
+
+' A failed open or export shows a message box, which would wait forever under Xvfb.
+<TestFixture(), Timeout(60000)> _
+Public Class ProjectFileTests
+
+    Private folder As String
+    Private file As String
+
+    <SetUp()> _
+    Public Sub MakeProject()
+        folder = Path.Combine(Path.GetTempPath(), "tpdx-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        file = Path.Combine(folder, "office.tpdx")
+        tpdxGlobals.SetLaunchClient(tpdxEnums.LaunchClientType.Systems)
+        tpdxGlobals.NewProject(file)
+        SampleModel.Fill(tpdxGlobals.TheProject)
+        tpdxGlobals.SaveProject()
+        tpdxGlobals.CloseProject()
+    End Sub
+
+    <TearDown()> _
+    Public Sub RemoveFolder()
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.TheProject = Nothing
+        Directory.Delete(folder, True)
+    End Sub
+
+    ''' <summary>
+    ''' The sample model's content, with each reference pointing at the model's own object.
+    ''' </summary>
+    Private Sub AssertSampleModel(ByVal m As Model)
+        Assert.That(m.Name, [Is].Not.Empty)
+        Assert.That(m.Zones.Select(Function(z) z.Name), [Is].EqualTo({"Office", "Meeting"}))
+        Assert.That(m.Zones(1).Volume, [Is].EqualTo(60))
+        Assert.That(m.ZoneGroups.Count, [Is].EqualTo(1))
+        Dim sys As sysMechVent = CType(m.Systems.Single(), sysMechVent)
+        Assert.That(sys.Name, [Is].EqualTo("AHU 1"))
+        Dim hg As HeatGroup = m.Plantroom.HeatGroups.Single()
+        For Each z As Zone In m.Zones
+            Assert.That(z.ZoneGroups.Single(), [Is].SameAs(m.ZoneGroups(0)))
+            Assert.That(z.System, [Is].SameAs(sys))
+            Dim member As sysMechVentMember = CType(sys.FindMemberByGUID(z.GUID), sysMechVentMember)
+            Assert.That(member.Zone, [Is].SameAs(z))
+            Assert.That(member.ZoneHeating.Group, [Is].SameAs(hg))
+        Next
+        Assert.That(sys.Members.Count, [Is].EqualTo(2))
+        Dim circ As hcircOneBoiler = CType(m.Plantroom.Circuits.Single(), hcircOneBoiler)
+        Assert.That(circ.HeatGroup, [Is].SameAs(hg))
+        Assert.That(hg.Circuit, [Is].SameAs(circ))
+        Assert.That(circ.Boiler.DesignCondition, [Is].SameAs(m.Plantroom.DesignConditions.Single()))
+        Assert.That(circ.Boiler.DesignCondition.Name, [Is].EqualTo("Winter"))
+    End Sub
+
+    <Test()> _
+    Public Sub SavedProjectOpensWithTheSameModel()
+        tpdxGlobals.OpenProject(file)
+        AssertSampleModel(tpdxGlobals.TheProject)
+    End Sub
+
+    <Test()> _
+    Public Sub ExportedDatabaseReadsBackIntoTheSameModel()
+        Dim host As New frmHost
+        host.Export(file)
+
+        Dim xml As New Xml.XmlDocument
+        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(file & "2013"), entry As New MemoryStream
+            zip("database").Extract(entry)
+            entry.Position = 0
+            xml.Load(entry)
+        End Using
+        Dim reader As New XmlWrapperReader(xml, xml.SelectSingleNode("/TPDx/Project"), New List(Of XmlWrapperDelayLoadBase))
+        Dim m As New Model
+        m.Serialise(reader)
+        reader.Finalise()
+        AssertSampleModel(m)
+    End Sub
+End Class
