@@ -77,6 +77,11 @@ Public Class frmHost
             ' When no system has a type yet, the systems page 5 is skipped and Next goes to page
             ' 6. WizardForm1_Back mirrors this from page 6.
             Case 4 'exists selected
+                pnl = page.Controls.Item(0)
+                If Not pnl.ValidatePage() Then
+                    e.Step = 0
+                    Exit Sub
+                End If
                 Dim empty As Boolean = True
                 For Each sys As HVACSystem In TheProject.Systems
                     If Not sys.Type = tpdxEnums.SystemType.sysUnassigned Then
@@ -836,7 +841,7 @@ Public Class frmHost
 
             'Locate project files that cannot be accessed
             Dim TSDOpenDialog As New OpenFileDialog
-            TSDOpenDialog.InitialDirectory = TheProjectPath.Substring(0, TheProjectPath.LastIndexOf("\"))
+            TSDOpenDialog.InitialDirectory = TheProjectPath.Substring(0, TheProjectPath.LastIndexOf(Path.DirectorySeparatorChar))
             TSDOpenDialog.CheckFileExists = True
             TSDOpenDialog.Multiselect = False
             ' The TPD is checked only when it is not the document already active in the host.
@@ -848,14 +853,14 @@ Public Class frmHost
                             "|*.tpd")
                         ' Prefills the old file name inside the project folder, e.g. a project in
                         ' C:\jobs with old path D:\old\a.tpd gives C:\jobs\a.tpd.
-                        TSDOpenDialog.FileName = TSDOpenDialog.InitialDirectory & TheProject.TPDFilePath.Substring(TheProject.TPDFilePath.LastIndexOf("\"))
+                        TSDOpenDialog.FileName = TSDOpenDialog.InitialDirectory & TheProject.TPDFilePath.Substring(TheProject.TPDFilePath.LastIndexOf(Path.DirectorySeparatorChar))
                         Do
                             If TSDOpenDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                                 ' A relocated file must keep its old name, compared
                                 ' case-insensitively. The dialog repeats until it does or is
                                 ' cancelled.
-                                If TheProject.TPDFilePath.Substring(TheProject.TPDFilePath.LastIndexOf("\") + 1).ToLower = _
-                                 TSDOpenDialog.FileName.Substring(TSDOpenDialog.FileName.LastIndexOf("\") + 1).ToLower Then
+                                If TheProject.TPDFilePath.Substring(TheProject.TPDFilePath.LastIndexOf(Path.DirectorySeparatorChar) + 1).ToLower = _
+                                 TSDOpenDialog.FileName.Substring(TSDOpenDialog.FileName.LastIndexOf(Path.DirectorySeparatorChar) + 1).ToLower Then
                                     TheProject.TPDFilePath = TSDOpenDialog.FileName
                                     SaveProject()
                                     Exit Do
@@ -880,11 +885,11 @@ Public Class frmHost
                      MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                         TSDOpenDialog.Filter = String.Format(rm.GetString("FMT_TSDFilesFilterShort"), _
                             "|*.tsd")
-                        TSDOpenDialog.FileName = TSDOpenDialog.InitialDirectory & tsdPath.Substring(tsdPath.LastIndexOf("\"))
+                        TSDOpenDialog.FileName = TSDOpenDialog.InitialDirectory & tsdPath.Substring(tsdPath.LastIndexOf(Path.DirectorySeparatorChar))
                         Do
                             If TSDOpenDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-                                If tsdPath.Substring(tsdPath.LastIndexOf("\") + 1).ToLower = _
-                                 TSDOpenDialog.FileName.Substring(TSDOpenDialog.FileName.LastIndexOf("\") + 1).ToLower Then
+                                If tsdPath.Substring(tsdPath.LastIndexOf(Path.DirectorySeparatorChar) + 1).ToLower = _
+                                 TSDOpenDialog.FileName.Substring(TSDOpenDialog.FileName.LastIndexOf(Path.DirectorySeparatorChar) + 1).ToLower Then
                                     TheProject.TSDs.Item(i) = TSDOpenDialog.FileName
 
                                     Dim doc As New TPD.TPDDoc
@@ -932,11 +937,11 @@ Public Class frmHost
                         MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                         TSDOpenDialog.Filter = String.Format(rm.GetString("FMT_TBDFileFilterShort"), _
                             "|*.tbd")
-                        TSDOpenDialog.FileName = TSDOpenDialog.InitialDirectory & tbdPath.Substring(tbdPath.LastIndexOf("\"))
+                        TSDOpenDialog.FileName = TSDOpenDialog.InitialDirectory & tbdPath.Substring(tbdPath.LastIndexOf(Path.DirectorySeparatorChar))
                         Do
                             If TSDOpenDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-                                If tbdPath.Substring(tbdPath.LastIndexOf("\") + 1).ToLower = _
-                                 TSDOpenDialog.FileName.Substring(TSDOpenDialog.FileName.LastIndexOf("\") + 1).ToLower Then
+                                If tbdPath.Substring(tbdPath.LastIndexOf(Path.DirectorySeparatorChar) + 1).ToLower = _
+                                 TSDOpenDialog.FileName.Substring(TSDOpenDialog.FileName.LastIndexOf(Path.DirectorySeparatorChar) + 1).ToLower Then
                                     TheProject.TBDFilePaths.Item(i) = TSDOpenDialog.FileName
 
                                     ' The TBD path is also stored in each TSD's simulation data,

@@ -41,7 +41,7 @@ Namespace TasConv
         ''' <summary>
         ''' Parses a number written in the current culture, optionally followed by the unit it is
         ''' written in, e.g. "5.00" or "5.00 kW" of quantity 51 gives 5000 (W). Text that is not a
-        ''' number throws a FormatException.
+        ''' number (a grid list's "Sized" or "Value", which setters parse before testing) reads as 0.
         ''' </summary>
         Public Function GetValueByString(ByVal text As String, ByVal quantity As Integer, Optional ByVal rounding As Integer = -1, Optional ByVal unit As Integer = 0) As Double Implements ITasConverter.GetValueByString
             Dim q As QuantityInfo = QuantityInfo.Find(quantity)
@@ -50,7 +50,8 @@ Namespace TasConv
             If written <> "" AndAlso s.EndsWith(written, StringComparison.OrdinalIgnoreCase) Then
                 s = s.Substring(0, s.Length - written.Length).TrimEnd()
             End If
-            Dim d As Decimal = Decimal.Parse(s, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.CurrentCulture)
+            Dim d As Decimal
+            If Not Decimal.TryParse(s, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.CurrentCulture, d) Then d = 0
             Return CDbl(Round(q.Convert(d, unit), q, rounding))
         End Function
 
