@@ -6,6 +6,8 @@ Namespace Example
     Public Module Program
         <STAThread()> _
         Public Sub Main(ByVal args() As String)
+            ' A studio client name first: play that studio instead (Studio.vb).
+            If args.Length > 0 AndAlso {"NPOStudio", "UKBRStudio"}.Contains(args(0)) Then Studio.Run(args) : Return
             Dim path As String
             Dim doc As New TPD.TPDDoc
             If args.Length > 0 Then

@@ -206,8 +206,8 @@ Public Class Surface
     Public Sub Serialise(node As XmlWrapper) Implements IXmlSerialise.Serialise
         ' A zone that is not the project's own instance is swapped for the first project zone with
         ' the same GUID, so it can be written as an index. First throws when no project zone has
-        ' that GUID.
-        If Not TheProject.Zones.Contains(ZoneField) Then
+        ' that GUID. A reader has no zone yet.
+        If node.Type = XmlWrapper.WRType.Write AndAlso Not TheProject.Zones.Contains(ZoneField) Then
             ZoneField = (From para As Zone In TheProject.Zones Where para.GUID = ZoneField.GUID).First
         End If
 

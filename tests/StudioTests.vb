@@ -1,0 +1,96 @@
+' Issue 12: the studio clients: what the launch client a studio host hands in changes, and the document a model writes itself through Model.CreateTPD.
+Imports System.ComponentModel
+Imports System.IO
+Imports System.Windows.Forms
+Imports System.Windows.Forms.Design
+Imports TPDx
+
+' A failed step of the document creation shows a message box, which would wait forever under Xvfb.
+<TestFixture(), Timeout(60000)> _
+Public Class StudioTests
+
+    Private folder As String
+
+    ''' <summary>
+    ''' The property grid's drop-down service: keeps the rows an editor offers and chooses none.
+    ''' </summary>
+    Private Class ListService
+        Implements IServiceProvider, IWindowsFormsEditorService
+
+        Public Rows As String()
+
+        Public Function GetService(ByVal serviceType As Type) As Object Implements IServiceProvider.GetService
+            Return Me
+        End Function
+
+        Public Sub DropDownControl(ByVal control As Control) Implements IWindowsFormsEditorService.DropDownControl
+            Rows = CType(control, ListBox).Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray()
+        End Sub
+
+        Public Sub CloseDropDown() Implements IWindowsFormsEditorService.CloseDropDown
+        End Sub
+
+        Public Function ShowDialog(ByVal dialog As Form) As DialogResult Implements IWindowsFormsEditorService.ShowDialog
+            Return DialogResult.None
+        End Function
+    End Class
+
+    Private Function Offered(ByVal component As Object, ByVal propertyName As String) As String()
+        Dim service As New ListService
+        Dim editor As Drawing.Design.UITypeEditor = CType(TypeDescriptor.GetProperties(component)(propertyName).GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
+        editor.EditValue(Nothing, service, "")
+        Return service.Rows
+    End Function
+
+    <SetUp()> _
+    Public Sub MakeFolder()
+        folder = Path.Combine(Path.GetTempPath(), "tpdx-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        ' As a studio launch finds them: no document of the Systems host to add to.
+        tpdxGlobals.ExistingFile = False
+        tpdxGlobals.ExistingPlantroom = Nothing
+    End Sub
+
+    <TearDown()> _
+    Public Sub RemoveFolder()
+        Model.ForceClient(LaunchClientType.Systems)
+        tpdxGlobals.TheProject = Nothing
+        Directory.Delete(folder, True)
+    End Sub
+
+    <Test()> _
+    Public Sub UnderUKBRStudioANewSystemCarriesRegulationDataAndTheListsOfferItsEntries()
+        Dim host As New frmHost
+        host.GetWizardPages(LaunchClientType.UKBRStudio)
+
+        Dim sys As New sysMechVent
+        Assert.That(sys.RegsObject, [Is].InstanceOf(Of BRUKL_System))
+        ' A PV panel's inverter is only ever sized, and its panels do not track the sun.
+        Dim pv As New PVPanel
+        Assert.That(Offered(pv, "ACInverterSizeConv"), [Is].EqualTo({"Sized"}))
+        Assert.That(Offered(pv, "OrientationConv"), [Is].EqualTo({"Value"}))
+    End Sub
+
+    <Test()> _
+    Public Sub CreateTPDWithoutResultsFilesWritesTheSystemsIntoANewDocument()
+        Dim file As String = Path.Combine(folder, "studio.tpd")
+        Dim model As New Model
+        model.ForceModel(LaunchClientType.NPOStudio)
+        SampleModel.Fill(model)
+        model.TPDFilePath = file
+
+        model.CreateTPD()
+        ' CreateTPD reports nothing: the document is there once its plantroom has been saved.
+        Dim doc As New TPD.TPDDoc
+        Dim deadline As Date = Now.AddSeconds(30)
+        Do Until (doc.Open(file) AndAlso doc.EnergyCentre.GetPlantRoomCount > 0) OrElse Now > deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+
+        Dim plant As TPD.PlantRoom = doc.EnergyCentre.GetPlantRoom(1)
+        Assert.That(plant.GetSystemCount, [Is].EqualTo(1))
+        Assert.That(plant.GetSystem(1).Name, [Is].EqualTo(model.Systems(0).TypeStr & " - AHU 1"))
+        Assert.That(plant.GetHeatingGroupCount, [Is].EqualTo(1))
+    End Sub
+End Class
