@@ -15,6 +15,6 @@ runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tool
 export MONO_IOMAP=all
 log=$(mktemp)
 status=0
-xvfb-run -a mono "$runner" tests/bin/Debug/net48/TPDx.Tests.dll --noresult "$@" | tee "$log" || status=$?
+xvfb-run -a mono "$runner" tests/bin/Debug/net48/TPDx.Tests.dll --inprocess --noresult "$@" | tee "$log" || status=$?
 sed -n 's/^ *Test Count: [0-9]*, Passed: \([0-9]*\), Failed: \([0-9]*\).*/\1 passed, \2 failed/p' "$log"
 exit $status
