@@ -379,7 +379,7 @@ Public Class compChiller
         If node.Type = XmlWrapper.WRType.Write Then
             Dim prof As compChillerProfile
             ' Parents are set before writing, so every saved unit points back to this chiller.
-            For Each prof In Me.ChillerProfilesField
+            For Each prof In Me.ChillerProfiles
                 prof.Parent = Me
             Next
         End If

@@ -948,6 +948,7 @@ Public Class pnlStageCoolCircs
         ' While the selection is being set in code this returns at once, so editors open only when
         ' the user picks a grid item.
         If bInit = True Then Exit Sub
+        If pgCircuit.SelectedGridItem Is Nothing OrElse pgCircuit.SelectedGridItem.Value Is Nothing Then Exit Sub
         ' Picking the chiller profiles row opens the matching editor on that row's profiles.
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(compChiller.ChillerProfilesObject) Then
             ' Try and load an existing profile - should have been created when the grid was populated

@@ -761,7 +761,7 @@ Public Class pnlStageDHWCircs
             While Not circNode.IsGroup
                 circNode = CType(circNode.Parent, CircuitNode)
             End While
-            Dim grp As HeatGroup = circNode.Tag
+            Dim grp As DHWGroup = circNode.Tag
             If Not ret.Contains(grp) Then
                 Dim circ As BaseCircuit = grp.Circuit
                 If circ.Parent IsNot Nothing Then circ = circ.Parent

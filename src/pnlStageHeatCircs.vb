@@ -1255,6 +1255,7 @@ Public Class pnlStageHeatCircs
         ' Programmatic selections set bInit, so only a user picking the profile row opens the
         ' editor.
         If bInit Then Return
+        If pgCircuit.SelectedGridItem Is Nothing OrElse pgCircuit.SelectedGridItem.Value Is Nothing Then Return
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(compBoiler.BoilerProfilesObject) Then
             Dim frmBoil As New frmBoilerEditor(CType(pgCircuit.SelectedGridItem.Value.profiles, Collections.ObjectModel.Collection(Of compBoilerProfile)))
             frmBoil.ShowDialog()

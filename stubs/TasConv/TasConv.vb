@@ -216,6 +216,8 @@ Namespace TasConv
             {92, New QuantityInfo(UnitInfo.Litre, UnitInfo.Litre, 1D, 1)},
             {104, New QuantityInfo(UnitInfo.LitrePerSecondSquareMetre, UnitInfo.LitrePerSecondSquareMetre, 1D, 2)},
             {131, New QuantityInfo(UnitInfo.WattPerSquareMetreKelvin, UnitInfo.WattPerSquareMetreKelvin, 1D, 2)},
+            {132, New QuantityInfo(UnitInfo.WattPerMetreKelvin, UnitInfo.WattPerMetreKelvin, 1D, 3)},
+            {133, New QuantityInfo(UnitInfo.JoulePerKilogramKelvin, UnitInfo.KilojoulePerKilogramKelvin, 0.001D, 3)},
             {135, New QuantityInfo(UnitInfo.WattPerSquareMetreKelvin2, UnitInfo.WattPerSquareMetreKelvin2, 1D, 4)},
             {151, New QuantityInfo(UnitInfo.WattPerLitrePerSecond, UnitInfo.WattPerLitrePerSecond, 1D, 2)},
             {153, New QuantityInfo(UnitInfo.LitrePerSecond, UnitInfo.LitrePerSecond, 1D, 1)},

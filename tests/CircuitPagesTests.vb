@@ -1,0 +1,296 @@
+' Issue 9: the heating and cooling circuit pages (pnlStageHeatCircs, pnlStageCoolCircs) and the boiler editor driven through their own handlers inside frmHost's wizard.
+Imports System.IO
+Imports System.ComponentModel
+Imports System.Reflection
+Imports System.Collections.ObjectModel
+Imports System.Windows.Forms
+Imports TPDx
+Imports EDSL.Controls.Tree
+
+<TestFixture(), Apartment(Threading.ApartmentState.STA), Timeout(60000)> _
+Public Class CircuitPagesTests
+
+    Private folder As String
+    Private file As String
+    Private host As frmHost
+    Private wiz As EDSL.Controls.Wizard.WizardForm
+
+    ''' <summary>
+    ''' A new project made from a copy of the sample results file, and the wizard showing.
+    ''' </summary>
+    <SetUp()> _
+    Public Sub MakeProject()
+        folder = Path.Combine(Path.GetTempPath(), "tpdx-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim sample As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "example", "sample")
+        For Each f As String In Directory.GetFiles(sample)
+            IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
+        Next
+        file = Path.Combine(folder, "office.tpdx")
+        tpdxGlobals.SetLaunchClient(tpdxEnums.LaunchClientType.Systems)
+        tpdxGlobals.NewProject(file)
+        Dim tsd As New TSD.TSDDocument
+        tsd.openReadOnly(Path.Combine(folder, "office.tsd"))
+        Dim worker As New BackgroundWorker
+        worker.WorkerReportsProgress = True
+        Assert.That(tpdxGlobals.ImportTSD(tsd, worker), [Is].True)
+
+        host = New frmHost
+        host.Show()
+        wiz = CType(host.Controls(0), EDSL.Controls.Wizard.WizardForm)
+    End Sub
+
+    <TearDown()> _
+    Public Sub CloseAll()
+        host.Close()
+        host.Dispose()
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.TheProject = Nothing
+        Directory.Delete(folder, True)
+    End Sub
+
+    Private Sub PressNext()
+        CType(wiz.Controls.Find("btnNext", True)(0), Button).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' The sample's zone group dragged onto the systems tree as one system group, made a VAV system
+    ''' (a heating and a cooling coil, and zone heating in each zone), then Next to the heating page.
+    ''' </summary>
+    Private Function HeatingPage() As pnlStageHeatCircs
+        wiz.PageIndex = 4
+        Dim zones As pnlStageZones = CType(wiz.Pages(4).Controls(0), pnlStageZones)
+        zones.Initialise()
+        zones.tvwZones.SelectedNode = zones.tvwZones.Root.Children(0)
+        Dim nodeType As Type = GetType(pnlStageZones).GetNestedType("ZoneNode", BindingFlags.NonPublic)
+        Dim payload As Object = Activator.CreateInstance(GetType(Collection(Of )).MakeGenericType(nodeType))
+        For Each row As TreeNodeAdv In zones.tvwZones.SelectedNodes
+            payload.Add(row.Tag)
+        Next
+        DropOn(zones.tvwSystems, payload, Nothing)
+        PressNext()
+        Dim systems As pnlStageSystems = CType(wiz.Pages(5).Controls(0), pnlStageSystems)
+        systems.tvwSystems.SelectedNode = systems.tvwSystems.Root.Children(0)
+        systems.ToolStripMenuItem12.PerformClick() ' VAV
+        PressNext()
+        Assert.That(wiz.PageIndex, [Is].EqualTo(6))
+        Return CType(wiz.Pages(6).Controls(0), pnlStageHeatCircs)
+    End Function
+
+    ''' <summary>
+    ''' Drops the payload the way a mouse does: the pointer moves down the tree (its own drag-over)
+    ''' until it is inside the target's row, or stays over empty space when there is no target, and
+    ''' the tree's own drop raises the page's DragDrop handler.
+    ''' </summary>
+    Private Sub DropOn(ByVal tree As TreeViewAdv, ByVal payload As Object, ByVal target As TreeNodeAdv)
+        Dim data As New DataObject(payload)
+        Dim pt As Drawing.Point = tree.PointToScreen(New Drawing.Point(20, tree.ClientSize.Height - 3))
+        If target IsNot Nothing Then
+            Dim over As MethodInfo = GetType(TreeViewAdv).GetMethod("OnDragOver", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim found As Boolean = False
+            For y As Integer = 0 To tree.ClientSize.Height
+                pt = tree.PointToScreen(New Drawing.Point(20, y))
+                over.Invoke(tree, {New DragEventArgs(data, 0, pt.X, pt.Y, DragDropEffects.All, DragDropEffects.Move)})
+                If tree.DropPosition.Node Is target AndAlso tree.DropPosition.Position = NodePosition.Inside Then
+                    found = True
+                    Exit For
+                End If
+            Next
+            Assert.That(found, [Is].True)
+        End If
+        Dim args As New DragEventArgs(data, 0, pt.X, pt.Y, DragDropEffects.All, DragDropEffects.Move)
+        GetType(TreeViewAdv).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tree, {args})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' The components listed under the system's row of the left tree.
+    ''' </summary>
+    Private Function Listed(ByVal tree As TreeViewAdv) As List(Of compBase)
+        Return tree.Root.Children.Single().Children.Select(Function(r) CType(CType(r.Tag, Node).Tag, compBase)).ToList()
+    End Function
+
+    Private Function GridItems(ByVal pg As PropertyGrid) As List(Of GridItem)
+        Dim root As GridItem = pg.SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        Dim all As New List(Of GridItem)
+        Dim walk As Action(Of GridItem) = Sub(gi)
+                                              For Each c As GridItem In gi.GridItems
+                                                  all.Add(c)
+                                                  walk(c)
+                                              Next
+                                          End Sub
+        walk(root)
+        Return all
+    End Function
+
+    <Test()> _
+    Public Sub BoilerCircuitMadeOnTheHeatingPageTakesTheDraggedCoilsIntoItsGroup()
+        Dim page As pnlStageHeatCircs = HeatingPage()
+        page.SingleBoilerToolStripMenuItem1.PerformClick()
+        Dim circ As hcircOneBoiler = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), hcircOneBoiler)
+        Assert.That(page.pgCircuit.SelectedObject, [Is].SameAs(circ))
+        Assert.That(page.circPanel.Image, [Is].Not.Null)
+
+        Dim comps As List(Of compBase) = Listed(page.tvwComponents)
+        Assert.That(comps.OfType(Of compHeatCoil)(), [Is].Not.Empty)
+        Assert.That(comps.OfType(Of compZoneHeating)(), [Is].Not.Empty)
+        page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children(0)
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, page.tvwCircuits.Root.Children(0))
+
+        Assert.That(comps.OfType(Of compHeatCoil)().Select(Function(c) c.HeatingGroup), Has.All.SameAs(circ.HeatGroup))
+        Assert.That(comps.OfType(Of compZoneHeating)().Select(Function(c) c.Group), Has.All.SameAs(circ.HeatGroup))
+        Assert.That(page.tvwComponents.Root.Children, [Is].Empty)
+        Assert.That(page.tvwCircuits.Root.Children(0).Children.Count, [Is].EqualTo(comps.Count))
+
+        PressNext()
+        Assert.That(wiz.PageIndex, [Is].EqualTo(7))
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.OpenProject(file)
+        Dim saved As hcircOneBoiler = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), hcircOneBoiler)
+        Dim sys As sysVAV = CType(tpdxGlobals.TheProject.Systems.Single(), sysVAV)
+        Assert.That(sys.HeatingCoil.HeatingGroup, [Is].SameAs(saved.HeatGroup))
+        Assert.That(sys.Members.Select(Function(m) CType(m, sysVAVMember).Radiator.Group), Has.All.SameAs(saved.HeatGroup))
+    End Sub
+
+    <Test()> _
+    Public Sub ChillerCircuitMadeOnTheCoolingPageTakesTheDraggedCoilsIntoItsGroup()
+        HeatingPage()
+        PressNext()
+        Assert.That(wiz.PageIndex, [Is].EqualTo(7))
+        Dim page As pnlStageCoolCircs = CType(wiz.Pages(7).Controls(0), pnlStageCoolCircs)
+        page.SingleChillerToolStripMenuItem1.PerformClick()
+        Dim circ As ccircOneChiller = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), ccircOneChiller)
+
+        Dim comps As List(Of compBase) = Listed(page.tvwComponents)
+        Assert.That(comps.OfType(Of compCoolCoil)(), [Is].Not.Empty)
+        page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children(0)
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, page.tvwCircuits.Root.Children(0))
+
+        Assert.That(comps.OfType(Of compCoolCoil)().Select(Function(c) c.CoolGroup), Has.All.SameAs(circ.CoolGroup))
+        Assert.That(page.tvwComponents.Root.Children, [Is].Empty)
+        Assert.That(page.pgCircuit.SelectedObject, [Is].SameAs(circ))
+        Assert.That(page.circPanel.Image, [Is].Not.Null)
+
+        PressNext()
+        Assert.That(wiz.PageIndex, [Is].EqualTo(8))
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.OpenProject(file)
+        Dim saved As ccircOneChiller = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), ccircOneChiller)
+        Dim sys As sysVAV = CType(tpdxGlobals.TheProject.Systems.Single(), sysVAV)
+        Assert.That(sys.CoolingCoil.CoolGroup, [Is].SameAs(saved.CoolGroup))
+    End Sub
+
+    <Test()> _
+    Public Sub EfficiencyPointAddedInTheBoilerEditorIsKeptByTheBoiler()
+        Dim page As pnlStageHeatCircs = HeatingPage()
+        page.SingleBoilerToolStripMenuItem1.PerformClick()
+        Dim boiler As compBoiler = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), hcircOneBoiler).Boiler
+        Dim row As GridItem = GridItems(page.pgCircuit).Single(Function(gi) TypeOf gi.Value Is compBoiler.BoilerProfilesObject)
+
+        ' The row opens the editor as a dialog; the timer works it as a person would.
+        Dim shown As Boolean = False
+        Dim driver As New Timer
+        driver.Interval = 100
+        AddHandler driver.Tick, Sub()
+                                    Dim ed As frmBoilerEditor = Application.OpenForms.OfType(Of frmBoilerEditor)().FirstOrDefault()
+                                    If ed Is Nothing OrElse Not ed.Visible Then Return
+                                    driver.Stop()
+                                    shown = True
+                                    ed.tvwBoilers.SelectedNode = ed.tvwBoilers.Root.Children(0)
+                                    ed.btnPtAdd.PerformClick()
+                                    Dim added As Object = ed.tvwEff.Root.Children.Last().Tag
+                                    added.X = "60"
+                                    added.Y = "95"
+                                    ed.btnOK.PerformClick()
+                                End Sub
+        driver.Start()
+        page.pgCircuit.SelectedGridItem = row
+        driver.Stop()
+
+        Assert.That(shown, [Is].True)
+        Dim pts As List(Of EfficiencyPoint) = boiler.BoilerProfiles.Single().EfficiencyProfile.ToList()
+        Assert.That(pts.Any(Function(p) p.X = 60 AndAlso p.Y = 95), [Is].True)
+
+        PressNext()
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.OpenProject(file)
+        Dim saved As compBoiler = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), hcircOneBoiler).Boiler
+        Assert.That(saved.BoilerProfiles.Single().EfficiencyProfile.Any(Function(p) p.X = 60 AndAlso p.Y = 95), [Is].True)
+    End Sub
+
+    ''' <summary>
+    ''' Every type on the heating page's add menu is made, selected with its diagram and its grid
+    ''' rows read. The vertical borehole's rows asked the converter for quantities it did not know,
+    ''' and the menu item threw.
+    ''' </summary>
+    <Test()> _
+    Public Sub EveryHeatingCircuitTypeOnTheMenuShowsItsDiagramAndGridRows()
+        Dim page As pnlStageHeatCircs = HeatingPage()
+        Dim items As List(Of ToolStripMenuItem) = page.ToolStripDropDownButton1.DropDownItems.OfType(Of ToolStripMenuItem)().Where(Function(i) i.Available AndAlso i.Enabled).ToList()
+        Assert.That(items.Count, [Is].EqualTo(9))
+        For Each item As ToolStripMenuItem In items
+            item.PerformClick()
+            Dim circ As BaseCircuit = tpdxGlobals.TheProject.Plantroom.Circuits.Last()
+            Dim shown As BaseCircuit = CType(page.pgCircuit.SelectedObject, BaseCircuit)
+            Assert.That(If(shown.Parent, shown), [Is].SameAs(circ), item.Text)
+            Assert.That(page.circPanel.Image, [Is].Not.Null, item.Text)
+            For Each gi As GridItem In GridItems(page.pgCircuit).Where(Function(g) g.PropertyDescriptor IsNot Nothing)
+                Assert.That(gi.PropertyDescriptor.Converter.ConvertToString(gi.Value), [Is].Not.Null, item.Text & ": " & gi.Label)
+            Next
+        Next
+        Assert.That(tpdxGlobals.TheProject.Plantroom.Circuits.Count, [Is].EqualTo(items.Count))
+    End Sub
+
+    ''' <summary>
+    ''' The combined CHP circuit spans a heating, a DHW and a cooling group. The project as the
+    ''' heating page leaves it is written as Export writes it: the backup chiller had never been
+    ''' shown in a grid, so its profiles were still unmade, and writing threw.
+    ''' </summary>
+    <Test()> _
+    Public Sub TriGenerationCircuitLinksItsThreeGroupsAndIsWrittenToTheDatabase()
+        Dim page As pnlStageHeatCircs = HeatingPage()
+        page.TriGenerationToolStripMenuItem.PerformClick()
+        Dim circ As trigenCHPAbs = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), trigenCHPAbs)
+        page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children(0)
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, page.tvwCircuits.Root.Children(0))
+        Dim plant As Plantroom = tpdxGlobals.TheProject.Plantroom
+        Assert.That(plant.HeatGroups.Single().Circuit.Parent, [Is].SameAs(circ))
+        Assert.That(plant.DHWGroups.Single().Circuit.Parent, [Is].SameAs(circ))
+        Assert.That(plant.CoolGroups.Single().Circuit.Parent, [Is].SameAs(circ))
+        Dim sys As sysVAV = CType(tpdxGlobals.TheProject.Systems.Single(), sysVAV)
+        Assert.That(sys.HeatingCoil.HeatingGroup, [Is].SameAs(plant.HeatGroups.Single()))
+
+        Dim doc As New Xml.XmlDocument
+        Dim writer As New XmlWrapperWriter(doc, doc.CreateElement("Project"))
+        tpdxGlobals.TheProject.Serialise(writer)
+        Dim reader As New XmlWrapperReader(doc, writer._node, New List(Of XmlWrapperDelayLoadBase))
+        Dim m As New Model
+        m.Serialise(reader)
+        reader.Finalise()
+        Dim back As trigenCHPAbs = CType(m.Plantroom.Circuits.Single(), trigenCHPAbs)
+        Assert.That(m.Plantroom.CoolGroups.Single().Circuit, [Is].SameAs(back.CoolingCircuit))
+        Assert.That(m.Plantroom.DHWGroups.Single().Circuit.Parent, [Is].SameAs(back))
+        Assert.That(back.CoolingCircuit.BackupChiller.ChillerProfiles.Single().Parent, [Is].SameAs(back.CoolingCircuit.BackupChiller))
+    End Sub
+
+    ''' <summary>
+    ''' A person picking a category row (or any row without a value) in the circuit grid: the
+    ''' heating and cooling pages read the row's value's type and threw, which ended the program.
+    ''' </summary>
+    <Test()> _
+    Public Sub PickingACategoryRowInTheCircuitGridsOpensNothing()
+        Dim heat As pnlStageHeatCircs = HeatingPage()
+        heat.SingleBoilerToolStripMenuItem1.PerformClick()
+        heat.pgCircuit.SelectedGridItem = GridItems(heat.pgCircuit).First(Function(gi) gi.GridItemType = GridItemType.Category)
+        PressNext()
+        Dim cool As pnlStageCoolCircs = CType(wiz.Pages(7).Controls(0), pnlStageCoolCircs)
+        cool.SingleChillerToolStripMenuItem1.PerformClick()
+        cool.tvwCircuits.SelectedNode = cool.tvwCircuits.Root.Children(0)
+        cool.pgCircuit.SelectedGridItem = GridItems(cool.pgCircuit).First(Function(gi) gi.GridItemType = GridItemType.Category)
+        Assert.That(Application.OpenForms.Count, [Is].EqualTo(1))
+    End Sub
+End Class
