@@ -84,7 +84,7 @@ Partial Class pnlStageDesignConds
         Me.tlpStage3.ColumnCount = 2
         Me.tlpStage3.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         Me.tlpStage3.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
-        Me.tlpStage3.Controls.Add(Me.grpSelected, 0, 1)
+        Me.tlpStage3.Controls.Add(Me.grpSelected, 1, 1)
         Me.tlpStage3.Controls.Add(Me.grpComponents, 0, 0)
         Me.tlpStage3.Controls.Add(Me.grpCircuits, 1, 0)
         Me.tlpStage3.Dock = System.Windows.Forms.DockStyle.Fill

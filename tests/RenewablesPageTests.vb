@@ -1,0 +1,290 @@
+' Issue 10: the renewables, fuel sources and design conditions pages, and the PV and turbine profile editors, driven through their own handlers inside frmHost.
+Imports System.IO
+Imports System.ComponentModel
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports TPDx
+Imports EDSL.Controls.Tree
+
+<TestFixture(), Apartment(Threading.ApartmentState.STA), Timeout(60000)> _
+Public Class RenewablesPageTests
+
+    Private folder As String
+    Private file As String
+    Private host As frmHost
+    Private wiz As EDSL.Controls.Wizard.WizardForm
+
+    ''' <summary>
+    ''' A new project made from a copy of the sample results file (its roofs and walls take panels),
+    ''' a one-boiler heating circuit in its plantroom, and the wizard showing.
+    ''' </summary>
+    <SetUp()> _
+    Public Sub MakeProject()
+        folder = Path.Combine(Path.GetTempPath(), "tpdx-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim sample As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "example", "sample")
+        For Each f As String In Directory.GetFiles(sample)
+            IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
+        Next
+        file = Path.Combine(folder, "office.tpdx")
+        tpdxGlobals.SetLaunchClient(tpdxEnums.LaunchClientType.Systems)
+        tpdxGlobals.NewProject(file)
+        Dim tsd As New TSD.TSDDocument
+        tsd.openReadOnly(Path.Combine(folder, "office.tsd"))
+        Dim worker As New BackgroundWorker
+        worker.WorkerReportsProgress = True
+        Assert.That(tpdxGlobals.ImportTSD(tsd, worker), [Is].True)
+        tpdxGlobals.TheProject.Plantroom.Circuits.Add(New hcircOneBoiler(New HeatGroup))
+
+        host = New frmHost
+        host.Show()
+        wiz = CType(host.Controls(0), EDSL.Controls.Wizard.WizardForm)
+    End Sub
+
+    <TearDown()> _
+    Public Sub CloseAll()
+        host.Close()
+        host.Dispose()
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.TheProject = Nothing
+        Directory.Delete(folder, True)
+    End Sub
+
+    ''' <summary>
+    ''' The page as the wizard shows it: its wizard page current, then initialised.
+    ''' </summary>
+    Private Function OpenPage(Of T As pnlBase)() As T
+        For i As Integer = 0 To wiz.Pages.Count - 1
+            If wiz.Pages(i).Controls.Count > 0 AndAlso TypeOf wiz.Pages(i).Controls(0) Is T Then
+                wiz.PageIndex = i
+                Dim page As T = CType(wiz.Pages(i).Controls(0), T)
+                page.Initialise()
+                Application.DoEvents()
+                Return page
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Drops the rows selected in one tree onto empty space of another: the payload the pages'
+    ''' ItemDrag handlers hand to DoDragDrop, through the tree's own drop.
+    ''' </summary>
+    Private Sub DropOnEmptySpace(ByVal source As TreeViewAdv, ByVal target As TreeViewAdv)
+        Dim pt As Drawing.Point = target.PointToScreen(New Drawing.Point(20, target.ClientSize.Height - 3))
+        Dim args As New DragEventArgs(New DataObject(source.SelectedNodes), 0, pt.X, pt.Y, DragDropEffects.All, DragDropEffects.Move)
+        GetType(TreeViewAdv).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {args})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Sets a property the way the property grid does: the text goes through its converter.
+    ''' </summary>
+    Private Sub GridSet(ByVal obj As Object, ByVal name As String, ByVal text As String)
+        Dim pd As PropertyDescriptor = TypeDescriptor.GetProperties(obj)(name)
+        pd.SetValue(obj, pd.Converter.ConvertFromString(text))
+    End Sub
+
+    Private Function Label(ByVal key As String) As String
+        Return TPDx.My.Resources.ResourceManager.GetString(key)
+    End Function
+
+    <Test()> _
+    Public Sub PVPanelMadeOnTheRenewablesPageExportsWithItsValues()
+        Dim page As pnlStageRenewables = OpenPage(Of pnlStageRenewables)()
+        page.PVPanelToolStripMenuItem.PerformClick()
+        Dim pv As PVPanel = tpdxGlobals.TheProject.Plantroom.Renewables.OfType(Of PVPanel)().Single()
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is pv)
+        Assert.That(page.pgCircuit.SelectedObject, [Is].SameAs(pv))
+
+        GridSet(pv, "Name", "Roof array")
+        GridSet(pv, "Multiplicity", "4")
+        GridSet(pv, "SolarConversionEfficiencyConv", "15")
+        GridSet(pv, "ACInverterSizeConv", Label("LBL_Value"))
+        GridSet(pv, "ACInverterSizeConv", "3.5")
+        GridSet(pv, "PanelCalcTypeConv", Label("LBL_SpecifyValues"))
+        GridSet(pv, "OrientationConv", "135")
+        GridSet(pv, "InclinationConv", "30")
+        GridSet(pv, "SurfaceAreaConv", "25")
+        GridSet(pv, "SolarReflectanceConv", "0.2")
+        Assert.That(page.ValidatePage(), [Is].True)
+
+        Dim doc As New TPD.TPDDoc
+        doc.Create(Path.Combine(folder, "plant.tpd"))
+        pv.Export(doc.EnergyCentre.AddPlantRoom(), New Drawing.Point(100, 100))
+        doc.Save()
+        doc.Close()
+        Dim reopened As New TPD.TPDDoc
+        Assert.That(reopened.Open(Path.Combine(folder, "plant.tpd")), [Is].True)
+        Dim plant As TPD.PlantRoom = reopened.EnergyCentre.GetPlantRoom(1)
+        Dim tpdPanel As TPD.PVPanel = Enumerable.Range(1, plant.GetComponentCount).Select(Function(i) plant.GetComponent(i)).OfType(Of TPD.PVPanel).Single()
+        Assert.That(tpdPanel.Name, [Is].EqualTo("Roof array"))
+        Assert.That(tpdPanel.GUID, [Is].EqualTo(pv.GUID))
+        Assert.That(tpdPanel.Multiplicity, [Is].EqualTo(4))
+        Assert.That(tpdPanel.PanelEfficiency.Value, [Is].EqualTo(0.15).Within(0.000001))
+        Assert.That(tpdPanel.InverterSize.Type, [Is].EqualTo(TPD.tpdSizedVariable.tpdSizedVariableValue))
+        Assert.That(tpdPanel.InverterSize.Value, [Is].EqualTo(3500))
+        Assert.That(tpdPanel.UseZoneSurface, [Is].EqualTo(0))
+        Assert.That(tpdPanel.Orientation.Value, [Is].EqualTo(135))
+        Assert.That(tpdPanel.Inclination.Value, [Is].EqualTo(30))
+        Assert.That(tpdPanel.Area, [Is].EqualTo(25))
+        Assert.That(tpdPanel.Reflectance, [Is].EqualTo(0.2).Within(0.000001))
+    End Sub
+
+    ''' <summary>
+    ''' Selects the grid row of the profile, as a click on it does: the page opens the profile's
+    ''' editor as a dialog, which drive works and closes.
+    ''' </summary>
+    Private Sub EditProfileFromTheGrid(ByVal page As pnlStageRenewables, ByVal drive As Action(Of Form))
+        Dim root As GridItem = page.pgCircuit.SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        Dim rows As New List(Of GridItem)
+        Dim collect As Action(Of GridItem) = Nothing
+        collect = Sub(g)
+                      rows.Add(g)
+                      For Each c As GridItem In g.GridItems
+                          collect(c)
+                      Next
+                  End Sub
+        collect(root)
+        Dim driven As Boolean = False
+        Dim driver As New Timer
+        driver.Interval = 100
+        AddHandler driver.Tick, Sub()
+                                    Dim dlg As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) TypeOf f Is frmPVEditor OrElse TypeOf f Is frmTurbineEditor)
+                                    If dlg Is Nothing OrElse driven Then Return
+                                    driven = True
+                                    drive(dlg)
+                                End Sub
+        driver.Start()
+        page.pgCircuit.SelectedGridItem = rows.Single(Function(g) g.Label = Label("LBL_EfficiencyProfile"))
+        driver.Stop()
+        driver.Dispose()
+        Assert.That(driven, [Is].True)
+    End Sub
+
+    ''' <summary>
+    ''' The row of the editor's point whose efficiency shows as the text given.
+    ''' </summary>
+    Private Function PointRow(ByVal tree As TreeViewAdv, ByVal efficiency As String) As Object
+        Return tree.Root.Children.First(Function(r) r.Tag.Efficiency = efficiency).Tag
+    End Function
+
+    Private Function Points(ByVal xy As IEnumerable(Of Double())) As Double()()
+        Return xy.ToArray()
+    End Function
+
+    <Test()> _
+    Public Sub ProfileEditorsOpenedFromTheGridAddEditAndRemovePointsThePanelAndTurbineKeep()
+        Dim page As pnlStageRenewables = OpenPage(Of pnlStageRenewables)()
+        page.PVPanelToolStripMenuItem.PerformClick()
+        page.TurbineToolStripMenuItem.PerformClick()
+        Dim pv As PVPanel = tpdxGlobals.TheProject.Plantroom.Renewables.OfType(Of PVPanel)().Single()
+        Dim turbine As Turbine = tpdxGlobals.TheProject.Plantroom.Renewables.OfType(Of Turbine)().Single()
+
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is pv)
+        EditProfileFromTheGrid(page, Sub(f)
+                                         Dim ed As frmPVEditor = CType(f, frmPVEditor)
+                                         ed.btnAdd.PerformClick()
+                                         PointRow(ed.tvwEfficiency, "0").Efficiency = "18"
+                                         PointRow(ed.tvwEfficiency, "18").Irradiance = "200"
+                                         ed.tvwEfficiency.SelectedNode = ed.tvwEfficiency.Root.Children.Last()
+                                         ed.btnRemove.PerformClick()
+                                         ed.btnOK.PerformClick()
+                                     End Sub)
+        Dim pvPoints As Double()() = {New Double() {0, 20}, New Double() {200, 18}, New Double() {500, 20}}
+        Assert.That(Points(pv.EfficiencyProfile.Select(Function(p) New Double() {p.X, p.Y})), [Is].EqualTo(pvPoints))
+
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is turbine)
+        EditProfileFromTheGrid(page, Sub(f)
+                                         Dim ed As frmTurbineEditor = CType(f, frmTurbineEditor)
+                                         ed.btnAdd.PerformClick()
+                                         ed.tvwEfficiency.Root.Children(0).Tag.WindSpeed = "12"
+                                         ed.tvwEfficiency.Root.Children.Last().Tag.Efficiency = "10"
+                                         ed.tvwEfficiency.SelectedNode = ed.tvwEfficiency.Root.Children(1)
+                                         ed.btnRemove.PerformClick()
+                                         ed.btnOK.PerformClick()
+                                     End Sub)
+        Dim turbinePoints As Double()() = {New Double() {0, 0}, New Double() {4, 20}, New Double() {5, 19}, New Double() {6, 16}, New Double() {7, 15}, New Double() {8, 14}, New Double() {9, 14}, New Double() {12, 10}}
+        Assert.That(Points(turbine.EfficiencyProfile.Select(Function(p) New Double() {p.X, p.Y})), [Is].EqualTo(turbinePoints))
+
+        tpdxGlobals.SaveProject()
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.OpenProject(file)
+        Dim saved As Collections.ObjectModel.Collection(Of Renewable) = tpdxGlobals.TheProject.Plantroom.Renewables
+        Assert.That(Points(saved.OfType(Of PVPanel)().Single().EfficiencyProfile.Select(Function(p) New Double() {p.X, p.Y})), [Is].EqualTo(pvPoints))
+        Assert.That(Points(saved.OfType(Of Turbine)().Single().EfficiencyProfile.Select(Function(p) New Double() {p.X, p.Y})), [Is].EqualTo(turbinePoints))
+    End Sub
+
+    <Test()> _
+    Public Sub LibraryFuelSourceGivenToAComponentOnTheFuelSourcesPageIsExportedForIt()
+        Dim library As New TPD.TPDDoc
+        library.Create(Path.Combine(folder, "library.tpd"))
+        Dim gas As TPD.FuelSource = library.EnergyCentre.AddFuelSource()
+        gas.Name = "Natural Gas (library)"
+        gas.CO2Factor = 0.21
+        host.ClearCustomSources()
+        host.AddCustomSource(gas)
+
+        Dim page As pnlStageFuelSources = OpenPage(Of pnlStageFuelSources)()
+        Dim profile As compBoilerProfile = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler.BoilerProfiles.Single()
+        page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is profile)
+        DropOnEmptySpace(page.tvwComponents, page.tvwCircuits)
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single()
+        page.mnuCustom.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = gas.Name).PerformClick()
+
+        Dim source As FuelSource = tpdxGlobals.TheProject.Plantroom.FuelSources.Single()
+        Assert.That(source, [Is].InstanceOf(GetType(CustomFuelSource)))
+        Assert.That(profile.FuelSource, [Is].SameAs(source))
+        Assert.That(source.Name, [Is].EqualTo(gas.Name))
+        Assert.That(source.CO2Factor, [Is].EqualTo(0.21))
+        Assert.That(page.ValidatePage(), [Is].True)
+
+        Dim doc As New TPD.TPDDoc
+        doc.Create(Path.Combine(folder, "plant.tpd"))
+        source.Export(doc.EnergyCentre)
+        Assert.That(doc.EnergyCentre.GetFuelSourceCount(), [Is].EqualTo(1))
+        Assert.That(doc.EnergyCentre.GetFuelSource(1).Name, [Is].EqualTo(gas.Name))
+        Assert.That(profile.FuelSource.TPDObject, [Is].SameAs(doc.EnergyCentre.GetFuelSource(1)))
+    End Sub
+
+    <Test()> _
+    Public Sub ComponentDroppedOnANewDesignConditionCarriesItIntoTheModel()
+        Dim page As pnlStageDesignConds = OpenPage(Of pnlStageDesignConds)()
+        Dim boiler As compBoiler = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler
+        page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is boiler)
+        DropOnEmptySpace(page.tvwComponents, page.tvwCircuits)
+
+        Dim condition As DesignCondition = tpdxGlobals.TheProject.Plantroom.DesignConditions.Last()
+        Assert.That(condition.TypeEnum, [Is].EqualTo(tpdxEnums.DesignConditionType.Standard))
+        Assert.That(boiler.DesignCondition, [Is].SameAs(condition))
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is condition)
+        page.txtName.Text = "Peak heating"
+        page.txtStart.Text = "32"
+        page.txtEnd.Text = "59"
+        Assert.That(page.ValidatePage(), [Is].True)
+
+        tpdxGlobals.SaveProject()
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.OpenProject(file)
+        Dim saved As DesignCondition = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler.DesignCondition
+        Assert.That(saved, [Is].SameAs(tpdxGlobals.TheProject.Plantroom.DesignConditions.Last()))
+        Assert.That(saved.Name, [Is].EqualTo("Peak heating"))
+        Assert.That(saved.StartHour, [Is].EqualTo(31 * 24 + 1))
+        Assert.That(saved.EndHour, [Is].EqualTo(59 * 24))
+    End Sub
+
+    ''' <summary>
+    ''' The selected-condition box was put in a cell the component tree spans, and Mono laid it
+    ''' over that tree instead of under the conditions.
+    ''' </summary>
+    <Test()> _
+    Public Sub SelectedConditionBoxSitsUnderTheConditionsBesideTheComponentTree()
+        Dim page As pnlStageDesignConds = OpenPage(Of pnlStageDesignConds)()
+        Assert.That(page.grpSelected.Bounds.IntersectsWith(page.grpComponents.Bounds), [Is].False)
+        Assert.That(page.grpSelected.Left, [Is].EqualTo(page.grpCircuits.Left))
+        Assert.That(page.grpSelected.Top, [Is].GreaterThanOrEqualTo(page.grpCircuits.Bottom))
+    End Sub
+End Class
