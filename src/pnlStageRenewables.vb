@@ -994,6 +994,7 @@ Imports EDSL.Controls.Tree
     ''' </summary>
     Private Sub pgCircuit_SelectedGridItemChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.SelectedGridItemChangedEventArgs) Handles pgCircuit.SelectedGridItemChanged
         If bInit Then Exit Sub
+        If pgCircuit.SelectedGridItem Is Nothing OrElse pgCircuit.SelectedGridItem.Value Is Nothing Then Exit Sub
 
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(PVPanel.PVProfileObject) Then
             'NB The item changed event is raised even before the edit button is clicked - it needs handled first!
