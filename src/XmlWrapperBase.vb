@@ -127,44 +127,33 @@ Public Class XmlWrapperWriter
         _node.SetAttribute(name, XmlConvert.ToString(val.ToBinary()))
     End Sub
 
-    Public Overrides Sub Serialise(ByVal name As String, ByRef val As Collection(Of String))
-        If val Is Nothing Then
+    ''' <summary>
+    ''' A simple list: one child of name+"s" per value, holding text(value).
+    ''' </summary>
+    Private Sub WriteValues(Of V)(ByVal name As String, ByVal values As IEnumerable(Of V), ByVal text As Func(Of V, String))
+        If values Is Nothing Then
             Return
         End If
         Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each s As String In val
-            AddValue(list, name, If(s, ""))
+        For Each value As V In values
+            AddValue(list, name, text(value))
         Next
+    End Sub
+
+    Public Overrides Sub Serialise(ByVal name As String, ByRef val As Collection(Of String))
+        WriteValues(name, val, Function(s) If(s, ""))
     End Sub
 
     Public Overrides Sub Serialise(ByVal name As String, ByRef val As Collection(Of Integer))
-        If val Is Nothing Then
-            Return
-        End If
-        Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each i As Integer In val
-            AddValue(list, name, XmlConvert.ToString(i))
-        Next
+        WriteValues(name, val, Function(i) XmlConvert.ToString(i))
     End Sub
 
     Public Overrides Sub Serialise(ByVal name As String, ByRef val As Collection(Of Double))
-        If val Is Nothing Then
-            Return
-        End If
-        Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each d As Double In val
-            AddValue(list, name, XmlConvert.ToString(d))
-        Next
+        WriteValues(name, val, Function(d) XmlConvert.ToString(d))
     End Sub
 
     Public Overrides Sub Serialise(ByVal name As String, ByRef val As List(Of Single))
-        If val Is Nothing Then
-            Return
-        End If
-        Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each f As Single In val
-            AddValue(list, name, XmlConvert.ToString(f))
-        Next
+        WriteValues(name, val, Function(f) XmlConvert.ToString(f))
     End Sub
 
     Public Overrides Sub Serialise(Of T As {IXmlSerialise, New, Class})(ByVal name As String, ByRef val As T)
@@ -178,12 +167,12 @@ Public Class XmlWrapperWriter
     ''' Every item gets a child, so positions that references point at stay the same on reading;
     ''' a Nothing item is an empty child.
     ''' </summary>
-    Public Overrides Sub Serialise(Of T As {IXmlSerialise, New, Class})(ByVal name As String, ByRef val As Collection(Of T))
-        If val Is Nothing Then
+    Private Sub WriteItems(Of T As {IXmlSerialise, Class})(ByVal name As String, ByVal items As IEnumerable(Of T))
+        If items Is Nothing Then
             Return
         End If
         Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each o As T In val
+        For Each o As T In items
             Dim child As XmlElement = AddElement(list, name)
             If Not o Is Nothing Then
                 o.Serialise(New XmlWrapperWriter(_doc, child))
@@ -191,17 +180,12 @@ Public Class XmlWrapperWriter
         Next
     End Sub
 
+    Public Overrides Sub Serialise(Of T As {IXmlSerialise, New, Class})(ByVal name As String, ByRef val As Collection(Of T))
+        WriteItems(name, val)
+    End Sub
+
     Public Overrides Sub Serialise(Of T As {IXmlSerialise, New, Class})(ByVal name As String, ByRef val As List(Of T))
-        If val Is Nothing Then
-            Return
-        End If
-        Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each o As T In val
-            Dim child As XmlElement = AddElement(list, name)
-            If Not o Is Nothing Then
-                o.Serialise(New XmlWrapperWriter(_doc, child))
-            End If
-        Next
+        WriteItems(name, val)
     End Sub
 
     ''' <summary>
@@ -223,28 +207,24 @@ Public Class XmlWrapperWriter
     ''' <summary>
     ''' A Nothing item has no class to name, so it is left out.
     ''' </summary>
-    Public Overrides Sub SerialiseGeneric(Of T As {IXmlSerialise, New, Class})(ByVal name As String, ByRef val As Collection(Of T))
-        If val Is Nothing Then
+    Private Sub WriteTypedItems(Of T As {IXmlSerialise, Class})(ByVal name As String, ByVal items As IEnumerable(Of T))
+        If items Is Nothing Then
             Return
         End If
         Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each o As T In val
+        For Each o As T In items
             If Not o Is Nothing Then
                 WriteTyped(list, name, o)
             End If
         Next
     End Sub
 
+    Public Overrides Sub SerialiseGeneric(Of T As {IXmlSerialise, New, Class})(ByVal name As String, ByRef val As Collection(Of T))
+        WriteTypedItems(name, val)
+    End Sub
+
     Public Overrides Sub SerialiseGeneric(Of T As {IXmlSerialise, New, Class})(ByVal name As String, ByRef val As List(Of T))
-        If val Is Nothing Then
-            Return
-        End If
-        Dim list As XmlElement = AddElement(_node, String.Concat(name, "s"))
-        For Each o As T In val
-            If Not o Is Nothing Then
-                WriteTyped(list, name, o)
-            End If
-        Next
+        WriteTypedItems(name, val)
     End Sub
 
     ''' <summary>

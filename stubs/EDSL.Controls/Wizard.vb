@@ -322,17 +322,17 @@ Namespace EDSL.Controls.Wizard
         End Sub
 
         Private Sub btnFinish_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFinish.Click
-            Dim form As Form = FindForm()
-            If form IsNot Nothing Then
-                form.DialogResult = DialogResult.OK
-                form.Close()
-            End If
+            CloseForm(DialogResult.OK)
         End Sub
 
         Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
+            CloseForm(DialogResult.Cancel)
+        End Sub
+
+        Private Sub CloseForm(ByVal result As DialogResult)
             Dim form As Form = FindForm()
             If form IsNot Nothing Then
-                form.DialogResult = DialogResult.Cancel
+                form.DialogResult = result
                 form.Close()
             End If
         End Sub

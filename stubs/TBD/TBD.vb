@@ -1,6 +1,6 @@
-' Stand-in for the host program's building-file library (TBD): reads a building file in the plain text format described in stubs/FORMATS.md.
+' Stand-in for the host program's building-file library (TBD): reads a building file in the plain text format described in README.md.
 Imports System.Globalization
-Imports System.IO
+Imports TextFormat.TextLines
 
 Namespace TBD
 
@@ -22,14 +22,8 @@ Namespace TBD
         ''' the format throws an InvalidDataException naming the file and the line.
         ''' </summary>
         Public Function openReadOnly(ByVal path As String) As Boolean
-            Dim lines() As String
-            Try
-                lines = File.ReadAllLines(path)
-            Catch ex As IOException
-                Return False
-            Catch ex As UnauthorizedAccessException
-                Return False
-            End Try
+            Dim lines() As String = ReadLines(path)
+            If lines Is Nothing Then Return False
             BuildingField = Building.Parse(lines, path)
             Return True
         End Function
@@ -78,23 +72,13 @@ Namespace TBD
             Dim b As New Building
             Dim byId As New Dictionary(Of String, zone)
             Dim spec As SurfaceOutputSpec = Nothing
-            For n As Integer = 0 To lines.Length - 1
-                Dim line As String = lines(n).Trim()
-                If line = "" OrElse line.StartsWith("#") Then Continue For
-                Dim keyword As String = line
-                Dim rest As String = ""
-                Dim sp As Integer = line.IndexOfAny(New Char() {" "c, ControlChars.Tab})
-                If sp > 0 Then
-                    keyword = line.Substring(0, sp)
-                    rest = line.Substring(sp + 1)
-                End If
-                Dim f() As String = rest.Split("|"c).Select(Function(x) x.Trim()).ToArray()
-                Try
+            ForEachLine(lines, path, _
+                Sub(n, keyword, rest)
+                    Dim f() As String = Fields(rest)
                     Select Case keyword.ToLowerInvariant()
                         Case "zone"
                             Need(f, 4, 5)
-                            If f(0) = "" Then Throw New FormatException("the zone has no id")
-                            If byId.ContainsKey(f(0)) Then Throw New FormatException("zone id " & f(0) & " is used twice")
+                            CheckZoneId(f(0), byId.ContainsKey(f(0)))
                             Dim z As New zone(f(0), f(1), Num(f(2)), Num(f(3)), If(f.Length > 4, YesNo(f(4)), True))
                             byId.Add(z.GUID, z)
                             b.ZonesField.Add(z)
@@ -126,18 +110,9 @@ Namespace TBD
                         Case Else
                             Throw New FormatException("unknown keyword '" & keyword & "'")
                     End Select
-                Catch ex As FormatException
-                    Throw New InvalidDataException(path & " line " & (n + 1).ToString & ": " & ex.Message, ex)
-                End Try
-            Next
+                End Sub)
             Return b
         End Function
-
-        Private Shared Sub Need(ByVal f() As String, ByVal least As Integer, ByVal most As Integer)
-            If f.Length < least OrElse f.Length > most Then
-                Throw New FormatException("expected " & If(least = most, least.ToString, least.ToString & " to " & most.ToString) & " fields separated by |, found " & f.Length.ToString)
-            End If
-        End Sub
 
         Private Shared Function Num(ByVal s As String) As Double
             Dim d As Double
@@ -160,8 +135,9 @@ Namespace TBD
     End Class
 
     Public Class zone
+        Inherits NamedItem
+
         Private GUIDField As String
-        Private NameField As String
         Private VolumeField As Double
         Private FloorAreaField As Double
         Private OutputField As Integer
@@ -169,8 +145,8 @@ Namespace TBD
         Private GroupsField As New List(Of ZoneGroup)
 
         Friend Sub New(ByVal id As String, ByVal zoneName As String, ByVal zoneVolume As Double, ByVal zoneFloorArea As Double, ByVal isOutput As Boolean)
+            MyBase.New(zoneName)
             GUIDField = id
-            NameField = zoneName
             VolumeField = zoneVolume
             FloorAreaField = zoneFloorArea
             OutputField = If(isOutput, -1, 0)
@@ -179,12 +155,6 @@ Namespace TBD
         Public ReadOnly Property GUID As String
             Get
                 Return GUIDField
-            End Get
-        End Property
-
-        Public ReadOnly Property name As String
-            Get
-                Return NameField
             End Get
         End Property
 
@@ -243,21 +213,16 @@ Namespace TBD
     End Class
 
     Public Class InternalCondition
-        Private NameField As String
+        Inherits NamedItem
+
         Private UpperField As Double
         Private LowerField As Double
 
         Friend Sub New(ByVal icName As String, ByVal upper As Double, ByVal lower As Double)
-            NameField = icName
+            MyBase.New(icName)
             UpperField = upper
             LowerField = lower
         End Sub
-
-        Public ReadOnly Property name As String
-            Get
-                Return NameField
-            End Get
-        End Property
 
         Public ReadOnly Property upperLimit As Double
             Get
@@ -272,11 +237,14 @@ Namespace TBD
         End Property
     End Class
 
-    Public Class ZoneGroup
+    ''' <summary>
+    ''' What the named parts of a building have: the name read from the file.
+    ''' </summary>
+    Public MustInherit Class NamedItem
         Private NameField As String
 
-        Friend Sub New(ByVal groupName As String)
-            NameField = groupName
+        Friend Sub New(ByVal itemName As String)
+            NameField = itemName
         End Sub
 
         Public ReadOnly Property name As String
@@ -286,27 +254,30 @@ Namespace TBD
         End Property
     End Class
 
+    Public Class ZoneGroup
+        Inherits NamedItem
+
+        Friend Sub New(ByVal groupName As String)
+            MyBase.New(groupName)
+        End Sub
+    End Class
+
     ''' <summary>
     ''' A set of surfaces with the results asked for them: solarGain and dryBulbTemp are -1 when
     ''' asked for and 0 when not.
     ''' </summary>
     Public Class SurfaceOutputSpec
-        Private NameField As String
+        Inherits NamedItem
+
         Private SolarGainField As Integer
         Private DryBulbTempField As Integer
         Private SurfacesField As New List(Of zoneSurface)
 
         Friend Sub New(ByVal specName As String, ByVal solar As Integer, ByVal dryBulb As Integer)
-            NameField = specName
+            MyBase.New(specName)
             SolarGainField = solar
             DryBulbTempField = dryBulb
         End Sub
-
-        Public ReadOnly Property name As String
-            Get
-                Return NameField
-            End Get
-        End Property
 
         Public ReadOnly Property solarGain As Integer
             Get
@@ -371,45 +342,27 @@ Namespace TBD
     End Class
 
     Public Class buildingElement
-        Private NameField As String
+        Inherits NamedItem
 
         Friend Sub New(ByVal elementName As String)
-            NameField = elementName
+            MyBase.New(elementName)
         End Sub
-
-        Public ReadOnly Property name As String
-            Get
-                Return NameField
-            End Get
-        End Property
     End Class
 
     Public Class HeatingDesignDay
-        Private NameField As String
+        Inherits NamedItem
 
         Friend Sub New(ByVal dayName As String)
-            NameField = dayName
+            MyBase.New(dayName)
         End Sub
-
-        Public ReadOnly Property name As String
-            Get
-                Return NameField
-            End Get
-        End Property
     End Class
 
     Public Class CoolingDesignDay
-        Private NameField As String
+        Inherits NamedItem
 
         Friend Sub New(ByVal dayName As String)
-            NameField = dayName
+            MyBase.New(dayName)
         End Sub
-
-        Public ReadOnly Property name As String
-            Get
-                Return NameField
-            End Get
-        End Property
     End Class
 
 End Namespace

@@ -53,36 +53,28 @@ Namespace TPD
         ''' An arc from this controller to the component it drives.
         ''' </summary>
         Public Function AddControlArc(ByVal component As Object) As ControlArc Implements IController.AddControlArc
-            Dim arc As New ControlArc(component)
-            controlArcs.Add(arc)
-            Return arc
+            Return AddTo(controlArcs, New ControlArc(component))
         End Function
 
         ''' <summary>
         ''' An arc from this controller to a controller it feeds.
         ''' </summary>
         Public Function AddChainArc(ByVal controller As Controller) As ControlArc Implements IController.AddChainArc
-            Dim arc As New ControlArc(controller)
-            controlArcs.Add(arc)
-            Return arc
+            Return AddTo(controlArcs, New ControlArc(controller))
         End Function
 
         ''' <summary>
         ''' An arc sensing a duct.
         ''' </summary>
         Public Function AddSensorArc(ByVal duct As Object) As SensorArc Implements IController.AddSensorArc
-            Dim arc As New SensorArc(duct, 0)
-            sensorArcs.Add(arc)
-            Return arc
+            Return AddTo(sensorArcs, New SensorArc(duct, 0))
         End Function
 
         ''' <summary>
         ''' An arc sensing a port of a component.
         ''' </summary>
         Public Function AddSensorArcToComponent(ByVal component As Object, ByVal port As Integer) As SensorArc Implements IController.AddSensorArcToComponent
-            Dim arc As New SensorArc(component, port)
-            sensorArcs.Add(arc)
-            Return arc
+            Return AddTo(sensorArcs, New SensorArc(component, port))
         End Function
 
         Public Sub AddDayType(ByVal dayType As PlantDayType) Implements IController.AddDayType
@@ -160,30 +152,22 @@ Namespace TPD
         End Sub
 
         Public Function AddControlArc(ByVal component As Object) As PlantControlArc
-            Dim arc As New PlantControlArc(component)
-            controlArcs.Add(arc)
-            Return arc
+            Return AddTo(controlArcs, New PlantControlArc(component))
         End Function
 
         Public Function AddChainArc(ByVal controller As PlantController) As PlantControlArc
-            Dim arc As New PlantControlArc(controller)
-            controlArcs.Add(arc)
-            Return arc
+            Return AddTo(controlArcs, New PlantControlArc(controller))
         End Function
 
         ''' <summary>
         ''' An arc sensing a pipe.
         ''' </summary>
         Public Function AddSensorArc(ByVal pipe As Object) As PlantSensorArc
-            Dim arc As New PlantSensorArc(pipe, 0)
-            sensorArcs.Add(arc)
-            Return arc
+            Return AddTo(sensorArcs, New PlantSensorArc(pipe, 0))
         End Function
 
         Public Function AddSensorArcToComponent(ByVal component As Object, ByVal port As Integer) As PlantSensorArc
-            Dim arc As New PlantSensorArc(component, port)
-            sensorArcs.Add(arc)
-            Return arc
+            Return AddTo(sensorArcs, New PlantSensorArc(component, port))
         End Function
 
         Public Sub AddDayType(ByVal dayType As PlantDayType)

@@ -5,11 +5,19 @@ Imports System.Runtime.Serialization.Formatters.Binary
 Namespace TPD
 
     ''' <summary>
-    ''' Helpers shared by the stand-in: new GUIDs and 1-based reads of its lists.
+    ''' Helpers shared by the stand-in: new GUIDs, additions to its lists and 1-based reads of them.
     ''' </summary>
     Friend Module Store
         Friend Function NewGuid() As String
             Return Global.System.Guid.NewGuid().ToString("B").ToUpperInvariant()
+        End Function
+
+        ''' <summary>
+        ''' Adds item to list and gives it back.
+        ''' </summary>
+        Friend Function AddTo(Of T)(ByVal list As List(Of T), ByVal item As T) As T
+            list.Add(item)
+            Return item
         End Function
 
         ''' <summary>
@@ -98,13 +106,11 @@ Namespace TPD
         Private ReadOnly fuelSources As New List(Of FuelSource)
         Private ReadOnly schedules As New List(Of PlantSchedule)
         Private ReadOnly calendar As New PlantCalendar()
-        Private ReadOnly dataStoreField As New AdditionalDataStore()
 
         Public Function AddPlantRoom() As PlantRoom
             Dim room As New PlantRoom(Me)
             room.Name = "Plantroom " & (plantRooms.Count + 1).ToString()
-            plantRooms.Add(room)
-            Return room
+            Return AddTo(plantRooms, room)
         End Function
 
         Public Function GetPlantRoomCount() As Integer
@@ -134,9 +140,7 @@ Namespace TPD
         End Sub
 
         Public Function AddDesignCondition() As DesignConditionLoad
-            Dim condition As New DesignConditionLoad()
-            designConditions.Add(condition)
-            Return condition
+            Return AddTo(designConditions, New DesignConditionLoad())
         End Function
 
         Public Function GetDesignConditionCount() As Integer
@@ -148,18 +152,14 @@ Namespace TPD
         End Function
 
         Public Function AddFuelSource() As FuelSource
-            Dim source As New FuelSource()
-            fuelSources.Add(source)
-            Return source
+            Return AddTo(fuelSources, New FuelSource())
         End Function
 
         ''' <summary>
         ''' Adds a copy of a library fuel source to this energy centre.
         ''' </summary>
         Public Function AddFuelSourceFromLib(ByVal source As FuelSource) As FuelSource
-            Dim copy As FuelSource = source.CopyAsNew()
-            fuelSources.Add(copy)
-            Return copy
+            Return AddTo(fuelSources, source.CopyAsNew())
         End Function
 
         Public Function GetFuelSourceCount() As Integer
@@ -174,16 +174,10 @@ Namespace TPD
             Return calendar
         End Function
 
-        Public ReadOnly Property DataStore() As AdditionalDataStore Implements IEnergyCentre.DataStore
-            Get
-                Return dataStoreField
-            End Get
-        End Property
+        Public ReadOnly Property DataStore() As New AdditionalDataStore() Implements IEnergyCentre.DataStore
 
         Public Function AddSchedule(ByVal type As tpdScheduleType) As PlantSchedule
-            Dim schedule As New PlantSchedule(type)
-            schedules.Add(schedule)
-            Return schedule
+            Return AddTo(schedules, New PlantSchedule(type))
         End Function
 
         ''' <summary>
@@ -235,8 +229,7 @@ Namespace TPD
         Public Function AddSystem() As System Implements IPlantRoom.AddSystem
             Dim sys As New System(Me)
             sys.Name = "System " & (systems.Count + 1).ToString()
-            systems.Add(sys)
-            Return sys
+            Return AddTo(systems, sys)
         End Function
 
         Public Function GetSystemCount() As Integer
@@ -450,15 +443,11 @@ Namespace TPD
         ''' Connects port fromPort of one component to port toPort of another.
         ''' </summary>
         Public Function AddPipe(ByVal fromComponent As PlantComponent, ByVal fromPort As Integer, ByVal toComponent As PlantComponent, ByVal toPort As Integer) As Pipe
-            Dim p As New Pipe(fromComponent, fromPort, toComponent, toPort)
-            pipes.Add(p)
-            Return p
+            Return AddTo(pipes, New Pipe(fromComponent, fromPort, toComponent, toPort))
         End Function
 
         Public Function AddController() As PlantController
-            Dim controller As New PlantController()
-            controllers.Add(controller)
-            Return controller
+            Return AddTo(controllers, New PlantController())
         End Function
 #End Region
     End Class

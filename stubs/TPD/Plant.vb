@@ -122,33 +122,20 @@ Namespace TPD
     Public Class Pump
         Inherits PlantComponent
 
-        Private ReadOnly efficiencyField As New ProfileData()
-
         Public Property Capacity() As Double
         Public Property DesignFlowRate() As Double
         Public Property Pressure() As Double
-
-        Public ReadOnly Property OverallEfficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
+        Public ReadOnly Property OverallEfficiency() As New ProfileData()
     End Class
 
-    Public Interface IMultiBoiler
-        ReadOnly Property Duty() As SizedVariable
-    End Interface
-
     ''' <summary>
-    ''' Boilers in sequence; each boiler (from 1) has its efficiency, share and threshold.
+    ''' Units in sequence, boilers or chillers; each unit (from 1) has its efficiency, share and
+    ''' threshold.
     ''' </summary>
     <Serializable()> _
-    Public Class MultiBoiler
+    Public MustInherit Class SequencedUnits
         Inherits PlantComponent
-        Implements IMultiBoiler
 
-        Private ReadOnly dutyField As New SizedVariable()
-        Private ReadOnly setpointField As New ProfileData()
         Private ReadOnly efficiencies As New Dictionary(Of Integer, ProfileData)
         Private ReadOnly percentages As New Dictionary(Of Integer, Double)
         Private ReadOnly thresholds As New Dictionary(Of Integer, Double)
@@ -156,30 +143,46 @@ Namespace TPD
         Public Property DesignDeltaT() As Double
         Public Property DesignPressureDrop() As Double
         Public Property Sequence() As tpdBoilerSequence
+        Public ReadOnly Property Setpoint() As New ProfileData()
 
-        Public ReadOnly Property Duty() As SizedVariable Implements IMultiBoiler.Duty
-            Get
-                Return dutyField
-            End Get
-        End Property
+        Protected Function UnitEfficiency(ByVal unit As Integer) As ProfileData
+            If Not efficiencies.ContainsKey(unit) Then efficiencies(unit) = New ProfileData()
+            Return efficiencies(unit)
+        End Function
 
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
+        Protected Sub SetUnitPercentage(ByVal unit As Integer, ByVal percentage As Double)
+            percentages(unit) = percentage
+        End Sub
+
+        Protected Sub SetUnitThreshold(ByVal unit As Integer, ByVal threshold As Double)
+            thresholds(unit) = threshold
+        End Sub
+    End Class
+
+    Public Interface IMultiBoiler
+        ReadOnly Property Duty() As SizedVariable
+    End Interface
+
+    ''' <summary>
+    ''' Boilers in sequence.
+    ''' </summary>
+    <Serializable()> _
+    Public Class MultiBoiler
+        Inherits SequencedUnits
+        Implements IMultiBoiler
+
+        Public ReadOnly Property Duty() As New SizedVariable() Implements IMultiBoiler.Duty
 
         Public Function GetBoilerEfficiency(ByVal boiler As Integer) As ProfileData
-            If Not efficiencies.ContainsKey(boiler) Then efficiencies(boiler) = New ProfileData()
-            Return efficiencies(boiler)
+            Return UnitEfficiency(boiler)
         End Function
 
         Public Sub SetBoilerPercentage(ByVal boiler As Integer, ByVal percentage As Double)
-            percentages(boiler) = percentage
+            SetUnitPercentage(boiler, percentage)
         End Sub
 
         Public Sub SetBoilerThreshold(ByVal boiler As Integer, ByVal threshold As Double)
-            thresholds(boiler) = threshold
+            SetUnitThreshold(boiler, threshold)
         End Sub
     End Class
 
@@ -188,46 +191,25 @@ Namespace TPD
     End Interface
 
     ''' <summary>
-    ''' Chillers in sequence; each chiller (from 1) has its efficiency, share and threshold.
+    ''' Chillers in sequence.
     ''' </summary>
     <Serializable()> _
     Public Class MultiChiller
-        Inherits PlantComponent
+        Inherits SequencedUnits
         Implements IMultiChiller
 
-        Private ReadOnly dutyField As New SizedVariable()
-        Private ReadOnly setpointField As New ProfileData()
-        Private ReadOnly efficiencies As New Dictionary(Of Integer, ProfileData)
-        Private ReadOnly percentages As New Dictionary(Of Integer, Double)
-        Private ReadOnly thresholds As New Dictionary(Of Integer, Double)
-
-        Public Property DesignDeltaT() As Double
-        Public Property DesignPressureDrop() As Double
-        Public Property Sequence() As tpdBoilerSequence
-
-        Public ReadOnly Property Duty() As SizedVariable Implements IMultiChiller.Duty
-            Get
-                Return dutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
+        Public ReadOnly Property Duty() As New SizedVariable() Implements IMultiChiller.Duty
 
         Public Function GetChillerEfficiency(ByVal chiller As Integer) As ProfileData
-            If Not efficiencies.ContainsKey(chiller) Then efficiencies(chiller) = New ProfileData()
-            Return efficiencies(chiller)
+            Return UnitEfficiency(chiller)
         End Function
 
         Public Sub SetChillerPercentage(ByVal chiller As Integer, ByVal percentage As Double)
-            percentages(chiller) = percentage
+            SetUnitPercentage(chiller, percentage)
         End Sub
 
         Public Sub SetChillerThreshold(ByVal chiller As Integer, ByVal threshold As Double)
-            thresholds(chiller) = threshold
+            SetUnitThreshold(chiller, threshold)
         End Sub
     End Class
 
@@ -240,71 +222,29 @@ Namespace TPD
         Inherits PlantComponent
         Implements IAbsorptionChiller
 
-        Private ReadOnly dutyField As New SizedVariable()
-        Private ReadOnly efficiencyField As New ProfileData()
-
         Public Property DesignPressureDrop1() As Double
         Public Property DesignPressureDrop2() As Double
-
-        Public ReadOnly Property Duty() As SizedVariable Implements IAbsorptionChiller.Duty
-            Get
-                Return dutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property Efficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
+        Public ReadOnly Property Duty() As New SizedVariable() Implements IAbsorptionChiller.Duty
+        Public ReadOnly Property Efficiency() As New ProfileData()
     End Class
 
     <Serializable()> _
     Public Class WaterSourceChiller
         Inherits PlantComponent
 
-        Private ReadOnly dutyField As New SizedVariable()
-        Private ReadOnly efficiencyField As New ProfileData()
-        Private ReadOnly motorEfficiencyField As New ProfileData()
-        Private ReadOnly setpointField As New ProfileData()
-
         Public Property DesignDeltaT1() As Double
         Public Property DesignDeltaT2() As Double
         Public Property DesignPressureDrop1() As Double
         Public Property DesignPressureDrop2() As Double
-
-        Public ReadOnly Property Duty() As SizedVariable
-            Get
-                Return dutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property Efficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property MotorEfficiency() As ProfileData
-            Get
-                Return motorEfficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
+        Public ReadOnly Property Duty() As New SizedVariable()
+        Public ReadOnly Property Efficiency() As New ProfileData()
+        Public ReadOnly Property MotorEfficiency() As New ProfileData()
+        Public ReadOnly Property Setpoint() As New ProfileData()
     End Class
 
     <Serializable()> _
     Public Class CoolingTower
         Inherits PlantComponent
-
-        Private ReadOnly fanSFPField As New ProfileData()
-        Private ReadOnly maxAirFlowRateField As New SizedVariable()
-        Private ReadOnly setpointField As New ProfileData()
 
         Public Property AirWaterFlowRatio() As Double
         Public Property DesignDeltaT() As Double
@@ -316,84 +256,35 @@ Namespace TPD
         Public Property MinAirFlowRate() As Double
         Public Property MinSetPDeltaT() As Double
         Public Property FixedDesignCondition() As Boolean
-
-        Public ReadOnly Property FanSFP() As ProfileData
-            Get
-                Return fanSFPField
-            End Get
-        End Property
-
-        Public ReadOnly Property MaxAirFlowRate() As SizedVariable
-            Get
-                Return maxAirFlowRateField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
+        Public ReadOnly Property FanSFP() As New ProfileData()
+        Public ReadOnly Property MaxAirFlowRate() As New SizedVariable()
+        Public ReadOnly Property Setpoint() As New ProfileData()
     End Class
 
     <Serializable()> _
     Public Class DryCooler
         Inherits PlantComponent
 
-        Private ReadOnly efficiencyField As New ProfileData()
-        Private ReadOnly fanSFPField As New ProfileData()
-        Private ReadOnly maxFlowRateField As New SizedVariable()
-
-        Public ReadOnly Property Efficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property FanSFP() As ProfileData
-            Get
-                Return fanSFPField
-            End Get
-        End Property
-
-        Public ReadOnly Property MaxFlowRate() As SizedVariable
-            Get
-                Return maxFlowRateField
-            End Get
-        End Property
+        Public ReadOnly Property Efficiency() As New ProfileData()
+        Public ReadOnly Property FanSFP() As New ProfileData()
+        Public ReadOnly Property MaxFlowRate() As New SizedVariable()
     End Class
 
     <Serializable()> _
     Public Class HeatExchanger
         Inherits PlantComponent
 
-        Private ReadOnly efficiencyField As New ProfileData()
-        Private ReadOnly setpointField As New ProfileData()
-
         Public Property BypassPosition() As tpdExchangerPosition
         Public Property SetpointPosition() As tpdExchangerPosition
         Public Property DesignPressureDrop1() As Double
         Public Property DesignPressureDrop2() As Double
-
-        Public ReadOnly Property Efficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
+        Public ReadOnly Property Efficiency() As New ProfileData()
+        Public ReadOnly Property Setpoint() As New ProfileData()
     End Class
 
     <Serializable()> _
     Public Class Tank
         Inherits PlantComponent
-
-        Private ReadOnly ambTempField As New ProfileData()
-        Private ReadOnly setpointField As New ProfileData()
 
         Public Property DesignPressureDrop1() As Double
         Public Property DesignPressureDrop2() As Double
@@ -404,147 +295,55 @@ Namespace TPD
         Public Property InsConductivity() As Double
         Public Property InsThickness() As Double
         Public Property Volume() As Double
-
-        Public ReadOnly Property AmbTemp() As ProfileData
-            Get
-                Return ambTempField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
+        Public ReadOnly Property AmbTemp() As New ProfileData()
+        Public ReadOnly Property Setpoint() As New ProfileData()
     End Class
 
     <Serializable()> _
     Public Class CHP
         Inherits PlantComponent
 
-        Private ReadOnly dutyField As New SizedVariable()
-        Private ReadOnly efficiencyField As New ProfileData()
-        Private ReadOnly heatPowerRatioField As New ProfileData()
-        Private ReadOnly setpointField As New ProfileData()
-
         Public Property Capacity() As Double
         Public Property DesignDeltaT() As Double
         Public Property DesignPressureDrop() As Double
+        Public ReadOnly Property Duty() As New SizedVariable()
+        Public ReadOnly Property Efficiency() As New ProfileData()
+        Public ReadOnly Property HeatPowerRatio() As New ProfileData()
+        Public ReadOnly Property Setpoint() As New ProfileData()
+    End Class
 
-        Public ReadOnly Property Duty() As SizedVariable
-            Get
-                Return dutyField
-            End Get
-        End Property
+    ''' <summary>
+    ''' What heat pumps (water and air source) have: type, capacities, powers and their ratios.
+    ''' </summary>
+    <Serializable()> _
+    Public MustInherit Class HeatPumpBase
+        Inherits PlantComponent
 
-        Public ReadOnly Property Efficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatPowerRatio() As ProfileData
-            Get
-                Return heatPowerRatioField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
+        Public Property [Type]() As tpdHeatPumpType
+        Public Property CoolCapPowRatio() As Double
+        Public Property HeatCapPowRatio() As Double
+        Public Property HeatCoolDutyRatio() As Double
+        Public Property HeatSizeFraction() As Double
+        Public Property StandbyPower() As Double
+        Public ReadOnly Property CoolingCapacity() As New SizedVariable()
+        Public ReadOnly Property HeatingCapacity() As New SizedVariable()
+        Public ReadOnly Property CoolingPower() As New ProfileData()
+        Public ReadOnly Property HeatingPower() As New ProfileData()
     End Class
 
     <Serializable()> _
     Public Class HeatPump
-        Inherits PlantComponent
+        Inherits HeatPumpBase
 
-        Private ReadOnly coolingCapacityField As New SizedVariable()
-        Private ReadOnly heatingCapacityField As New SizedVariable()
-        Private ReadOnly coolingPowerField As New ProfileData()
-        Private ReadOnly heatingPowerField As New ProfileData()
-
-        Public Property [Type]() As tpdHeatPumpType
-        Public Property CoolCapPowRatio() As Double
-        Public Property HeatCapPowRatio() As Double
-        Public Property HeatCoolDutyRatio() As Double
-        Public Property HeatSizeFraction() As Double
-        Public Property StandbyPower() As Double
         Public Property DesignDeltaT() As Double
-
-        Public ReadOnly Property CoolingCapacity() As SizedVariable
-            Get
-                Return coolingCapacityField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingCapacity() As SizedVariable
-            Get
-                Return heatingCapacityField
-            End Get
-        End Property
-
-        Public ReadOnly Property CoolingPower() As ProfileData
-            Get
-                Return coolingPowerField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingPower() As ProfileData
-            Get
-                Return heatingPowerField
-            End Get
-        End Property
     End Class
 
     <Serializable()> _
     Public Class AirSourceHeatPump
-        Inherits PlantComponent
+        Inherits HeatPumpBase
 
-        Private ReadOnly coolingCapacityField As New SizedVariable()
-        Private ReadOnly heatingCapacityField As New SizedVariable()
-        Private ReadOnly coolingPowerField As New ProfileData()
-        Private ReadOnly heatingPowerField As New ProfileData()
-        Private ReadOnly condenserFanLoadField As New ProfileData()
-
-        Public Property [Type]() As tpdHeatPumpType
-        Public Property CoolCapPowRatio() As Double
-        Public Property HeatCapPowRatio() As Double
-        Public Property HeatCoolDutyRatio() As Double
-        Public Property HeatSizeFraction() As Double
-        Public Property StandbyPower() As Double
         Public Property MaxDemFanRatio() As Double
-
-        Public ReadOnly Property CoolingCapacity() As SizedVariable
-            Get
-                Return coolingCapacityField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingCapacity() As SizedVariable
-            Get
-                Return heatingCapacityField
-            End Get
-        End Property
-
-        Public ReadOnly Property CoolingPower() As ProfileData
-            Get
-                Return coolingPowerField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingPower() As ProfileData
-            Get
-                Return heatingPowerField
-            End Get
-        End Property
-
-        Public ReadOnly Property CondenserFanLoad() As ProfileData
-            Get
-                Return condenserFanLoadField
-            End Get
-        End Property
+        Public ReadOnly Property CondenserFanLoad() As New ProfileData()
     End Class
 
     <Serializable()> _
@@ -583,50 +382,22 @@ Namespace TPD
     End Class
 
     ''' <summary>
-    ''' Photovoltaic panels; the zone loads added are those whose marked surfaces carry them.
+    ''' Panels on zone surfaces; the zone loads added are those whose marked surfaces carry them.
     ''' </summary>
     <Serializable()> _
-    Public Class PVPanel
+    Public MustInherit Class SurfacePanel
         Inherits PlantComponent
 
         Private ReadOnly zoneLoads As New List(Of ZoneLoad)
-        Private ReadOnly inclinationField As New ProfileData()
-        Private ReadOnly orientationField As New ProfileData()
-        Private ReadOnly panelEfficiencyField As New ProfileData()
-        Private ReadOnly inverterSizeField As New SizedVariable()
 
         Public Property Area() As Double
-        Public Property MinIrradiance() As Double
-        Public Property PowerTempCoeff() As Double
         Public Property Reflectance() As Double
         ''' <summary>
         ''' A COM boolean: -1 when the panel takes its area from zone surfaces.
         ''' </summary>
         Public Property UseZoneSurface() As Integer
-
-        Public ReadOnly Property Inclination() As ProfileData
-            Get
-                Return inclinationField
-            End Get
-        End Property
-
-        Public ReadOnly Property Orientation() As ProfileData
-            Get
-                Return orientationField
-            End Get
-        End Property
-
-        Public ReadOnly Property PanelEfficiency() As ProfileData
-            Get
-                Return panelEfficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property InverterSize() As SizedVariable
-            Get
-                Return inverterSizeField
-            End Get
-        End Property
+        Public ReadOnly Property Inclination() As New ProfileData()
+        Public ReadOnly Property Orientation() As New ProfileData()
 
         Public Sub AddZoneLoad(ByVal load As ZoneLoad)
             zoneLoads.Add(load)
@@ -634,129 +405,96 @@ Namespace TPD
     End Class
 
     ''' <summary>
-    ''' Solar hot water panels; the zone loads added are those whose marked surfaces carry them.
+    ''' Photovoltaic panels.
+    ''' </summary>
+    <Serializable()> _
+    Public Class PVPanel
+        Inherits SurfacePanel
+
+        Public Property MinIrradiance() As Double
+        Public Property PowerTempCoeff() As Double
+        Public ReadOnly Property PanelEfficiency() As New ProfileData()
+        Public ReadOnly Property InverterSize() As New SizedVariable()
+    End Class
+
+    ''' <summary>
+    ''' Solar hot water panels.
     ''' </summary>
     <Serializable()> _
     Public Class SolarPanel
-        Inherits PlantComponent
-
-        Private ReadOnly zoneLoads As New List(Of ZoneLoad)
-        Private ReadOnly inclinationField As New ProfileData()
-        Private ReadOnly orientationField As New ProfileData()
+        Inherits SurfacePanel
 
         Public Property AlphaOne() As Double
         Public Property AlphaTwo() As Double
-        Public Property Area() As Double
         Public Property Capacity() As Double
         Public Property DesignFlowPerM2() As Double
         Public Property DesignPressureDrop() As Double
         Public Property EtaZero() As Double
-        Public Property Reflectance() As Double
         ''' <summary>
-        ''' COM booleans: -1 for true.
+        ''' A COM boolean: -1 for true.
         ''' </summary>
         Public Property NoNegativeLoad() As Integer
-        Public Property UseZoneSurface() As Integer
-
-        Public ReadOnly Property Inclination() As ProfileData
-            Get
-                Return inclinationField
-            End Get
-        End Property
-
-        Public ReadOnly Property Orientation() As ProfileData
-            Get
-                Return orientationField
-            End Get
-        End Property
-
-        Public Sub AddZoneLoad(ByVal load As ZoneLoad)
-            zoneLoads.Add(load)
-        End Sub
     End Class
 
     <Serializable()> _
     Public Class WindTurbine
         Inherits PlantComponent
 
-        Private ReadOnly efficiencyField As New ProfileData()
-
         Public Property Area() As Double
         Public Property CutOffSpeed() As Double
         Public Property HubHeight() As Double
         Public Property MinSpeed() As Double
-
-        Public ReadOnly Property Efficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
+        Public ReadOnly Property Efficiency() As New ProfileData()
     End Class
 
 #Region "Groups"
+    ''' <summary>
+    ''' What the pipe groups (heating, cooling, DHW, refrigerant) have: sizes and distribution
+    ''' efficiency.
+    ''' </summary>
+    <Serializable()> _
+    Public MustInherit Class DistributionGroup
+        Inherits PlantComponent
+
+        Public Property Capacity() As Double
+        Public Property DesignDeltaT() As Double
+        Public Property DesignPressureDrop() As Double
+        Public ReadOnly Property DistributionEfficiency() As New ProfileData()
+    End Class
+
+    ''' <summary>
+    ''' A pipe group that lists the components attached to it, in the order they were attached.
+    ''' </summary>
+    <Serializable()> _
+    Public MustInherit Class ListingGroup
+        Inherits DistributionGroup
+
+        Public Function GetComponentCount() As Integer
+            Return attached.Count
+        End Function
+
+        Public Function GetComponent(ByVal index As Integer) As Object
+            Return ItemAt(attached, index)
+        End Function
+    End Class
+
     Public Interface IHeatingGroup
         Property MinimumReturnTemp() As Double
     End Interface
 
     <Serializable()> _
     Public Class HeatingGroup
-        Inherits PlantComponent
+        Inherits ListingGroup
         Implements IHeatingGroup
 
-        Private ReadOnly distributionEfficiencyField As New ProfileData()
-        
-        Public Property Capacity() As Double
-        Public Property DesignDeltaT() As Double
-        Public Property DesignPressureDrop() As Double
-        
-        Public ReadOnly Property DistributionEfficiency() As ProfileData
-            Get
-                Return distributionEfficiencyField
-            End Get
-        End Property
-        
         Public Property MinimumReturnTemp() As Double Implements IHeatingGroup.MinimumReturnTemp
-
-        ''' <summary>
-        ''' The components attached to this group, in the order they were attached.
-        ''' </summary>
-        Public Function GetComponentCount() As Integer
-            Return attached.Count
-        End Function
-
-        Public Function GetComponent(ByVal index As Integer) As Object
-            Return ItemAt(attached, index)
-        End Function
     End Class
 
     <Serializable()> _
     Public Class CoolingGroup
-        Inherits PlantComponent
+        Inherits ListingGroup
 
-        Private ReadOnly distributionEfficiencyField As New ProfileData()
-        
-        Public Property Capacity() As Double
-        Public Property DesignDeltaT() As Double
-        Public Property DesignPressureDrop() As Double
-        
-        Public ReadOnly Property DistributionEfficiency() As ProfileData
-            Get
-                Return distributionEfficiencyField
-            End Get
-        End Property
-        
         Public Property MaximumReturnTemp() As Double
-
-        ''' <summary>
-        ''' The components attached to this group, in the order they were attached.
-        ''' </summary>
-        Public Function GetComponentCount() As Integer
-            Return attached.Count
-        End Function
-
-        Public Function GetComponent(ByVal index As Integer) As Object
-            Return ItemAt(attached, index)
-        End Function
     End Class
 
     Public Interface IDHWGroup
@@ -766,34 +504,11 @@ Namespace TPD
 
     <Serializable()> _
     Public Class DHWGroup
-        Inherits PlantComponent
+        Inherits ListingGroup
         Implements IDHWGroup
 
-        Private ReadOnly distributionEfficiencyField As New ProfileData()
-        
-        Public Property Capacity() As Double
-        Public Property DesignDeltaT() As Double
-        Public Property DesignPressureDrop() As Double
-        
-        Public ReadOnly Property DistributionEfficiency() As ProfileData
-            Get
-                Return distributionEfficiencyField
-            End Get
-        End Property
-        
         Public Property MinimumReturnTemp() As Double Implements IDHWGroup.MinimumReturnTemp
         Public Property LoadDistribution() As tpdLoadDistribution Implements IDHWGroup.LoadDistribution
-
-        ''' <summary>
-        ''' The components attached to this group, in the order they were attached.
-        ''' </summary>
-        Public Function GetComponentCount() As Integer
-            Return attached.Count
-        End Function
-
-        Public Function GetComponent(ByVal index As Integer) As Object
-            Return ItemAt(attached, index)
-        End Function
     End Class
 
     Public Interface IRefrigerantGroup
@@ -802,27 +517,10 @@ Namespace TPD
 
     <Serializable()> _
     Public Class RefrigerantGroup
-        Inherits PlantComponent
+        Inherits DistributionGroup
         Implements IRefrigerantGroup
 
-        Private ReadOnly distributionEfficiencyField As New ProfileData()
-        Private ReadOnly pipeLengthField As New ProfileData()
-        
-        Public Property Capacity() As Double
-        Public Property DesignDeltaT() As Double
-        Public Property DesignPressureDrop() As Double
-        
-        Public ReadOnly Property DistributionEfficiency() As ProfileData
-            Get
-                Return distributionEfficiencyField
-            End Get
-        End Property
-        
-        Public ReadOnly Property PipeLength() As ProfileData Implements IRefrigerantGroup.PipeLength
-            Get
-                Return pipeLengthField
-            End Get
-        End Property
+        Public ReadOnly Property PipeLength() As New ProfileData() Implements IRefrigerantGroup.PipeLength
     End Class
 
     <Serializable()> _

@@ -150,18 +150,14 @@ Namespace TPD
         End Function
 
         Public Function AddController() As Controller Implements ISystem.AddController
-            Dim controller As New Controller()
-            controllers.Add(controller)
-            Return controller
+            Return AddTo(controllers, New Controller())
         End Function
 
         ''' <summary>
         ''' Connects port fromPort of one component to port toPort of another.
         ''' </summary>
         Public Function AddDuct(ByVal fromComponent As SystemComponent, ByVal fromPort As Integer, ByVal toComponent As SystemComponent, ByVal toPort As Integer) As Duct Implements ISystem.AddDuct
-            Dim d As New Duct(fromComponent, fromPort, toComponent, toPort)
-            ducts.Add(d)
-            Return d
+            Return AddTo(ducts, New Duct(fromComponent, fromPort, toComponent, toPort))
         End Function
 
         ''' <summary>
@@ -228,16 +224,13 @@ Namespace TPD
     End Class
 
     ''' <summary>
-    ''' What every component of an air system has: name, GUID, system, place on the diagram and
-    ''' schedule.
+    ''' What every component of an air system or of its zones has: name, GUID, schedule and the
+    ''' plant groups it is attached to.
     ''' </summary>
     <Serializable()> _
-    Public MustInherit Class SystemComponent
+    Public MustInherit Class AirSideComponent
         Private guidField As String = NewGuid()
-        Private position As Global.System.Drawing.Point
-        Private direction As tpdDirection
-        Private schedule As PlantSchedule
-        Friend sys As System
+        Protected schedule As PlantSchedule
         Friend links As New GroupLinks()
 
         Public Property Name() As String = ""
@@ -247,6 +240,33 @@ Namespace TPD
                 Return guidField
             End Get
         End Property
+
+        Public Sub RemoveSchedule()
+            schedule = Nothing
+        End Sub
+
+        ''' <summary>
+        ''' A copy with its own GUID and data, in the same groups.
+        ''' </summary>
+        Protected Function CopyWithNewGuid() As AirSideComponent
+            Dim c As AirSideComponent = CType(MemberwiseClone(), AirSideComponent)
+            c.guidField = NewGuid()
+            CopyOwnedData(c)
+            c.links = links.CopyFor(c)
+            Return c
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A component of an air system: its system, place on the diagram and schedule.
+    ''' </summary>
+    <Serializable()> _
+    Public MustInherit Class SystemComponent
+        Inherits AirSideComponent
+
+        Private position As Global.System.Drawing.Point
+        Private direction As tpdDirection
+        Friend sys As System
 
         Public Function GetSystem() As System
             Return sys
@@ -264,19 +284,11 @@ Namespace TPD
             schedule = sched
         End Sub
 
-        Public Sub RemoveSchedule()
-            schedule = Nothing
-        End Sub
-
         ''' <summary>
-        ''' A copy with its own GUID and data, in the same groups, for a group's multiplicity.
+        ''' A copy for a group's multiplicity.
         ''' </summary>
         Friend Overridable Function Copy() As SystemComponent
-            Dim c As SystemComponent = CType(MemberwiseClone(), SystemComponent)
-            c.guidField = NewGuid()
-            CopyOwnedData(c)
-            c.links = links.CopyFor(c)
-            Return c
+            Return CType(CopyWithNewGuid(), SystemComponent)
         End Function
     End Class
 
@@ -300,39 +312,12 @@ Namespace TPD
         Inherits SystemComponent
         Implements IFan
 
-        Private ReadOnly designFlowRateField As New SizedFlowVariable()
-        Private ReadOnly minimumFlowRateField As New SizedFlowVariable()
-        Private ReadOnly efficiencyField As New ProfileData()
-        Private ReadOnly partLoadField As New ProfileData()
-
-        Public ReadOnly Property DesignFlowRate() As SizedFlowVariable Implements IFan.DesignFlowRate
-            Get
-                Return designFlowRateField
-            End Get
-        End Property
-
+        Public ReadOnly Property DesignFlowRate() As New SizedFlowVariable() Implements IFan.DesignFlowRate
         Public Property DesignFlowType() As tpdFlowRateType Implements IFan.DesignFlowType
-
-        Public ReadOnly Property MinimumFlowRate() As SizedFlowVariable Implements IFan.MinimumFlowRate
-            Get
-                Return minimumFlowRateField
-            End Get
-        End Property
-
+        Public ReadOnly Property MinimumFlowRate() As New SizedFlowVariable() Implements IFan.MinimumFlowRate
         Public Property MinimumFlowType() As tpdFlowRateType Implements IFan.MinimumFlowType
-
-        Public ReadOnly Property OverallEfficiency() As ProfileData Implements IFan.OverallEfficiency
-            Get
-                Return efficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property PartLoad() As ProfileData
-            Get
-                Return partLoadField
-            End Get
-        End Property
-
+        Public ReadOnly Property OverallEfficiency() As New ProfileData() Implements IFan.OverallEfficiency
+        Public ReadOnly Property PartLoad() As New ProfileData()
         Public Property Pressure() As Double Implements IFan.Pressure
         Public Property HeatGainFactor() As Double Implements IFan.HeatGainFactor
 
@@ -341,35 +326,15 @@ Namespace TPD
         End Sub
     End Class
 
+    ''' <summary>
+    ''' A coil with a duty, and the design conditions the duty is sized for.
+    ''' </summary>
     <Serializable()> _
-    Public Class HeatingCoil
+    Public MustInherit Class SizedCoil
         Inherits SystemComponent
 
-        Private ReadOnly dutyField As New SizedVariable()
-        Private ReadOnly maximumOffcoilField As New ProfileData()
-        Private ReadOnly setpointField As New ProfileData()
+        Public ReadOnly Property Duty() As New SizedVariable()
 
-        Public ReadOnly Property Duty() As SizedVariable
-            Get
-                Return dutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property MaximumOffcoil() As ProfileData
-            Get
-                Return maximumOffcoilField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
-
-        ''' <summary>
-        ''' The design conditions the duty is sized for.
-        ''' </summary>
         Public Function GetDesignConditionCount() As Integer
             Return Duty.GetDesignConditionCount()
         End Function
@@ -377,6 +342,14 @@ Namespace TPD
         Public Function GetDesignCondition(ByVal index As Integer) As DesignConditionLoad
             Return Duty.GetDesignCondition(index)
         End Function
+    End Class
+
+    <Serializable()> _
+    Public Class HeatingCoil
+        Inherits SizedCoil
+
+        Public ReadOnly Property MaximumOffcoil() As New ProfileData()
+        Public ReadOnly Property Setpoint() As New ProfileData()
 
         Public Sub SetHeatingGroup(ByVal group As HeatingGroup)
             links.SetGroup("Heating", group, Me)
@@ -397,37 +370,10 @@ Namespace TPD
 
     <Serializable()> _
     Public Class CoolingCoil
-        Inherits SystemComponent
+        Inherits SizedCoil
 
-        Private ReadOnly dutyField As New SizedVariable()
-        Private ReadOnly minimumOffcoilField As New ProfileData()
-        Private ReadOnly bypassFactorField As New ProfileData()
-
-        Public ReadOnly Property Duty() As SizedVariable
-            Get
-                Return dutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property MinimumOffcoil() As ProfileData
-            Get
-                Return minimumOffcoilField
-            End Get
-        End Property
-
-        Public ReadOnly Property BypassFactor() As ProfileData
-            Get
-                Return bypassFactorField
-            End Get
-        End Property
-
-        Public Function GetDesignConditionCount() As Integer
-            Return Duty.GetDesignConditionCount()
-        End Function
-
-        Public Function GetDesignCondition(ByVal index As Integer) As DesignConditionLoad
-            Return Duty.GetDesignCondition(index)
-        End Function
+        Public ReadOnly Property MinimumOffcoil() As New ProfileData()
+        Public ReadOnly Property BypassFactor() As New ProfileData()
 
         Public Sub SetCoolingGroup(ByVal group As CoolingGroup)
             links.SetGroup("Cooling", group, Me)
@@ -442,55 +388,13 @@ Namespace TPD
     Public Class DXCoil
         Inherits SystemComponent
 
-        Private ReadOnly coolingDutyField As New SizedVariable()
-        Private ReadOnly heatingDutyField As New SizedVariable()
-        Private ReadOnly bypassFactorField As New ProfileData()
-        Private ReadOnly coolingSetpointField As New ProfileData()
-        Private ReadOnly heatingSetpointField As New ProfileData()
-        Private ReadOnly maximumOffcoilField As New ProfileData()
-        Private ReadOnly minimumOffcoilField As New ProfileData()
-
-        Public ReadOnly Property CoolingDuty() As SizedVariable
-            Get
-                Return coolingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingDuty() As SizedVariable
-            Get
-                Return heatingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property BypassFactor() As ProfileData
-            Get
-                Return bypassFactorField
-            End Get
-        End Property
-
-        Public ReadOnly Property CoolingSetpoint() As ProfileData
-            Get
-                Return coolingSetpointField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingSetpoint() As ProfileData
-            Get
-                Return heatingSetpointField
-            End Get
-        End Property
-
-        Public ReadOnly Property MaximumOffcoil() As ProfileData
-            Get
-                Return maximumOffcoilField
-            End Get
-        End Property
-
-        Public ReadOnly Property MinimumOffcoil() As ProfileData
-            Get
-                Return minimumOffcoilField
-            End Get
-        End Property
+        Public ReadOnly Property CoolingDuty() As New SizedVariable()
+        Public ReadOnly Property HeatingDuty() As New SizedVariable()
+        Public ReadOnly Property BypassFactor() As New ProfileData()
+        Public ReadOnly Property CoolingSetpoint() As New ProfileData()
+        Public ReadOnly Property HeatingSetpoint() As New ProfileData()
+        Public ReadOnly Property MaximumOffcoil() As New ProfileData()
+        Public ReadOnly Property MinimumOffcoil() As New ProfileData()
 
         Public Sub SetRefrigerantGroup(ByVal group As RefrigerantGroup)
             links.SetGroup("Refrigerant", group, Me)
@@ -526,28 +430,9 @@ Namespace TPD
         Inherits SystemComponent
         Implements IExchanger
 
-        Private ReadOnly sensibleField As New ProfileData()
-        Private ReadOnly latentField As New ProfileData()
-        Private ReadOnly setpointField As New ProfileData()
-
-        Public ReadOnly Property SensibleEfficiency() As ProfileData Implements IExchanger.SensibleEfficiency
-            Get
-                Return sensibleField
-            End Get
-        End Property
-
-        Public ReadOnly Property LatentEfficiency() As ProfileData Implements IExchanger.LatentEfficiency
-            Get
-                Return latentField
-            End Get
-        End Property
-
-        Public ReadOnly Property Setpoint() As ProfileData Implements IExchanger.Setpoint
-            Get
-                Return setpointField
-            End Get
-        End Property
-
+        Public ReadOnly Property SensibleEfficiency() As New ProfileData() Implements IExchanger.SensibleEfficiency
+        Public ReadOnly Property LatentEfficiency() As New ProfileData() Implements IExchanger.LatentEfficiency
+        Public ReadOnly Property Setpoint() As New ProfileData() Implements IExchanger.Setpoint
         Public Property ExchLatType() As tpdExchangerLatentType
         Public Property SetpointMethod() As tpdSetpointMethod
     End Class
@@ -564,35 +449,13 @@ Namespace TPD
         Inherits SystemComponent
         Implements IOptimiser
 
-        Private ReadOnly designFlowRateField As New SizedFlowVariable()
-        Private ReadOnly minFreshAirRateField As New SizedFlowVariable()
-        Private ReadOnly setpointField As New ProfileData()
-
         Public Property Capacity() As Double
-
-        Public ReadOnly Property DesignFlowRate() As SizedFlowVariable
-            Get
-                Return designFlowRateField
-            End Get
-        End Property
-
+        Public ReadOnly Property DesignFlowRate() As New SizedFlowVariable()
         Public Property DesignFlowType() As tpdFlowRateType Implements IOptimiser.DesignFlowType
         Public Property DesignPressureDrop() As Double Implements IOptimiser.DesignPressureDrop
-
-        Public ReadOnly Property MinFreshAirRate() As SizedFlowVariable Implements IOptimiser.MinFreshAirRate
-            Get
-                Return minFreshAirRateField
-            End Get
-        End Property
-
+        Public ReadOnly Property MinFreshAirRate() As New SizedFlowVariable() Implements IOptimiser.MinFreshAirRate
         Public Property MinFreshAirType() As tpdFlowRateType Implements IOptimiser.MinFreshAirType
-
-        Public ReadOnly Property Setpoint() As ProfileData
-            Get
-                Return setpointField
-            End Get
-        End Property
-
+        Public ReadOnly Property Setpoint() As New ProfileData()
         Public Property ScheduleMode() As tpdOptimiserScheduleMode
     End Class
 
@@ -610,21 +473,9 @@ Namespace TPD
 
         Private zoneLoads As New List(Of ZoneLoad)
         Private zoneComponents As New List(Of ZoneComponent)
-        Private ReadOnly flowRateField As New SizedFlowVariable()
-        Private ReadOnly freshAirField As New SizedFlowVariable()
 
-        Public ReadOnly Property FlowRate() As SizedFlowVariable Implements ISystemZone.FlowRate
-            Get
-                Return flowRateField
-            End Get
-        End Property
-
-        Public ReadOnly Property FreshAir() As SizedFlowVariable
-            Get
-                Return freshAirField
-            End Get
-        End Property
-
+        Public ReadOnly Property FlowRate() As New SizedFlowVariable() Implements ISystemZone.FlowRate
+        Public ReadOnly Property FreshAir() As New SizedFlowVariable()
         Public Property Flags() As Integer
         ''' <summary>
         ''' A COM boolean: -1 for a displacement ventilated zone.
@@ -745,22 +596,13 @@ Namespace TPD
     End Class
 
     ''' <summary>
-    ''' What every component in a system zone has.
+    ''' A component in a system zone.
     ''' </summary>
     <Serializable()> _
     Public MustInherit Class ZoneComponent
-        Private guidField As String = NewGuid()
-        Private schedule As PlantSchedule
+        Inherits AirSideComponent
+
         Friend zone As SystemZone
-        Friend links As New GroupLinks()
-
-        Public Property Name() As String = ""
-
-        Public ReadOnly Property GUID() As String
-            Get
-                Return guidField
-            End Get
-        End Property
 
         ''' <summary>
         ''' The system of the zone this component is in.
@@ -769,16 +611,9 @@ Namespace TPD
             Return zone.GetSystem()
         End Function
 
-        Public Sub RemoveSchedule()
-            schedule = Nothing
-        End Sub
-
         Friend Function CopyInto(ByVal newZone As SystemZone) As ZoneComponent
-            Dim c As ZoneComponent = CType(MemberwiseClone(), ZoneComponent)
-            c.guidField = NewGuid()
+            Dim c As ZoneComponent = CType(CopyWithNewGuid(), ZoneComponent)
             c.zone = newZone
-            CopyOwnedData(c)
-            c.links = links.CopyFor(c)
             Return c
         End Function
     End Class
@@ -787,13 +622,7 @@ Namespace TPD
     Public Class Radiator
         Inherits ZoneComponent
 
-        Private ReadOnly dutyField As New SizedVariable()
-
-        Public ReadOnly Property Duty() As SizedVariable
-            Get
-                Return dutyField
-            End Get
-        End Property
+        Public ReadOnly Property Duty() As New SizedVariable()
 
         Public Function GetDesignConditionCount() As Integer
             Return Duty.GetDesignConditionCount()
@@ -820,6 +649,28 @@ Namespace TPD
         End Sub
     End Class
 
+    ''' <summary>
+    ''' What fan coil and DX coil units have: duties, flow rate, efficiencies and control.
+    ''' </summary>
+    <Serializable()> _
+    Public MustInherit Class ZoneCoilUnit
+        Inherits ZoneComponent
+
+        Public ReadOnly Property CoolingDuty() As New SizedVariable()
+        Public ReadOnly Property HeatingDuty() As New SizedVariable()
+        Public ReadOnly Property DesignFlowRate() As New SizedFlowVariable()
+        Public Property DesignFlowType() As tpdFlowRateType
+        Public Property MinimumFlowType() As tpdFlowRateType
+        Public ReadOnly Property BypassFactor() As New ProfileData()
+        Public ReadOnly Property OverallEfficiency() As New ProfileData()
+        Public ReadOnly Property PartLoad() As New ProfileData()
+        Public Property ControlMethod() As tpdFancoilControlMethod
+
+        Public Sub SetElectricalGroup1(ByVal group As ElectricalGroup)
+            links.SetGroup("Electrical1", group, Me)
+        End Sub
+    End Class
+
     Public Interface IFanCoilUnit
         Property Pressure() As Double
         Property HeatGainFactor() As Double
@@ -828,64 +679,10 @@ Namespace TPD
 
     <Serializable()> _
     Public Class FanCoilUnit
-        Inherits ZoneComponent
+        Inherits ZoneCoilUnit
         Implements IFanCoilUnit
 
-        Private ReadOnly coolingDutyField As New SizedVariable()
-        Private ReadOnly heatingDutyField As New SizedVariable()
-        Private ReadOnly designFlowRateField As New SizedFlowVariable()
-        Private ReadOnly minimumFlowRateField As New SizedFlowVariable()
-        Private ReadOnly bypassFactorField As New ProfileData()
-        Private ReadOnly efficiencyField As New ProfileData()
-        Private ReadOnly partLoadField As New ProfileData()
-
-        Public ReadOnly Property CoolingDuty() As SizedVariable
-            Get
-                Return coolingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingDuty() As SizedVariable
-            Get
-                Return heatingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property DesignFlowRate() As SizedFlowVariable
-            Get
-                Return designFlowRateField
-            End Get
-        End Property
-
-        Public Property DesignFlowType() As tpdFlowRateType
-
-        Public ReadOnly Property MinimumFlowRate() As SizedFlowVariable
-            Get
-                Return minimumFlowRateField
-            End Get
-        End Property
-
-        Public Property MinimumFlowType() As tpdFlowRateType
-
-        Public ReadOnly Property BypassFactor() As ProfileData
-            Get
-                Return bypassFactorField
-            End Get
-        End Property
-
-        Public ReadOnly Property OverallEfficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property PartLoad() As ProfileData
-            Get
-                Return partLoadField
-            End Get
-        End Property
-
-        Public Property ControlMethod() As tpdFancoilControlMethod
+        Public ReadOnly Property MinimumFlowRate() As New SizedFlowVariable()
         Public Property Pressure() As Double Implements IFanCoilUnit.Pressure
         Public Property HeatGainFactor() As Double Implements IFanCoilUnit.HeatGainFactor
         Public Property ZonePosition() As tpdZoneComponentPosition Implements IFanCoilUnit.ZonePosition
@@ -896,10 +693,6 @@ Namespace TPD
 
         Public Sub SetCoolingGroup(ByVal group As CoolingGroup)
             links.SetGroup("Cooling", group, Me)
-        End Sub
-
-        Public Sub SetElectricalGroup1(ByVal group As ElectricalGroup)
-            links.SetGroup("Electrical1", group, Me)
         End Sub
 
         Public Sub SetElectricalGroup2(ByVal group As ElectricalGroup)
@@ -915,56 +708,9 @@ Namespace TPD
 
     <Serializable()> _
     Public Class DXCoilUnit
-        Inherits ZoneComponent
+        Inherits ZoneCoilUnit
         Implements IDXCoilUnit
 
-        Private ReadOnly coolingDutyField As New SizedVariable()
-        Private ReadOnly heatingDutyField As New SizedVariable()
-        Private ReadOnly designFlowRateField As New SizedFlowVariable()
-        Private ReadOnly bypassFactorField As New ProfileData()
-        Private ReadOnly efficiencyField As New ProfileData()
-        Private ReadOnly partLoadField As New ProfileData()
-
-        Public ReadOnly Property CoolingDuty() As SizedVariable
-            Get
-                Return coolingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingDuty() As SizedVariable
-            Get
-                Return heatingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property DesignFlowRate() As SizedFlowVariable
-            Get
-                Return designFlowRateField
-            End Get
-        End Property
-
-        Public Property DesignFlowType() As tpdFlowRateType
-        Public Property MinimumFlowType() As tpdFlowRateType
-
-        Public ReadOnly Property BypassFactor() As ProfileData
-            Get
-                Return bypassFactorField
-            End Get
-        End Property
-
-        Public ReadOnly Property OverallEfficiency() As ProfileData
-            Get
-                Return efficiencyField
-            End Get
-        End Property
-
-        Public ReadOnly Property PartLoad() As ProfileData
-            Get
-                Return partLoadField
-            End Get
-        End Property
-
-        Public Property ControlMethod() As tpdFancoilControlMethod
         Public Property Pressure() As Double Implements IDXCoilUnit.Pressure
         Public Property HeatGainFactor() As Double Implements IDXCoilUnit.HeatGainFactor
         Public Property ZonePosition() As tpdZoneComponentPosition Implements IDXCoilUnit.ZonePosition
@@ -972,38 +718,15 @@ Namespace TPD
         Public Sub SetRefrigerantGroup(ByVal group As RefrigerantGroup)
             links.SetGroup("Refrigerant", group, Me)
         End Sub
-
-        Public Sub SetElectricalGroup1(ByVal group As ElectricalGroup)
-            links.SetGroup("Electrical1", group, Me)
-        End Sub
     End Class
 
     <Serializable()> _
     Public Class ChilledBeam
         Inherits ZoneComponent
 
-        Private ReadOnly coolingDutyField As New SizedVariable()
-        Private ReadOnly heatingDutyField As New SizedVariable()
-        Private ReadOnly bypassFactorField As New ProfileData()
-
-        Public ReadOnly Property CoolingDuty() As SizedVariable
-            Get
-                Return coolingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property HeatingDuty() As SizedVariable
-            Get
-                Return heatingDutyField
-            End Get
-        End Property
-
-        Public ReadOnly Property BypassFactor() As ProfileData
-            Get
-                Return bypassFactorField
-            End Get
-        End Property
-
+        Public ReadOnly Property CoolingDuty() As New SizedVariable()
+        Public ReadOnly Property HeatingDuty() As New SizedVariable()
+        Public ReadOnly Property BypassFactor() As New ProfileData()
         Public Property DesignFlowType() As tpdFlowRateType
         Public Property ZonePosition() As tpdZoneComponentPosition
         Public Property Flags() As Integer

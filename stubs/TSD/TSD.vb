@@ -1,5 +1,6 @@
-' Stand-in for the host program's results-file library (TSD): reads and saves a results file in the plain text format described in stubs/FORMATS.md.
+' Stand-in for the host program's results-file library (TSD): reads and saves a results file in the plain text format described in README.md.
 Imports System.IO
+Imports TextFormat.TextLines
 
 Namespace TSD
 
@@ -58,45 +59,31 @@ Namespace TSD
         ''' throws an InvalidDataException naming the file and the line.
         ''' </summary>
         Private Function Read(ByVal path As String, ByVal asReadOnly As Boolean) As Boolean
-            Dim lines() As String
-            Try
-                lines = File.ReadAllLines(path)
-            Catch ex As IOException
-                Return False
-            Catch ex As UnauthorizedAccessException
-                Return False
-            End Try
+            Dim lines() As String = ReadLines(path)
+            If lines Is Nothing Then Return False
             Dim folder As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(path))
             Dim data As New BuildingData
             Dim buildingText As String = Nothing
             Dim buildingLine As Integer = -1
             Dim ids As New HashSet(Of String)
-            For n As Integer = 0 To lines.Length - 1
-                Dim line As String = lines(n).Trim()
-                If line = "" OrElse line.StartsWith("#") Then Continue For
-                Dim keyword As String = line
-                Dim rest As String = ""
-                Dim sp As Integer = line.IndexOfAny(New Char() {" "c, ControlChars.Tab})
-                If sp > 0 Then
-                    keyword = line.Substring(0, sp)
-                    rest = line.Substring(sp + 1).Trim()
-                End If
-                Select Case keyword.ToLowerInvariant()
-                    Case "building"
-                        If buildingLine >= 0 Then Throw Bad(path, n, "the building file is named twice")
-                        If rest = "" Then Throw Bad(path, n, "the building line names no file")
-                        buildingText = rest
-                        buildingLine = n
-                    Case "zonedata"
-                        Dim f() As String = rest.Split("|"c).Select(Function(x) x.Trim()).ToArray()
-                        If f.Length <> 2 Then Throw Bad(path, n, "expected 2 fields separated by |, found " & f.Length.ToString)
-                        If f(0) = "" Then Throw Bad(path, n, "the zone has no id")
-                        If Not ids.Add(f(0)) Then Throw Bad(path, n, "zone id " & f(0) & " is used twice")
-                        data.Add(New ZoneData(f(0), f(1)))
-                    Case Else
-                        Throw Bad(path, n, "unknown keyword '" & keyword & "'")
-                End Select
-            Next
+            ForEachLine(lines, path, _
+                Sub(n, keyword, rest)
+                    Select Case keyword.ToLowerInvariant()
+                        Case "building"
+                            If buildingLine >= 0 Then Throw New FormatException("the building file is named twice")
+                            If rest = "" Then Throw New FormatException("the building line names no file")
+                            buildingText = rest
+                            buildingLine = n
+                        Case "zonedata"
+                            Dim f() As String = Fields(rest)
+                            Need(f, 2, 2)
+                            CheckZoneId(f(0), ids.Contains(f(0)))
+                            ids.Add(f(0))
+                            data.Add(New ZoneData(f(0), f(1)))
+                        Case Else
+                            Throw New FormatException("unknown keyword '" & keyword & "'")
+                    End Select
+                End Sub)
             If buildingText Is Nothing Then Throw New InvalidDataException(path & ": no building line names the building file")
             PathField = path
             LinesField = New List(Of String)(lines)
@@ -104,10 +91,6 @@ Namespace TSD
             ReadOnlyField = asReadOnly
             SimulationDataField = New SimulationData(folder, buildingText, data)
             Return True
-        End Function
-
-        Private Shared Function Bad(ByVal path As String, ByVal n As Integer, ByVal message As String) As InvalidDataException
-            Return New InvalidDataException(path & " line " & (n + 1).ToString & ": " & message)
         End Function
     End Class
 
