@@ -57,11 +57,14 @@ Namespace MP.Karvonite
 
         ''' <summary>
         ''' Writes the present state of the roots' graph; the file is only replaced once the whole
-        ''' graph has been written.
+        ''' graph has been written. Saves from two threads (the wizard's and a background import's)
+        ''' take turns.
         ''' </summary>
         Public Sub Save()
             If fileNameField Is Nothing Then Throw New InvalidOperationException("The object space is not open.")
-            WriteLibrary(fileNameField, rootsField.ToArray())
+            SyncLock rootsField
+                WriteLibrary(fileNameField, rootsField.ToArray())
+            End SyncLock
         End Sub
 
         ''' <summary>
