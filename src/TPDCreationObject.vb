@@ -753,11 +753,12 @@ HVACContinues:
 
             stepFailedAt = rm.GetString("LBL_Saving")
             'save
-            ReportProgress(MSG_SAVING, 0)
             ' A document opened from an existing file is not saved here.
             If Not TPDxGlobals.ExistingFile Then
                 tpdDoc.Save()
             End If
+            ' Reported once saved, as its tick ends the wizard and hands the document back.
+            ReportProgress(MSG_SAVING, 0)
 
             ' Under the Systems client the document is the shared active one, so its COM object is
             ' kept alive and only this reference is dropped.

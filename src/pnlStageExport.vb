@@ -250,6 +250,8 @@ Public Class pnlStageExport
     ''' the list. All other codes only trigger a refresh.
     ''' </summary>
     Public Function WindowProc(ByVal hw As Integer, ByVal uMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+        ' A message posted from a worker thread is handled later on the page's own thread.
+        If InvokeRequired Then BeginInvoke(myDelegate, hw, uMsg, wParam, lParam) : Return 0
         Select Case uMsg
 
             Case 1126
