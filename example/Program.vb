@@ -24,6 +24,8 @@ Namespace Example
             Dim host As New TPDx.frmHost
             host.SetPointer(doc, path)
             host.Launch()
+            ' The host keeps what the wizard wrote into its active document.
+            doc.Save()
         End Sub
     End Module
 End Namespace
