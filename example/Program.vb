@@ -23,9 +23,20 @@ Namespace Example
 
             Dim host As New TPDx.frmHost
             host.SetPointer(doc, path)
+            AddFuelLibrary(host)
             host.Launch()
             ' The host keeps what the wizard wrote into its active document.
             doc.Save()
+        End Sub
+
+        ''' <summary>
+        ''' The host's fuel library, which the fuel sources page offers.
+        ''' </summary>
+        Friend Sub AddFuelLibrary(ByVal host As TPDx.frmHost)
+            host.ClearCustomSources()
+            For Each fuel As String In {"Natural Gas", "Grid Supplied Electricity", "Grid Displaced Electricity"}
+                host.AddCustomSource(New TPD.FuelSource With {.Name = fuel})
+            Next
         End Sub
     End Module
 End Namespace

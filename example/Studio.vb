@@ -43,10 +43,7 @@ Namespace Example
 
             Dim host As New frmHost
             host.InitModel(model)
-            host.ClearCustomSources()
-            For Each fuel As String In {"Natural Gas", "Grid Supplied Electricity", "Grid Displaced Electricity"}
-                host.AddCustomSource(New TPD.FuelSource With {.Name = fuel})
-            Next
+            AddFuelLibrary(host)
 
             ' The stage pages only; the Systems host's own pages and its export page stay behind.
             Dim form As New Form With {.Text = client.ToString(), .ClientSize = New Drawing.Size(1000, 700)}
