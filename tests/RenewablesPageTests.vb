@@ -8,46 +8,13 @@ Imports EDSL.Controls.Tree
 
 <TestFixture(), Apartment(Threading.ApartmentState.STA), Timeout(60000)> _
 Public Class RenewablesPageTests
-
-    Private folder As String
-    Private file As String
-    Private host As frmHost
-    Private wiz As EDSL.Controls.Wizard.WizardForm
+    Inherits PageTestBase
 
     ''' <summary>
-    ''' A new project made from a copy of the sample results file (its roofs and walls take panels),
-    ''' a one-boiler heating circuit in its plantroom, and the wizard showing.
+    ''' A one-boiler heating circuit in the plantroom; the sample's roofs and walls take panels.
     ''' </summary>
-    <SetUp()> _
-    Public Sub MakeProject()
-        folder = Path.Combine(Path.GetTempPath(), "tpdx-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Dim sample As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "example", "sample")
-        For Each f As String In Directory.GetFiles(sample)
-            IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
-        Next
-        file = Path.Combine(folder, "office.tpdx")
-        tpdxGlobals.SetLaunchClient(tpdxEnums.LaunchClientType.Systems)
-        tpdxGlobals.NewProject(file)
-        Dim tsd As New TSD.TSDDocument
-        tsd.openReadOnly(Path.Combine(folder, "office.tsd"))
-        Dim worker As New BackgroundWorker
-        worker.WorkerReportsProgress = True
-        Assert.That(tpdxGlobals.ImportTSD(tsd, worker), [Is].True)
+    Protected Overrides Sub Prepare()
         tpdxGlobals.TheProject.Plantroom.Circuits.Add(New hcircOneBoiler(New HeatGroup))
-
-        host = New frmHost
-        host.Show()
-        wiz = CType(host.Controls(0), EDSL.Controls.Wizard.WizardForm)
-    End Sub
-
-    <TearDown()> _
-    Public Sub CloseAll()
-        host.Close()
-        host.Dispose()
-        tpdxGlobals.CloseProject()
-        tpdxGlobals.TheProject = Nothing
-        Directory.Delete(folder, True)
     End Sub
 
     ''' <summary>

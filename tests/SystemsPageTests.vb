@@ -9,46 +9,7 @@ Imports EDSL.Controls.Tree
 
 <TestFixture(), Apartment(Threading.ApartmentState.STA), Timeout(60000)> _
 Public Class SystemsPageTests
-
-    Private folder As String
-    Private file As String
-    Private host As frmHost
-    Private wiz As EDSL.Controls.Wizard.WizardForm
-
-    ''' <summary>
-    ''' A new project made from a copy of the sample results file, as the new-project page's import
-    ''' makes it, and the wizard showing.
-    ''' </summary>
-    <SetUp()> _
-    Public Sub MakeProject()
-        folder = Path.Combine(Path.GetTempPath(), "tpdx-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Dim sample As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "example", "sample")
-        For Each f As String In Directory.GetFiles(sample)
-            IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
-        Next
-        file = Path.Combine(folder, "office.tpdx")
-        tpdxGlobals.SetLaunchClient(tpdxEnums.LaunchClientType.Systems)
-        tpdxGlobals.NewProject(file)
-        Dim tsd As New TSD.TSDDocument
-        tsd.openReadOnly(Path.Combine(folder, "office.tsd"))
-        Dim worker As New BackgroundWorker
-        worker.WorkerReportsProgress = True
-        Assert.That(tpdxGlobals.ImportTSD(tsd, worker), [Is].True)
-
-        host = New frmHost
-        host.Show()
-        wiz = CType(host.Controls(0), EDSL.Controls.Wizard.WizardForm)
-    End Sub
-
-    <TearDown()> _
-    Public Sub CloseAll()
-        host.Close()
-        host.Dispose()
-        tpdxGlobals.CloseProject()
-        tpdxGlobals.TheProject = Nothing
-        Directory.Delete(folder, True)
-    End Sub
+    Inherits PageTestBase
 
     Private Function ZonesPage() As pnlStageZones
         Return CType(wiz.Pages(4).Controls(0), pnlStageZones)
