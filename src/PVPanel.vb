@@ -158,7 +158,7 @@ Public Class PVPanel
             If Not TheProject Is Nothing Then
                 For Each ZoneSurfaceObject As Surface In TheProject.Surfaces
                     If ZoneSurfaceObject.Renewable Is Me Then
-                        PanelCalcTypeField = PanelCalcType.SpecifyValues
+                        PanelCalcTypeField = PanelCalcType.UseZoneSurface
                         GoTo l1
                     End If
                 Next

@@ -270,11 +270,11 @@ Public Module tpdxEnums
     End Enum
 
     ''' <summary>
-    ''' SHWPanel resets a panel linked to a surface to 0, and PVPanel to SpecifyValues.
+    ''' SHWPanel resets a panel linked to a surface to 0, and PVPanel to UseZoneSurface.
     ''' </summary>
     Public Enum PanelCalcType
-        SpecifyValues = 0
-        UseZoneSurface = 1
+        UseZoneSurface = 0
+        SpecifyValues = 1
     End Enum
 
     ''' <summary>

@@ -393,9 +393,9 @@ Namespace TPD
         Public Property Area() As Double
         Public Property Reflectance() As Double
         ''' <summary>
-        ''' A COM boolean: -1 when the panel takes its area from zone surfaces.
+        ''' A COM boolean: -1, as a new panel has it, when the panel takes its area from zone surfaces.
         ''' </summary>
-        Public Property UseZoneSurface() As Integer
+        Public Property UseZoneSurface() As Integer = -1
         Public ReadOnly Property Inclination() As New ProfileData()
         Public ReadOnly Property Orientation() As New ProfileData()
 
