@@ -265,6 +265,11 @@ Public Class Model
             groupdictionary.Add(cg, newCG)
             newModel.Plantroom.CoolGroups.Add(newCG)
         Next
+        For Each rg As RefGroup In Me.Plantroom.RefrigerantGroups
+            Dim newRG As RefGroup = rg.Clone
+            groupdictionary.Add(rg, newRG)
+            newModel.Plantroom.RefrigerantGroups.Add(newRG)
+        Next
         For Each z As Zone In Me.Zones
             ' Needs both the plant group map and the zone group map, so those loops must run
             ' before this one.
