@@ -39,7 +39,7 @@ Imports System.Runtime.InteropServices
     Private WithEvents _genThread As BackgroundWorker    'background thread to generate the plant items
     Private modelfield As Model
     ''' <summary>
-    ''' Next TSD to import, advanced before each worker is started, as its message may come first.
+    ''' Next TSD to import, advanced right after each worker is started.
     ''' </summary>
     Private tsdImportIndex As Integer  'index of TSD being imported
 
@@ -165,8 +165,8 @@ Imports System.Runtime.InteropServices
             _tsdThread.WorkerSupportsCancellation = True
             ' The TSD path travels as the worker argument and is read back as a string in
             ' PerformTSDImportTask.
+            _tsdThread.RunWorkerAsync(modelfield.TSDs(tsdImportIndex))
             tsdImportIndex += 1
-            _tsdThread.RunWorkerAsync(modelfield.TSDs(tsdImportIndex - 1))
 
         Else
             'once they've all been done then we can start generating the plant

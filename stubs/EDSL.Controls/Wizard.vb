@@ -332,8 +332,9 @@ Namespace EDSL.Controls.Wizard
         Private Sub CloseForm(ByVal result As DialogResult)
             Dim form As Form = FindForm()
             If form IsNot Nothing Then
+                ' A modal form closes on its result, and sees it while it closes.
                 form.DialogResult = result
-                form.Close()
+                If Not form.Modal Then form.Close()
             End If
         End Sub
     End Class
