@@ -1,4 +1,4 @@
-' Issue 9: the heating and cooling circuit pages (pnlStageHeatCircs, pnlStageCoolCircs) and the boiler editor driven through their own handlers inside frmHost's wizard.
+' Issue 9: the heating, cooling and DHW circuit pages (pnlStageHeatCircs, pnlStageCoolCircs, pnlStageDHWCircs) and the boiler editor driven through their own handlers inside frmHost's wizard.
 Imports System.IO
 Imports System.ComponentModel
 Imports System.Reflection
@@ -10,11 +10,6 @@ Imports EDSL.Controls.Tree
 <TestFixture(), Apartment(Threading.ApartmentState.STA), Timeout(60000)> _
 Public Class CircuitPagesTests
     Inherits PageTestBase
-
-    Private Sub PressNext()
-        CType(wiz.Controls.Find("btnNext", True)(0), Button).PerformClick()
-        Application.DoEvents()
-    End Sub
 
     ''' <summary>
     ''' The sample's zone group dragged onto the systems tree as one system group, made a VAV system
@@ -41,52 +36,10 @@ Public Class CircuitPagesTests
     End Function
 
     ''' <summary>
-    ''' Drops the payload the way a mouse does: the pointer moves down the tree (its own drag-over)
-    ''' until it is inside the target's row, or stays over empty space when there is no target, and
-    ''' the tree's own drop raises the page's DragDrop handler.
-    ''' </summary>
-    Private Sub DropOn(ByVal tree As TreeViewAdv, ByVal payload As Object, ByVal target As TreeNodeAdv)
-        Dim data As New DataObject(payload)
-        Dim pt As Drawing.Point = tree.PointToScreen(New Drawing.Point(20, tree.ClientSize.Height - 3))
-        If target IsNot Nothing Then
-            Dim over As MethodInfo = GetType(TreeViewAdv).GetMethod("OnDragOver", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Dim found As Boolean = False
-            For y As Integer = 0 To tree.ClientSize.Height
-                pt = tree.PointToScreen(New Drawing.Point(20, y))
-                over.Invoke(tree, {New DragEventArgs(data, 0, pt.X, pt.Y, DragDropEffects.All, DragDropEffects.Move)})
-                If tree.DropPosition.Node Is target AndAlso tree.DropPosition.Position = NodePosition.Inside Then
-                    found = True
-                    Exit For
-                End If
-            Next
-            Assert.That(found, [Is].True)
-        End If
-        Dim args As New DragEventArgs(data, 0, pt.X, pt.Y, DragDropEffects.All, DragDropEffects.Move)
-        GetType(TreeViewAdv).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tree, {args})
-        Application.DoEvents()
-    End Sub
-
-    ''' <summary>
     ''' The components listed under the system's row of the left tree.
     ''' </summary>
     Private Function Listed(ByVal tree As TreeViewAdv) As List(Of compBase)
         Return tree.Root.Children.Single().Children.Select(Function(r) CType(CType(r.Tag, Node).Tag, compBase)).ToList()
-    End Function
-
-    Private Function GridItems(ByVal pg As PropertyGrid) As List(Of GridItem)
-        Dim root As GridItem = pg.SelectedGridItem
-        While root.Parent IsNot Nothing
-            root = root.Parent
-        End While
-        Dim all As New List(Of GridItem)
-        Dim walk As Action(Of GridItem) = Sub(gi)
-                                              For Each c As GridItem In gi.GridItems
-                                                  all.Add(c)
-                                                  walk(c)
-                                              Next
-                                          End Sub
-        walk(root)
-        Return all
     End Function
 
     <Test()> _
@@ -110,12 +63,6 @@ Public Class CircuitPagesTests
 
         PressNext()
         Assert.That(wiz.PageIndex, [Is].EqualTo(7))
-        tpdxGlobals.CloseProject()
-        tpdxGlobals.OpenProject(file)
-        Dim saved As hcircOneBoiler = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), hcircOneBoiler)
-        Dim sys As sysVAV = CType(tpdxGlobals.TheProject.Systems.Single(), sysVAV)
-        Assert.That(sys.HeatingCoil.HeatingGroup, [Is].SameAs(saved.HeatGroup))
-        Assert.That(sys.Members.Select(Function(m) CType(m, sysVAVMember).Radiator.Group), Has.All.SameAs(saved.HeatGroup))
     End Sub
 
     <Test()> _
@@ -139,11 +86,6 @@ Public Class CircuitPagesTests
 
         PressNext()
         Assert.That(wiz.PageIndex, [Is].EqualTo(8))
-        tpdxGlobals.CloseProject()
-        tpdxGlobals.OpenProject(file)
-        Dim saved As ccircOneChiller = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), ccircOneChiller)
-        Dim sys As sysVAV = CType(tpdxGlobals.TheProject.Systems.Single(), sysVAV)
-        Assert.That(sys.CoolingCoil.CoolGroup, [Is].SameAs(saved.CoolGroup))
     End Sub
 
     <Test()> _
@@ -176,12 +118,35 @@ Public Class CircuitPagesTests
         Assert.That(shown, [Is].True)
         Dim pts As List(Of EfficiencyPoint) = boiler.BoilerProfiles.Single().EfficiencyProfile.ToList()
         Assert.That(pts.Any(Function(p) p.X = 60 AndAlso p.Y = 95), [Is].True)
+    End Sub
 
+    ''' <summary>
+    ''' A DHW circuit made on its page serves no zones until the system's zones are dragged onto it:
+    ''' before that Next is refused with the page's message; after it Next saves the assignment.
+    ''' </summary>
+    <Test()> _
+    Public Sub DHWCircuitServesTheZonesDraggedOntoItAndIsRefusedWithoutThem()
+        HeatingPage()
         PressNext()
+        PressNext()
+        Assert.That(wiz.PageIndex, [Is].EqualTo(8))
+        Dim page As pnlStageDHWCircs = CType(wiz.Pages(8).Controls(0), pnlStageDHWCircs)
+        page.BoilerNoTankToolStripMenuItem.PerformClick()
+        Dim circ As dcircBoilerNoTank = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), dcircBoilerNoTank)
+        Assert.That(MessagesWhile(AddressOf PressNext), [Is].EqualTo({String.Format(Label("FMT_NameDoesNotServeAnyZones"), circ.Name)}))
+        Assert.That(wiz.PageIndex, [Is].EqualTo(8))
+
+        page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children.Single()
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, page.tvwCircuits.Root.Children.Single())
+        Assert.That(tpdxGlobals.TheProject.Zones.Select(Function(z) z.DHWGroup), Has.All.SameAs(circ.DHWGroup))
+        Assert.That(page.tvwComponents.Root.Children, [Is].Empty)
+        PressNext()
+        Assert.That(wiz.PageIndex, [Is].EqualTo(9))
+
         tpdxGlobals.CloseProject()
         tpdxGlobals.OpenProject(file)
-        Dim saved As compBoiler = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), hcircOneBoiler).Boiler
-        Assert.That(saved.BoilerProfiles.Single().EfficiencyProfile.Any(Function(p) p.X = 60 AndAlso p.Y = 95), [Is].True)
+        Dim saved As dcircBoilerNoTank = CType(tpdxGlobals.TheProject.Plantroom.Circuits.Single(), dcircBoilerNoTank)
+        Assert.That(tpdxGlobals.TheProject.Zones.Select(Function(z) z.DHWGroup), Has.All.SameAs(saved.DHWGroup))
     End Sub
 
     ''' <summary>

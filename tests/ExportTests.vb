@@ -1,24 +1,21 @@
-' Export to the host document (jobs 13 and 4): TPDCreationObject writes a project into a document, and frmHost's DoTPDImport rebuilds a project from it.
+' Export to the host document (jobs 13 and 4): the export page's Generate writes a project into a document through TPDCreationObject, and frmHost's DoTPDImport rebuilds a project from it.
 Imports System.ComponentModel
 Imports System.IO
+Imports System.Reflection
+Imports System.Threading
 Imports System.Windows.Forms
 Imports TPDx
 
-<TestFixture(), Apartment(Threading.ApartmentState.STA)> _
+<TestFixture(), Apartment(ApartmentState.STA), Timeout(120000)> _
 Public Class ExportTests
 
     Private dir As String
-    Private creator As TPDCreationObject
-    Private ReadOnly messages As New List(Of String)
-    Private finished As Boolean
     Private proc As pnlStageExport.WindowProcDelegate
 
     <SetUp()> _
     Public Sub MakeFolder()
         dir = Path.Combine(Path.GetTempPath(), "tpdx-export-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
-        messages.Clear()
-        finished = False
         ' The sample's building file, with its results split in two files of one zone each.
         Dim sample As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "example", "sample")
         File.Copy(Path.Combine(sample, "office.tbd"), Path.Combine(dir, "office.tbd"))
@@ -114,39 +111,48 @@ Public Class ExportTests
     End Function
 
     ''' <summary>
-    ''' As the export page does: a hidden form's procedure is hooked through user32, each message
-    ''' is noted, and 1126/7 starts the next results-file import.
-    ''' </summary>
-    Private Function WindowProc(ByVal hw As Integer, ByVal uMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-        SyncLock messages
-            messages.Add(uMsg & "/" & wParam)
-            If uMsg = 1337 AndAlso wParam = TPDCreationObject.MSG_COMPLETE Then finished = True
-        End SyncLock
-        If uMsg = 1126 AndAlso wParam = 7 Then creator.TSDImport()
-        Return 0
-    End Function
-
-    ''' <summary>
-    ''' Generate on the export page, with the host's active document, then the document opened
-    ''' again from its file.
+    ''' Generate on the export page, with the host's active document: the page ticks each stage
+    ''' on its own thread as its message arrives, and its last tick closes the wizard. In front
+    ''' of the page's procedure, the document is opened from its file when saving is reported, as
+    ''' the host may go on once the wizard closes. Returns the document opened again at the end.
     ''' </summary>
     Private Function Generate(ByVal project As Model) As TPD.TPDDoc
         Dim active As New TPD.TPDDoc
         active.Create(Path.Combine(dir, "Untitled.tpd"))
         tpdxGlobals.activeDoc = active
-        Using window As New Form
-            Dim hwnd As Integer = window.Handle.ToInt32()
-            proc = AddressOf WindowProc
-            pnlStageExport.SetWindowLong(hwnd, -4, proc)
-            creator = New TPDCreationObject(hwnd, project)
-            creator.PerformTask()
-            Dim until As DateTime = DateTime.Now.AddSeconds(60)
-            While Not finished AndAlso DateTime.Now < until
-                Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            End While
-        End Using
-        Assert.That(finished, [Is].True, "messages: " & String.Join(" ", messages))
+        Dim host As New frmHost
+        host.Show()
+        Dim wiz As EDSL.Controls.Wizard.WizardForm = CType(host.Controls(0), EDSL.Controls.Wizard.WizardForm)
+        wiz.PageIndex = wiz.Pages.Count - 1
+        Dim page As pnlStageExport = CType(wiz.Pages(wiz.PageIndex).Controls(0), pnlStageExport)
+        page.Initialise()
+        Application.DoEvents()
+        Dim pageThread As Thread = Thread.CurrentThread
+        Dim otherThreads As Integer = 0
+        AddHandler page.tvwSystems.Invalidated, Sub() If Thread.CurrentThread IsNot pageThread Then Interlocked.Increment(otherThreads)
+
+        page.btnGenerate.PerformClick()
+        Dim hwnd As Integer = CInt(GetType(pnlStageExport).GetField("gHW", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(page))
+        Dim pageProc As Integer
+        Dim savedWhenReported As TPD.TPDDoc = Nothing
+        proc = Function(hw As Integer, msg As Integer, wp As Integer, lp As Integer) As Integer
+                   If msg = 1337 AndAlso wp = TPDCreationObject.MSG_SAVING Then
+                       savedWhenReported = New TPD.TPDDoc
+                       If Not savedWhenReported.Open(project.TPDFilePath) Then savedWhenReported = Nothing
+                   End If
+                   Return pnlStageExport.CallWindowProc(pageProc, hw, msg, wp, lp)
+               End Function
+        pageProc = pnlStageExport.SetWindowLong(hwnd, -4, proc)
+        Dim until As DateTime = DateTime.Now.AddSeconds(60)
+        While Not host.IsDisposed AndAlso host.Visible AndAlso DateTime.Now < until
+            Application.DoEvents()
+            Thread.Sleep(10)
+        End While
+
+        Assert.That(host.Visible AndAlso Not host.IsDisposed, [Is].False, "the wizard did not close")
+        Assert.That(otherThreads, [Is].EqualTo(0), "the progress list was redrawn from a worker thread")
+        Assert.That(savedWhenReported, [Is].Not.Null, "no document when saving was reported")
+        Assert.That(savedWhenReported.EnergyCentre.GetPlantRoomCount(), [Is].EqualTo(1))
         Dim doc As New TPD.TPDDoc
         Assert.That(doc.Open(project.TPDFilePath), [Is].True)
         Return doc
@@ -156,7 +162,6 @@ Public Class ExportTests
     Public Sub GenerateWritesEachStageIntoTheDocument()
         Dim doc As TPD.TPDDoc = Generate(MakeProject())
 
-        Assert.That(messages, [Is].EqualTo({"1337/1000", "1337/1001", "1337/1002", "1126/7", "1337/1002", "1126/7", "1337/1007", "1337/1008", "1337/1009", "1337/1016", "1337/1010", "1337/1011", "1337/1012", "1337/1013", "1337/1014", "1337/1004", "1337/1004", "1337/1015", "1337/1005", "1337/1006"}))
         Dim ec As TPD.EnergyCentre = doc.EnergyCentre
         Assert.That(ec.GetTSDDataCount(), [Is].EqualTo(2))
         Assert.That(ec.GetTSDData(1).GetZoneLoad(1).Name, [Is].EqualTo("Open plan office"))

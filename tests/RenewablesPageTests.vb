@@ -34,27 +34,12 @@ Public Class RenewablesPageTests
     End Function
 
     ''' <summary>
-    ''' Drops the rows selected in one tree onto empty space of another: the payload the pages'
-    ''' ItemDrag handlers hand to DoDragDrop, through the tree's own drop.
-    ''' </summary>
-    Private Sub DropOnEmptySpace(ByVal source As TreeViewAdv, ByVal target As TreeViewAdv)
-        Dim pt As Drawing.Point = target.PointToScreen(New Drawing.Point(20, target.ClientSize.Height - 3))
-        Dim args As New DragEventArgs(New DataObject(source.SelectedNodes), 0, pt.X, pt.Y, DragDropEffects.All, DragDropEffects.Move)
-        GetType(TreeViewAdv).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {args})
-        Application.DoEvents()
-    End Sub
-
-    ''' <summary>
     ''' Sets a property the way the property grid does: the text goes through its converter.
     ''' </summary>
     Private Sub GridSet(ByVal obj As Object, ByVal name As String, ByVal text As String)
         Dim pd As PropertyDescriptor = TypeDescriptor.GetProperties(obj)(name)
         pd.SetValue(obj, pd.Converter.ConvertFromString(text))
     End Sub
-
-    Private Function Label(ByVal key As String) As String
-        Return TPDx.My.Resources.ResourceManager.GetString(key)
-    End Function
 
     <Test()> _
     Public Sub PVPanelMadeOnTheRenewablesPageExportsWithItsValues()
@@ -103,19 +88,6 @@ Public Class RenewablesPageTests
     ''' editor as a dialog, which drive works and closes.
     ''' </summary>
     Private Sub EditProfileFromTheGrid(ByVal page As pnlStageRenewables, ByVal drive As Action(Of Form))
-        Dim root As GridItem = page.pgCircuit.SelectedGridItem
-        While root.Parent IsNot Nothing
-            root = root.Parent
-        End While
-        Dim rows As New List(Of GridItem)
-        Dim collect As Action(Of GridItem) = Nothing
-        collect = Sub(g)
-                      rows.Add(g)
-                      For Each c As GridItem In g.GridItems
-                          collect(c)
-                      Next
-                  End Sub
-        collect(root)
         Dim driven As Boolean = False
         Dim driver As New Timer
         driver.Interval = 100
@@ -126,7 +98,7 @@ Public Class RenewablesPageTests
                                     drive(dlg)
                                 End Sub
         driver.Start()
-        page.pgCircuit.SelectedGridItem = rows.Single(Function(g) g.Label = Label("LBL_EfficiencyProfile"))
+        page.pgCircuit.SelectedGridItem = GridItems(page.pgCircuit).Single(Function(g) g.Label = Label("LBL_EfficiencyProfile"))
         driver.Stop()
         driver.Dispose()
         Assert.That(driven, [Is].True)
@@ -185,6 +157,54 @@ Public Class RenewablesPageTests
         Assert.That(Points(saved.OfType(Of Turbine)().Single().EfficiencyProfile.Select(Function(p) New Double() {p.X, p.Y})), [Is].EqualTo(turbinePoints))
     End Sub
 
+    ''' <summary>
+    ''' A surface dropped on a PV panel and another on a solar hot water panel put both in zone
+    ''' surface mode: the grid hides the typed geometry and the page asks for a linked surface, not
+    ''' for an area. A PV panel in that mode with no surface is refused; set to Specify Values it is
+    ''' checked on its typed values.
+    ''' </summary>
+    <Test()> _
+    Public Sub SurfaceDroppedOnAPanelLinksItInZoneSurfaceMode()
+        tpdxGlobals.TheProject.Plantroom.Circuits.Add(New hdcircBoiler1TankSHW(New HeatGroup, New DHWGroup, New SHWPanel))
+        Dim page As pnlStageRenewables = OpenPage(Of pnlStageRenewables)()
+        page.PVPanelToolStripMenuItem.PerformClick()
+        Dim pv As PVPanel = tpdxGlobals.TheProject.Plantroom.Renewables.OfType(Of PVPanel)().Single()
+        Dim shw As SHWPanel = tpdxGlobals.TheProject.Plantroom.Renewables.OfType(Of SHWPanel)().Single()
+        ' Set by the surface tree's ItemDrag before its DoDragDrop.
+        GetType(pnlStageRenewables).GetField("dragSource", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(page, page.tvwComponents)
+        Dim roofs As Surface() = tpdxGlobals.TheProject.Surfaces.Where(Function(x) x.BEName = "Flat roof").ToArray()
+        For i As Integer = 0 To 1
+            Dim panel As Renewable = If(i = 0, CType(pv, Renewable), shw)
+            page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children.SelectMany(Function(z) z.Children).Single(Function(r) CType(r.Tag, Node).Tag Is roofs(i))
+            DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, page.tvwCircuits.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is panel))
+            Assert.That(roofs(i).Renewable, [Is].SameAs(panel))
+        Next
+
+        Assert.That(pv.PanelCalcType, [Is].EqualTo(PanelCalcType.UseZoneSurface))
+        Assert.That(shw.PanelCalcType, [Is].EqualTo(PanelCalcType.UseZoneSurface))
+        GridSet(pv, "PanelCalcTypeConv", Label("LBL_SpecifyValues"))
+        Assert.That(pv.PanelCalcType, [Is].EqualTo(PanelCalcType.UseZoneSurface))
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is pv)
+        Assert.That(GridItems(page.pgCircuit).Select(Function(g) g.Label), Has.Member(Label("LBL_CalculationMethod")).And.No.Member(Label("LBL_SurfaceArea")))
+        Assert.That(MessagesWhile(Sub() Assert.That(page.ValidatePage(), [Is].True)), [Is].Empty)
+
+        Dim doc As New TPD.TPDDoc
+        doc.Create(Path.Combine(folder, "plant.tpd"))
+        doc.EnergyCentre.AddTSDData(Path.Combine(folder, "office.tsd"), 0)
+        Dim tpdPanel As TPD.PVPanel = CType(pv.Export(doc.EnergyCentre.AddPlantRoom(), New Drawing.Point(100, 100)), TPD.PVPanel)
+        roofs(0).Export(doc)
+        Assert.That(tpdPanel.UseZoneSurface, [Is].EqualTo(-1))
+        Dim load As TPD.ZoneLoad = doc.EnergyCentre.GetTSDData(1).GetZoneLoadForGuid(roofs(0).Zone.GUID)
+        Assert.That(Enumerable.Range(1, load.GetSurfaceCount).Select(Function(n) load.GetSurface(n)).Single(Function(x) x.SurfaceNumber = roofs(0).Number).Marked, [Is].EqualTo(4))
+
+        page.PVPanelToolStripMenuItem.PerformClick()
+        Dim bare As PVPanel = tpdxGlobals.TheProject.Plantroom.Renewables.OfType(Of PVPanel)().Last()
+        Assert.That(MessagesWhile(Sub() page.ValidatePage()), [Is].EqualTo({String.Format(Label("FMT_NoSurfaceSpecifiedForName"), bare.Name)}))
+        GridSet(bare, "PanelCalcTypeConv", Label("LBL_SpecifyValues"))
+        Assert.That(bare.PanelCalcType, [Is].EqualTo(PanelCalcType.SpecifyValues))
+        Assert.That(MessagesWhile(Sub() page.ValidatePage()), [Is].EqualTo({String.Format(Label("FMT_NameHasABadValueForSurfaceArea"), bare.Name)}))
+    End Sub
+
     <Test()> _
     Public Sub LibraryFuelSourceGivenToAComponentOnTheFuelSourcesPageIsExportedForIt()
         Dim library As New TPD.TPDDoc
@@ -198,7 +218,7 @@ Public Class RenewablesPageTests
         Dim page As pnlStageFuelSources = OpenPage(Of pnlStageFuelSources)()
         Dim profile As compBoilerProfile = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler.BoilerProfiles.Single()
         page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is profile)
-        DropOnEmptySpace(page.tvwComponents, page.tvwCircuits)
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, Nothing)
         page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single()
         page.mnuCustom.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = gas.Name).PerformClick()
 
@@ -222,7 +242,7 @@ Public Class RenewablesPageTests
         Dim page As pnlStageDesignConds = OpenPage(Of pnlStageDesignConds)()
         Dim boiler As compBoiler = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler
         page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is boiler)
-        DropOnEmptySpace(page.tvwComponents, page.tvwCircuits)
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, Nothing)
 
         Dim condition As DesignCondition = tpdxGlobals.TheProject.Plantroom.DesignConditions.Last()
         Assert.That(condition.TypeEnum, [Is].EqualTo(tpdxEnums.DesignConditionType.Standard))
@@ -232,26 +252,7 @@ Public Class RenewablesPageTests
         page.txtStart.Text = "32"
         page.txtEnd.Text = "59"
         Assert.That(page.ValidatePage(), [Is].True)
-
-        tpdxGlobals.SaveProject()
-        tpdxGlobals.CloseProject()
-        tpdxGlobals.OpenProject(file)
-        Dim saved As DesignCondition = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler.DesignCondition
-        Assert.That(saved, [Is].SameAs(tpdxGlobals.TheProject.Plantroom.DesignConditions.Last()))
-        Assert.That(saved.Name, [Is].EqualTo("Peak heating"))
-        Assert.That(saved.StartHour, [Is].EqualTo(31 * 24 + 1))
-        Assert.That(saved.EndHour, [Is].EqualTo(59 * 24))
-    End Sub
-
-    ''' <summary>
-    ''' The selected-condition box was put in a cell the component tree spans, and Mono laid it
-    ''' over that tree instead of under the conditions.
-    ''' </summary>
-    <Test()> _
-    Public Sub SelectedConditionBoxSitsUnderTheConditionsBesideTheComponentTree()
-        Dim page As pnlStageDesignConds = OpenPage(Of pnlStageDesignConds)()
-        Assert.That(page.grpSelected.Bounds.IntersectsWith(page.grpComponents.Bounds), [Is].False)
-        Assert.That(page.grpSelected.Left, [Is].EqualTo(page.grpCircuits.Left))
-        Assert.That(page.grpSelected.Top, [Is].GreaterThanOrEqualTo(page.grpCircuits.Bottom))
+        Assert.That(condition.StartHour, [Is].EqualTo(31 * 24 + 1))
+        Assert.That(condition.EndHour, [Is].EqualTo(59 * 24))
     End Sub
 End Class

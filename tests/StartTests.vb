@@ -1,4 +1,4 @@
-' Issue 7: the start: frmHost launched on the host's document, its Next from the welcome page to the project type, and a new project made from a results file through Add .tsd.
+' Issue 7: the start: frmHost launched on the host's document, its Next from the welcome page to the project type, a new project made from a results file through Add .tsd, and an existing project opened.
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
@@ -215,6 +215,47 @@ Public Class StartTests
         Assert.That(tpdxGlobals.TheProject.TSDs, [Is].EqualTo({tsd}))
         Assert.That(host.lvwTSD.Items.Count, [Is].EqualTo(1))
         Assert.That(tpdxGlobals.TheProject.Zones.Count, [Is].EqualTo(2))
+    End Sub
+
+    <Test()> _
+    Public Sub AnExistingProjectChosenOnTheProjectTypePageOpensWithItsZonesAndSystems()
+        ' A project made earlier beside its results file, its zones on one system group and its
+        ' document the host's.
+        Dim tsd As String = WriteInputs()
+        Dim project As String = Path.Combine(folder, "site.tpdx")
+        tpdxGlobals.NewProject(project)
+        Dim tsdDoc As New TSD.TSDDocument
+        tsdDoc.openReadOnly(tsd)
+        Assert.That(tpdxGlobals.ImportTSD(tsdDoc, New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True}), [Is].True)
+        tpdxGlobals.TheProject.TSDs.Add(tsd)
+        Dim sys As New sysOccupiedUnheated With {.Name = "AHU 1"}
+        tpdxGlobals.TheProject.Systems.Add(sys)
+        For Each z As Zone In tpdxGlobals.TheProject.Zones
+            sys.AddZone(z)
+        Next
+        tpdxGlobals.TheProject.TPDFilePath = Path.Combine(folder, "host.tpd")
+        tpdxGlobals.SaveProject()
+        tpdxGlobals.CloseProject()
+
+        NewDocument()
+        host.Show()
+        PressNext()
+        host.radOld.Checked = True
+        host.dlgTPDx.InitialDirectory = folder
+        host.dlgTPDx.FileName = project
+        closer.Start()
+        PressNext()
+        closer.Stop()
+        Assert.That(messages, [Is].Empty)
+        Assert.That(wiz.PageIndex, [Is].EqualTo(3))
+        Assert.That(host.txtImport.Text, [Is].EqualTo(project))
+
+        PressNext()
+        Assert.That(wiz.PageIndex, [Is].EqualTo(4))
+        Dim zones As pnlStageZones = CType(wiz.Pages(4).Controls(0), pnlStageZones)
+        Dim row As EDSL.Controls.Tree.TreeNodeAdv = zones.tvwSystems.Root.Children.Single()
+        Assert.That(CType(row.Tag, EDSL.Controls.Tree.Node).Tag.Name, [Is].EqualTo("AHU 1"))
+        Assert.That(row.Children.Select(Function(r) CType(CType(r.Tag, EDSL.Controls.Tree.Node).Tag, Zone).Name), [Is].EqualTo({"Office", "Meeting room"}))
     End Sub
 
 End Class

@@ -1,4 +1,4 @@
-' Issue 12: the studio clients: what the launch client a studio host hands in changes, and the document a model writes itself through Model.CreateTPD.
+' Issue 12: the studio clients: what the launch client a studio host hands in changes, the document a model writes itself through Model.CreateTPD, and the example's studio host on a Systems project.
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Windows.Forms
@@ -92,5 +92,43 @@ Public Class StudioTests
         Assert.That(plant.GetSystemCount, [Is].EqualTo(1))
         Assert.That(plant.GetSystem(1).Name, [Is].EqualTo(model.Systems(0).TypeStr & " - AHU 1"))
         Assert.That(plant.GetHeatingGroupCount, [Is].EqualTo(1))
+    End Sub
+
+    ''' <summary>
+    ''' The start command's studio given a project of the Systems wizard with an air-source heat
+    ''' pump circuit, and Finish pressed on its first page: the host's Export call makes the model
+    ''' it reads, and the project it writes back keeps the heat pump on its refrigerant group.
+    ''' </summary>
+    <Test(), Apartment(Threading.ApartmentState.STA)> _
+    Public Sub StudioOpensASystemsProjectAndFinishKeepsItsHeatPumpCircuit()
+        Dim file As String = Path.Combine(folder, "clinic.tpdx")
+        tpdxGlobals.SetLaunchClient(LaunchClientType.Systems)
+        tpdxGlobals.NewProject(file)
+        SampleModel.Fill(tpdxGlobals.TheProject)
+        tpdxGlobals.TheProject.Plantroom.Circuits.Add(New hcHeatPump(New RefGroup With {.Name = "ASHP loop"}))
+        tpdxGlobals.SaveProject()
+        tpdxGlobals.CloseProject()
+
+        Dim systemRows As String() = Nothing
+        Dim finisher As New Timer
+        finisher.Interval = 100
+        AddHandler finisher.Tick, Sub()
+                                      Dim studio As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Text = "NPOStudio" AndAlso f.Visible)
+                                      If studio Is Nothing Then Return
+                                      finisher.Stop()
+                                      Dim zones As pnlStageZones = CType(studio.Controls.Find("PnlStage11", True)(0), pnlStageZones)
+                                      systemRows = zones.tvwSystems.Root.Children.Select(Function(r) CStr(CType(r.Tag, EDSL.Controls.Tree.Node).Tag.Name)).ToArray()
+                                      CType(studio.Controls.Find("btnFinish", True)(0), Button).PerformClick()
+                                  End Sub
+        finisher.Start()
+        Global.Example.Studio.Run({"NPOStudio", file})
+        finisher.Dispose()
+
+        Assert.That(systemRows, [Is].EqualTo({"AHU 1"}))
+        tpdxGlobals.OpenProject(file)
+        Dim circ As hcHeatPump = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcHeatPump)().Single()
+        Assert.That(circ.RefrigerantGroup, [Is].SameAs(tpdxGlobals.TheProject.Plantroom.RefrigerantGroups.Single()))
+        Assert.That(tpdxGlobals.TheProject.Systems.Single().Zones.Count, [Is].EqualTo(2))
+        tpdxGlobals.CloseProject()
     End Sub
 End Class

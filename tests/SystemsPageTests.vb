@@ -19,11 +19,6 @@ Public Class SystemsPageTests
         Return CType(wiz.Pages(5).Controls(0), pnlStageSystems)
     End Function
 
-    Private Sub PressNext()
-        CType(wiz.Controls.Find("btnNext", True)(0), Button).PerformClick()
-        Application.DoEvents()
-    End Sub
-
     ''' <summary>
     ''' The zone page as the wizard shows it after the results files: on page 4, initialised.
     ''' </summary>
@@ -78,10 +73,6 @@ Public Class SystemsPageTests
         pd.SetValue(obj, pd.Converter.ConvertFromString(text))
     End Sub
 
-    Private Function Label(ByVal key As String) As String
-        Return TPDx.My.Resources.ResourceManager.GetString(key)
-    End Function
-
     <Test()> _
     Public Sub ZoneGroupDraggedToTheSystemsTreeBecomesOneSystemGroupThatNextSaves()
         Dim page As pnlStageZones = OpenZonesPage()
@@ -111,26 +102,13 @@ Public Class SystemsPageTests
 
     ''' <summary>
     ''' frmHost's Next from the zone page ran no check: an empty system group went on to the next
-    ''' pages. The page's ValidatePage now holds it (its message box is closed by a timer).
+    ''' pages. The page's ValidatePage now holds it.
     ''' </summary>
     <Test()> _
     Public Sub NextIsHeldOnTheZonePageWhileASystemGroupHasNoZones()
         Dim page As pnlStageZones = OpenZonesPage()
         page.btnNewSys.PerformClick()
-        Dim messages As New List(Of String)
-        Dim closer As New Timer
-        closer.Interval = 200
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                        If f IsNot host Then
-                                            messages.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
-                                            f.Close()
-                                        End If
-                                    Next
-                                End Sub
-        closer.Start()
-        PressNext()
-        closer.Stop()
+        Dim messages As List(Of String) = MessagesWhile(AddressOf PressNext)
 
         Assert.That(wiz.PageIndex, [Is].EqualTo(4))
         Assert.That(messages.Count, [Is].EqualTo(1))
