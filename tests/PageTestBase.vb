@@ -90,6 +90,19 @@ Public MustInherit Class PageTestBase
         Return all
     End Function
 
+    ''' <summary>
+    ''' Sets a property the way the property grid does: each name is a row under the one before, and
+    ''' the last row's text goes through its converter.
+    ''' </summary>
+    Protected Sub GridSet(ByVal obj As Object, ByVal path As String, ByVal text As String)
+        Dim names() As String = path.Split("."c)
+        For i As Integer = 0 To names.Length - 2
+            obj = TypeDescriptor.GetProperties(obj)(names(i)).GetValue(obj)
+        Next
+        Dim pd As PropertyDescriptor = TypeDescriptor.GetProperties(obj)(names.Last())
+        pd.SetValue(obj, pd.Converter.ConvertFromString(text))
+    End Sub
+
     Protected Function Label(ByVal key As String) As String
         Return TPDx.My.Resources.ResourceManager.GetString(key)
     End Function

@@ -33,14 +33,6 @@ Public Class RenewablesPageTests
         Return Nothing
     End Function
 
-    ''' <summary>
-    ''' Sets a property the way the property grid does: the text goes through its converter.
-    ''' </summary>
-    Private Sub GridSet(ByVal obj As Object, ByVal name As String, ByVal text As String)
-        Dim pd As PropertyDescriptor = TypeDescriptor.GetProperties(obj)(name)
-        pd.SetValue(obj, pd.Converter.ConvertFromString(text))
-    End Sub
-
     <Test()> _
     Public Sub PVPanelMadeOnTheRenewablesPageExportsWithItsValues()
         Dim page As pnlStageRenewables = OpenPage(Of pnlStageRenewables)()
