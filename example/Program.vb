@@ -30,13 +30,14 @@ Namespace Example
         End Sub
 
         ''' <summary>
-        ''' The host's fuel library, which the fuel sources page offers.
+        ''' The host's fuel library, which the fuel sources page offers. Its sources are saved data:
+        ''' each keeps its GUID in every run, as a project finds its library sources by GUID.
         ''' </summary>
-        Friend Sub AddFuelLibrary(ByVal host As TPDx.frmHost)
+        Public Sub AddFuelLibrary(ByVal host As TPDx.frmHost)
             host.ClearCustomSources()
-            For Each fuel As String In {"Natural Gas", "Grid Supplied Electricity", "Grid Displaced Electricity"}
-                host.AddCustomSource(New TPD.FuelSource With {.Name = fuel})
-            Next
+            host.AddCustomSource(New TPD.FuelSource With {.Name = "Natural Gas", .GUID = "{5C0F6A52-3D1E-4B7A-9A61-0E2C7B4D8F01}"})
+            host.AddCustomSource(New TPD.FuelSource With {.Name = "Grid Supplied Electricity", .GUID = "{5C0F6A52-3D1E-4B7A-9A61-0E2C7B4D8F02}"})
+            host.AddCustomSource(New TPD.FuelSource With {.Name = "Grid Displaced Electricity", .GUID = "{5C0F6A52-3D1E-4B7A-9A61-0E2C7B4D8F03}"})
         End Sub
     End Module
 End Namespace

@@ -199,13 +199,8 @@ Public Class RenewablesPageTests
 
     <Test()> _
     Public Sub LibraryFuelSourceGivenToAComponentOnTheFuelSourcesPageIsExportedForIt()
-        Dim library As New TPD.TPDDoc
-        library.Create(Path.Combine(folder, "library.tpd"))
-        Dim gas As TPD.FuelSource = library.EnergyCentre.AddFuelSource()
-        gas.Name = "Natural Gas (library)"
-        gas.CO2Factor = 0.21
-        host.ClearCustomSources()
-        host.AddCustomSource(gas)
+        Global.Example.Program.AddFuelLibrary(host)
+        Dim gas As TPD.FuelSource = tpdxGlobals.CustomFuelSources.First()
 
         Dim page As pnlStageFuelSources = OpenPage(Of pnlStageFuelSources)()
         Dim profile As compBoilerProfile = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler.BoilerProfiles.Single()
@@ -218,7 +213,16 @@ Public Class RenewablesPageTests
         Assert.That(source, [Is].InstanceOf(GetType(CustomFuelSource)))
         Assert.That(profile.FuelSource, [Is].SameAs(source))
         Assert.That(source.Name, [Is].EqualTo(gas.Name))
-        Assert.That(source.CO2Factor, [Is].EqualTo(0.21))
+        Assert.That(page.ValidatePage(), [Is].True)
+
+        ' Saved, then opened in another run, whose host builds its library anew.
+        tpdxGlobals.SaveProject()
+        tpdxGlobals.CloseProject()
+        tpdxGlobals.OpenProject(file)
+        Global.Example.Program.AddFuelLibrary(host)
+        page = OpenPage(Of pnlStageFuelSources)()
+        source = tpdxGlobals.TheProject.Plantroom.FuelSources.Single()
+        Assert.That(source.Name, [Is].EqualTo(gas.Name))
         Assert.That(page.ValidatePage(), [Is].True)
 
         Dim doc As New TPD.TPDDoc
@@ -226,7 +230,7 @@ Public Class RenewablesPageTests
         source.Export(doc.EnergyCentre)
         Assert.That(doc.EnergyCentre.GetFuelSourceCount(), [Is].EqualTo(1))
         Assert.That(doc.EnergyCentre.GetFuelSource(1).Name, [Is].EqualTo(gas.Name))
-        Assert.That(profile.FuelSource.TPDObject, [Is].SameAs(doc.EnergyCentre.GetFuelSource(1)))
+        Assert.That(source.TPDObject, [Is].SameAs(doc.EnergyCentre.GetFuelSource(1)))
     End Sub
 
     <Test()> _

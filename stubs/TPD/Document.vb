@@ -552,10 +552,16 @@ Namespace TPD
         Public Property PeakCost() As Double
         Public Property OffPeakCost() As Double
 
-        Public ReadOnly Property GUID() As String
+        ''' <summary>
+        ''' A new source's own; a host gives its library sources the GUIDs they were saved with.
+        ''' </summary>
+        Public Property GUID() As String
             Get
                 Return guidField
             End Get
+            Set(ByVal value As String)
+                guidField = value
+            End Set
         End Property
 
         ''' <summary>
