@@ -229,10 +229,8 @@ Public Class npoHeatingVentilationMember
         ' The zone is saved as its position in the project's zone list, so that list must already
         ' hold the same zones in the same order when reading.
         node.SerialiseIndex("Zone", tpdxGlobals.TheProject.Zones, ZoneField, AddressOf SetZone)
-        ' Rebuilds the component list so it refers to the fields as read.
-        If node.Type = XmlWrapper.WRType.Read Then
-            InitComponents()
-        End If
+        ' The system rebuilds the component list after reading, once it has set Parent, which
+        ' ZoneHeating reads.
     End Sub
 #End Region
 End Class

@@ -192,9 +192,9 @@ Public Class npoPSZACMember
     End Sub
 
     Public Overrides Sub Serialise(node As XmlWrapper)
-        ' The pre-heat coil is made before saving or loading so it is in Components when the base
-        ' class runs and always has a value to save.
-        If Me.PreHeatCoilField Is Nothing Then
+        ' The pre-heat coil is made before saving so it is in Components when the base class runs
+        ' and always has a value to save.
+        If Me.PreHeatCoilField Is Nothing AndAlso node.Type = XmlWrapper.WRType.Write Then
             PreHeatCoilField = New compPreHeat
             InitComponents()
         End If

@@ -229,7 +229,7 @@ Public Property Exchanger() As compExchanger
     ''' one and the list includes it.
     ''' </summary>
     Public Overrides Sub Serialise(ByVal node As XmlWrapper)
-        If PreHeatCoilField Is Nothing Then
+        If PreHeatCoilField Is Nothing AndAlso node.Type = XmlWrapper.WRType.Write Then
             PreHeatCoilField = New compPreHeat
             InitComponents()
         End If

@@ -201,7 +201,7 @@ Public Partial Class npoPTACMember
     Public Overrides Sub Serialise(ByVal node As XmlWrapper)
         ' Make sure a pre-heat coil exists before writing, then rebuild Components so the list
         ' holds the same instance that is saved.
-        If PreHeatCoilField Is Nothing Then
+        If PreHeatCoilField Is Nothing AndAlso node.Type = XmlWrapper.WRType.Write Then
             PreHeatCoilField = New compPreHeat
 
             InitComponents()

@@ -200,7 +200,7 @@ Public Class npoPTHPMember
     Public Overrides Sub Serialise(node As XmlWrapper)
         ' A missing preheat coil is created and the list rebuilt before saving, so Components and
         ' the saved entry refer to the same object.
-        If PreHeatCoilField Is Nothing Then
+        If PreHeatCoilField Is Nothing AndAlso node.Type = XmlWrapper.WRType.Write Then
             PreHeatCoilField = New compPreHeat
             InitComponents()
         End If

@@ -200,9 +200,9 @@ Public Class sysCAVRooftopMember
     End Sub
     Public Overrides Sub Serialise(ByVal node As XmlWrapper)
 
-        ' Must run before MyBase.Serialise so the component list written or read already contains
-        ' the pre-heat coil.
-        If PreHeatCoilField Is Nothing Then
+        ' Must run before MyBase.Serialise so the component list written already contains the
+        ' pre-heat coil.
+        If PreHeatCoilField Is Nothing AndAlso node.Type = XmlWrapper.WRType.Write Then
             'handle objects previously created which do not have a PreHeat
             PreHeatCoilField = New compPreHeat
             InitComponents()

@@ -60,8 +60,10 @@ Public Class ProjectFileTests
         AssertSampleModel(tpdxGlobals.TheProject)
     End Sub
 
-    <Test()> _
-    Public Sub ExportedDatabaseReadsBackIntoTheSameModel()
+    ''' <summary>
+    ''' frmHost.Export on the project, and its database read back as a studio host reads it.
+    ''' </summary>
+    Private Function ReadExport() As Model
         Dim host As New frmHost
         host.Export(file)
 
@@ -75,6 +77,40 @@ Public Class ProjectFileTests
         Dim m As New Model
         m.Serialise(reader)
         reader.Finalise()
-        AssertSampleModel(m)
+        Return m
+    End Function
+
+    <Test()> _
+    Public Sub ExportedDatabaseReadsBackIntoTheSameModel()
+        AssertSampleModel(ReadExport())
+    End Sub
+
+    ''' <summary>
+    ''' Members that make a missing pre-heat coil when saved (CAV rooftop), and members whose zone
+    ''' heating reads their system (the NPO heating and ventilation systems), read back with the
+    ''' components they were saved with, each on its member.
+    ''' </summary>
+    <Test()> _
+    Public Sub ExportedMembersReadBackWithTheirComponents()
+        For Each make As Func(Of Model, HVACSystem) In New Func(Of Model, HVACSystem)() {Function(p As Model) New sysCAVRooftop, Function(p As Model) New npoSystem9(p)}
+            tpdxGlobals.OpenProject(file)
+            Dim old As HVACSystem = tpdxGlobals.TheProject.Systems.Single()
+            Dim sys As HVACSystem = make(tpdxGlobals.TheProject)
+            sys.Name = old.Name
+            sys.Zones = old.Zones
+            tpdxGlobals.TheProject.Systems.Remove(old)
+            tpdxGlobals.TheProject.Systems.Add(sys)
+            Dim saved As String()() = sys.Members.Select(Function(m) m.Components.Select(Function(c) c.Name).ToArray()).ToArray()
+            tpdxGlobals.SaveProject()
+            tpdxGlobals.CloseProject()
+
+            Dim read As HVACSystem = ReadExport().Systems.Single()
+            Assert.That(read.GetType(), [Is].EqualTo(sys.GetType()))
+            Assert.That(read.Members.Select(Function(m) m.Components.Select(Function(c) c.Name).ToArray()).ToArray(), [Is].EqualTo(saved))
+            For Each member As HVACSystemMember In read.Members
+                Assert.That(member.Parent, [Is].SameAs(read))
+                Assert.That(member.Components.Select(Function(c) c.ParentObject), Has.All.SameAs(member))
+            Next
+        Next
     End Sub
 End Class
