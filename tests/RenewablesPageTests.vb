@@ -201,6 +201,7 @@ Public Class RenewablesPageTests
     Public Sub LibraryFuelSourceGivenToAComponentOnTheFuelSourcesPageIsExportedForIt()
         Global.Example.Program.AddFuelLibrary(host)
         Dim gas As TPD.FuelSource = tpdxGlobals.CustomFuelSources.First()
+        gas.CO2Factor = 0.21
 
         Dim page As pnlStageFuelSources = OpenPage(Of pnlStageFuelSources)()
         Dim profile As compBoilerProfile = tpdxGlobals.TheProject.Plantroom.Circuits.OfType(Of hcircOneBoiler)().Single().Boiler.BoilerProfiles.Single()
@@ -213,6 +214,7 @@ Public Class RenewablesPageTests
         Assert.That(source, [Is].InstanceOf(GetType(CustomFuelSource)))
         Assert.That(profile.FuelSource, [Is].SameAs(source))
         Assert.That(source.Name, [Is].EqualTo(gas.Name))
+        Assert.That(source.CO2Factor, [Is].EqualTo(0.21))
         Assert.That(page.ValidatePage(), [Is].True)
 
         ' Saved, then opened in another run, whose host builds its library anew.
