@@ -270,6 +270,12 @@ Public Class Model
             groupdictionary.Add(rg, newRG)
             newModel.Plantroom.RefrigerantGroups.Add(newRG)
         Next
+        For Each fg As FuelGroup In Me.Plantroom.FuelGroups
+            Dim newFG As FuelGroup = fg.Clone
+            If fg.FuelSource IsNot Nothing Then newFG.FuelSource = fuelsourcedictionary(fg.FuelSource)
+            groupdictionary.Add(fg, newFG)
+            newModel.Plantroom.FuelGroups.Add(newFG)
+        Next
         For Each z As Zone In Me.Zones
             ' Needs both the plant group map and the zone group map, so those loops must run
             ' before this one.

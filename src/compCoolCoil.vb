@@ -273,6 +273,9 @@ Public Class compCoolCoil
         If Me.CoolGroup IsNot Nothing And grps IsNot Nothing Then
             coolCoil.CoolGroup = CType(grps(Me.CoolGroup), CoolGroup)
         End If
+        If Me.RefrigerantGroup IsNot Nothing And grps IsNot Nothing Then
+            coolCoil.RefrigerantGroup = CType(grps(Me.RefrigerantGroup), RefGroup)
+        End If
 
 
         Return coolCoil

@@ -387,6 +387,8 @@ Public Class compHeatCoil
         If Not Me.DesignCondition Is Nothing And Not dcs Is Nothing Then y.DesignCondition = dcs(Me.DesignCondition)
         If Not HeatingGroup Is Nothing And Not circs Is Nothing Then y.HeatingGroup = CType(circs(HeatingGroup), HeatGroup)
         If Not RefrigerantGroup Is Nothing And Not circs Is Nothing Then y.RefrigerantGroup = CType(circs(RefrigerantGroup), RefGroup)
+        If Not FuelGroup Is Nothing And Not circs Is Nothing Then y.FuelGroup = CType(circs(FuelGroup), FuelGroup)
+        If Not ElecGroup Is Nothing And Not circs Is Nothing Then y.ElecGroup = CType(circs(ElecGroup), ElecGroup)
         Return y
     End Function
 

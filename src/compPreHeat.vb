@@ -89,6 +89,9 @@ Public Class compPreHeat
         If Not Me.HeatingGroup Is Nothing And Not circs Is Nothing Then
             comp.HeatingGroup = circs(Me.HeatingGroup)
         End If
+        If Not RefrigerantGroup Is Nothing And Not circs Is Nothing Then comp.RefrigerantGroup = CType(circs(RefrigerantGroup), RefGroup)
+        If Not FuelGroup Is Nothing And Not circs Is Nothing Then comp.FuelGroup = CType(circs(FuelGroup), FuelGroup)
+        If Not ElecGroup Is Nothing And Not circs Is Nothing Then comp.ElecGroup = CType(circs(ElecGroup), ElecGroup)
         ' Return the clone
         Return comp
     End Function

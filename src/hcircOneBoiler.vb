@@ -169,7 +169,7 @@ Public Class hcircOneBoiler
     End Sub
 
     Public Overrides Function Clone(ByVal srcs As Dictionary(Of FuelSource, FuelSource), ByVal renews As Dictionary(Of Renewable, Renewable), ByVal grps As Dictionary(Of BaseGroup, BaseGroup)) As BaseCircuit
-        Dim tmp As New hcircOneBoiler
+        Dim tmp As hcircOneBoiler = CType(Activator.CreateInstance(Me.GetType), hcircOneBoiler)
         tmp.BRUKL_HVACMonitoring = BRUKL_HVACMonitoring
         tmp.Name = Name
         ' grps must map this circuit's group, or the lookup throws KeyNotFoundException.

@@ -101,6 +101,12 @@ Public Class npoHeating
         Return
     End Sub
 
+    Public Overrides Function Clone(ByVal srcs As Dictionary(Of FuelSource, FuelSource), ByVal renews As Dictionary(Of Renewable, Renewable), ByVal grps As Dictionary(Of BaseGroup, BaseGroup)) As BaseCircuit
+        Dim tmp As npoHeating = CType(MyBase.Clone(srcs, renews, grps), npoHeating)
+        tmp.SystemType = SystemType
+        Return tmp
+    End Function
+
     Public Overrides Sub Serialise(ByVal node As XmlWrapper)
         MyBase.Serialise(node)
         ' Only SystemType is added here; everything else is written by the base class.

@@ -507,26 +507,26 @@ Public Class npoHeatingVentilation
                                     ByVal dcs As Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
 
 
-        Dim myClone As New npoHeatingVentilation
+        Dim myClone As npoHeatingVentilation = CType(Activator.CreateInstance(Me.GetType), npoHeatingVentilation)
         myClone.Description = Description
 
         myClone.Multiplicity = Me.Multiplicity
         myClone.Name = Name
         myClone.GUID = GUID
         myClone.ExcludeFromExport = ExcludeFromExport
-        ' The clone is given the same component objects, not copies, so later changes to one are
-        ' seen by the other.
-        myClone.Exchanger = Exchanger
-        myClone.HeatingCoil = HeatingCoil
-        myClone.Optimiser = Optimiser
-        myClone.PreHeatCoil = PreHeatCoil
-        myClone.SupplyFan = SupplyFan
+        myClone.Exchanger = Exchanger.Clone(myClone, Nothing, dcs, grps)
+        myClone.HeatingCoil = HeatingCoil.Clone(myClone, Nothing, dcs, grps)
+        myClone.Optimiser = Optimiser.Clone(myClone, Nothing, dcs, grps)
+        myClone.PreHeatCoil = PreHeatCoil.Clone(myClone, Nothing, dcs, grps)
+        myClone.SupplyFan = SupplyFan.Clone(myClone, Nothing, dcs, grps)
         Dim newZones As New Collection(Of Zone)
         Dim myZone As Zone
         For Each myZone In Me.Zones
             newZones.Add(zones(myZone.GUID))
 
         Next
+        If heatFuelField IsNot Nothing Then myClone.SetHeatFuel(CType(grps(heatFuelField), FuelGroup))
+        If heatElecField IsNot Nothing Then myClone.SetHeatElec(CType(grps(heatElecField), ElecGroup))
         ' Assigning Zones builds the clone's members through the Zones setter.
         myClone.Zones = newZones
 

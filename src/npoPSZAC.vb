@@ -435,6 +435,8 @@ Public Class npoPSZAC
     For Each z1 As Zone In Me.Zones
       zColl.Add(zones(z1.GUID))
     Next
+    retVal.SetCoolCirc(CType(grps(coolCircField.RefrigerantGroup).Circuit, hcHeatPump))
+    retVal.SetHeatCirc(CType(grps(heatCircField), FuelGroup))
     ' Assigning Zones creates one member per zone through the setter. The loop below then
     ' replaces their components with copies from this system's matching members.
     retVal.Zones = zColl

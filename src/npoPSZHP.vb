@@ -520,6 +520,7 @@ Public Class npoPSZHP
             cloneZones.Add(zones.Item(z.GUID))
         Next
 
+        newSystem.SetCirc(CType(grps(circField.RefrigerantGroup).Circuit, hcHeatPump))
         ' Assigning Zones creates one member per zone. Each member is then filled from the
         ' source member with the same zone GUID.
         newSystem.Zones = cloneZones

@@ -473,6 +473,8 @@ Public Class npoPTAC
             ' Every zone GUID of this system must be a key in the zones map, or the lookup throws.
             newZones.Add(zones(z.GUID))
         Next
+        newT.SetCoolCirc(CType(grps(coolCircField.RefrigerantGroup).Circuit, hcHeatPump))
+        newT.SetHeatCirc(CType(grps(heatCircField.HeatGroup).Circuit, npoHeating))
         newT.Zones = newZones
 
         For Each hcm As npoPTACMember In newT.Members

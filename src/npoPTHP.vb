@@ -399,6 +399,7 @@ Public Class npoPTHP
             ' throws.
             _zones.Add(zoneDict(zn.GUID))
         Next
+        sys.SetCirc(CType(grps(circField.RefrigerantGroup).Circuit, hcHeatPump))
         ' Assigning Zones creates one member per zone; each is then matched to this system's
         ' member for the same zone and given cloned components.
         sys.Zones = _zones

@@ -209,6 +209,13 @@ Public Class npoPackVAVPFP
     End Sub
 #End Region
 
+    Public Overrides Function Clone(ByVal zones As Dictionary(Of String, Zone), ByVal grps As Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
+        Dim sys As New npoPackVAVPFP
+        sys.SetCoolCirc(CType(grps(coolCircField.RefrigerantGroup).Circuit, hcHeatPump))
+        sys.SetHeatCirc(CType(grps(heatCircField), ElecGroup))
+        Return CloneInto(sys, zones, grps, dcs)
+    End Function
+
 #Region "Serialisation"
     ''' <summary>
     ''' Callbacks for SerialiseIndex, which hands back the object resolved from its saved index.
@@ -383,6 +390,13 @@ Public Class npoPackVAVReheat
         PropertyTransferStore = Nothing
     End Sub
 #End Region
+
+    Public Overrides Function Clone(ByVal zones As Dictionary(Of String, Zone), ByVal grps As Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
+        Dim sys As New npoPackVAVReheat
+        sys.SetCoolCirc(CType(grps(coolCircField.RefrigerantGroup).Circuit, hcHeatPump))
+        sys.SetHeatCirc(CType(grps(heatCircField.HeatGroup).Circuit, npoHeating))
+        Return CloneInto(sys, zones, grps, dcs)
+    End Function
 
 #Region "Serialisation"
     Public Sub SetCoolCirc(ByVal y As hcHeatPump)

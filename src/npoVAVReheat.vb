@@ -206,6 +206,13 @@ Public Class npoVAVReheat
         MyBase.PropertyTransferStore = Nothing
     End Sub
 
+    Public Overrides Function Clone(ByVal zones As Dictionary(Of String, Zone), ByVal grps As Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
+        Dim sys As New npoVAVReheat
+        sys.SetCoolCirc(CType(grps(coolCircField.CoolGroup).Circuit, npoCooling))
+        sys.SetHeatCirc(CType(grps(heatCircField.HeatGroup).Circuit, npoHeating))
+        Return CloneInto(sys, zones, grps, dcs)
+    End Function
+
     Public Sub SetCoolCirc(y As npoCooling)
         coolCircField = y
     End Sub

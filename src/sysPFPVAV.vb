@@ -1373,7 +1373,14 @@ Public Class sysPFPVAV
     End Sub
 
     Public Overrides Function Clone(ByVal zones As Dictionary(Of String, Zone), ByVal grps As Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
-        Dim sys As New sysPFPVAV()
+        Return CloneInto(New sysPFPVAV(), zones, grps, dcs)
+    End Function
+
+    ''' <summary>
+    ''' Copies this system into sys, a new system of its own type. A baseline subclass gives it
+    ''' with its circuits set, because its Zones setter sets its members up on them.
+    ''' </summary>
+    Protected Function CloneInto(ByVal sys As sysPFPVAV, ByVal zones As Dictionary(Of String, Zone), ByVal grps As Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
         sys.Description = Me.Description
         sys.Multiplicity = Me.Multiplicity
         sys.Name = Me.Name

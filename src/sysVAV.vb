@@ -1464,7 +1464,14 @@ Public Class sysVAV
     End Sub
 
     Public Overrides Function Clone(ByVal zoneMap As System.Collections.Generic.Dictionary(Of String, Zone), ByVal grps As System.Collections.Generic.Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As System.Collections.Generic.Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
-        Dim result As New sysVAV
+        Return CloneInto(New sysVAV, zoneMap, grps, dcs)
+    End Function
+
+    ''' <summary>
+    ''' Copies this system into result, a new system of its own type. A baseline subclass gives it
+    ''' with its circuits set, because its Zones setter sets its members up on them.
+    ''' </summary>
+    Protected Function CloneInto(ByVal result As sysVAV, ByVal zoneMap As System.Collections.Generic.Dictionary(Of String, Zone), ByVal grps As System.Collections.Generic.Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As System.Collections.Generic.Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
         result.Description = Me.Description
         result.Multiplicity = Me.Multiplicity
         result.Name = Me.Name
@@ -1500,8 +1507,9 @@ Public Class sysVAV
         ' Each new member is matched to its source branch by zone GUID. Radiator and damper are
         ' cloned, and the mapped zone is re-pointed at the clone.
         For Each smem As HVACSystemMember In result.Members
-            Dim mem As sysVAVMember = smem
-            Dim or_mem As sysVAVMember = Me.FindMemberByGUID(mem.Zone.GUID)
+            ' Object, since baseline 5 branches are npoPackVAVReheatMember (see Zones).
+            Dim mem As Object = smem
+            Dim or_mem As Object = Me.FindMemberByGUID(mem.Zone.GUID)
             mem.Description = or_mem.Description
             mem.Radiator = or_mem.Radiator.Clone(result, Nothing, dcs, grps)
             mem.Damper = or_mem.Damper.Clone(result, Nothing, dcs, grps)

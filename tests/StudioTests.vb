@@ -95,6 +95,49 @@ Public Class StudioTests
     End Sub
 
     ''' <summary>
+    ''' A studio's Finish stores its model through ExportTPDxModel, which saves a copy of it: the
+    ''' baseline systems come back of their own types, with their members, on the copy's plant.
+    ''' </summary>
+    <Test()> _
+    Public Sub ExportTPDxModelKeepsBaselineSystemsOnTheirPlant()
+        Dim model As New Model
+        model.ForceModel(LaunchClientType.NPOStudio)
+        Dim systems As HVACSystem() = {New npoPTAC(model), New npoPSZAC(model), New npoPackVAVReheat(model), New npoVAVPFP(model), New npoSystem9(model)}
+        For Each sys As HVACSystem In systems
+            Dim zones As New ObjectModel.Collection(Of Zone)
+            For Each name As String In {" east", " west"}
+                Dim z As New Zone(sys.TypeStr & name, 100, 30) With {.GUID = Guid.NewGuid().ToString()}
+                model.Zones.Add(z)
+                zones.Add(z)
+            Next
+            sys.Zones = zones
+            model.Systems.Add(sys)
+        Next
+        Dim file As String = Path.Combine(folder, "baseline.tpdx")
+        model.ExportTPDxModel(file, model)
+
+        tpdxGlobals.OpenProject(file)
+        Dim read As HVACSystem() = tpdxGlobals.TheProject.Systems.ToArray()
+        Dim plant As Plantroom = tpdxGlobals.TheProject.Plantroom
+        Assert.That(read.Select(Function(s) s.GetType()), [Is].EqualTo(systems.Select(Function(s) s.GetType())))
+        Assert.That(read.Select(Function(s) s.Members.Count), Has.All.EqualTo(2))
+        Assert.That(plant.Circuits.Select(Function(c) c.GetType()), [Is].EqualTo(model.Plantroom.Circuits.Select(Function(c) c.GetType())))
+        Dim ptac As npoPTAC = CType(read(0), npoPTAC)
+        Assert.That(plant.Circuits, Has.Member(ptac.CoolCircuit).And.Member(ptac.HeatCircuit))
+        Assert.That(CType(ptac.Members(1), npoPTACMember).CoolingCoil.RefrigerantGroup, [Is].SameAs(CType(ptac.CoolCircuit, hcHeatPump).RefrigerantGroup))
+        Dim pszac As npoPSZAC = CType(read(1), npoPSZAC)
+        Assert.That(plant.Circuits, Has.Member(pszac.CoolCircuit))
+        Assert.That(plant.FuelGroups, Has.Member(pszac.HeatCircuit))
+        Dim packaged As npoPackVAVReheat = CType(read(2), npoPackVAVReheat)
+        Assert.That(plant.Circuits, Has.Member(packaged.CoolingCircuit).And.Member(packaged.HeatingCircuit))
+        Dim pfp As npoVAVPFP = CType(read(3), npoVAVPFP)
+        Assert.That(plant.Circuits, Has.Member(pfp.CoolingCircuit))
+        Assert.That(plant.ElectricGroups, Has.Member(pfp.HeatingCircuit))
+        Assert.That(plant.FuelGroups, Has.Member(CType(read(4), npoSystem9).HeatFuel))
+        tpdxGlobals.CloseProject()
+    End Sub
+
+    ''' <summary>
     ''' The start command's studio given a project of the Systems wizard with an air-source heat
     ''' pump circuit, and Finish pressed on its first page: the host's Export call makes the model
     ''' it reads, and the project it writes back keeps the heat pump on its refrigerant group.
