@@ -5,7 +5,7 @@ Imports System.Resources
 Imports System.ComponentModel
 
 ''' <summary>
-''' Refrigerant group. It has no RegsObject, so Clone needs nothing beyond BaseClone.
+''' Refrigerant group. It has no RegsObject, so Clone adds only its cooling-only flag to BaseClone.
 ''' </summary>
 Public Class RefGroup
     Inherits BaseGroup
@@ -24,6 +24,7 @@ Public Class RefGroup
     Public Overrides Function Clone() As BaseGroup
         Dim d As New RefGroup
         BaseClone(d)
+        d.CoolingOnly = CoolingOnly
         Return d
     End Function
 

@@ -258,6 +258,7 @@ Public Class compCoolCoil
         coolCoil.Name = Me.Name
         coolCoil.HasSetpoint = Me.HasSetpoint
         coolCoil.DeltaT = Me.DeltaT
+        coolCoil.SizeFraction = Me.SizeFraction
         ' The parent is assigned before CoolGroup below, because the CoolGroup setter reads
         ' ParentObject under UKBRStudio.
         coolCoil.ParentObject = sys

@@ -379,6 +379,7 @@ Public Class compHeatCoil
         y.HasSetpoint = Me.HasSetpoint
         y.HasTargetTemp = Me.HasTargetTemp
         y.DeltaT = Me.DeltaT
+        y.SizeFraction = Me.SizeFraction
         ' ParentObject must be assigned before HeatingGroup below, because the HeatingGroup setter
         ' reads ParentObject under UKBRStudio.
         y.ParentObject = sys

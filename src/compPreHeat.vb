@@ -77,6 +77,7 @@ Public Class compPreHeat
         comp.HasSetpoint = Me.HasSetpoint
         comp.HasTargetTemp = Me.HasTargetTemp
         comp.DeltaT = Me.DeltaT
+        comp.SizeFraction = Me.SizeFraction
         ' Export reads IsAshrae from ParentObject, so a clone needs sys here before it is
         ' exported.
         comp.ParentObject = sys

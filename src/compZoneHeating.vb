@@ -130,6 +130,7 @@ Public Class compZoneHeating
         Dim newcomp As New compZoneHeating
         newcomp.GroupType = GroupType
         newcomp.Duty = Duty
+        newcomp.SizeFraction = SizeFraction
         ' The clone keeps the source GUID, so both objects carry the same identity.
         newcomp.GUID = GUID
         newcomp.Name = Name

@@ -168,6 +168,7 @@ Public Class hcHeatPump
     Public Overrides Function Clone(ByVal srcs As System.Collections.Generic.Dictionary(Of FuelSource, FuelSource), ByVal renews As System.Collections.Generic.Dictionary(Of Renewable, Renewable), ByVal grps As System.Collections.Generic.Dictionary(Of BaseGroup, BaseGroup)) As BaseCircuit
         Dim hcahp As New hcHeatPump()
         hcahp.Name = Name
+        hcahp.Locked = Locked
         ' grps must contain the source group, or the lookup throws.
         hcahp.RefrigerantGroup = grps(RefrigerantGroup)
         hcahp.HeatPump = HeatPump.Clone(Nothing, srcs, Nothing, Nothing)

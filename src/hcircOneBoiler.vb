@@ -172,6 +172,7 @@ Public Class hcircOneBoiler
         Dim tmp As hcircOneBoiler = CType(Activator.CreateInstance(Me.GetType), hcircOneBoiler)
         tmp.BRUKL_HVACMonitoring = BRUKL_HVACMonitoring
         tmp.Name = Name
+        tmp.Locked = Locked
         ' grps must map this circuit's group, or the lookup throws KeyNotFoundException.
         tmp.HeatGroup = grps(Me.HeatGroup)
         tmp.Boiler = DirectCast(Boiler.Clone(Nothing, srcs, Nothing, Nothing), compBoiler)

@@ -313,6 +313,7 @@ Public Class npoCooling
         new_ref.BRUKL_HVACMonitoring = Me.BRUKL_HVACMonitoring
         new_ref.Name = Me.Name
         new_ref.SystemType = Me.SystemType
+        new_ref.Locked = Me.Locked
         ' grps must contain this circuit's group, or the lookup throws.
         new_ref.CoolGroup = CType(grps(Me.CoolGroup), CoolGroup)
         new_ref.ChillerField = CType(Me.Chiller.Clone(Nothing, srcs, Nothing, Nothing), compWSChiller)

@@ -514,11 +514,6 @@ Public Class npoHeatingVentilation
         myClone.Name = Name
         myClone.GUID = GUID
         myClone.ExcludeFromExport = ExcludeFromExport
-        myClone.Exchanger = Exchanger.Clone(myClone, Nothing, dcs, grps)
-        myClone.HeatingCoil = HeatingCoil.Clone(myClone, Nothing, dcs, grps)
-        myClone.Optimiser = Optimiser.Clone(myClone, Nothing, dcs, grps)
-        myClone.PreHeatCoil = PreHeatCoil.Clone(myClone, Nothing, dcs, grps)
-        myClone.SupplyFan = SupplyFan.Clone(myClone, Nothing, dcs, grps)
         Dim newZones As New Collection(Of Zone)
         Dim myZone As Zone
         For Each myZone In Me.Zones
@@ -527,14 +522,24 @@ Public Class npoHeatingVentilation
         Next
         If heatFuelField IsNot Nothing Then myClone.SetHeatFuel(CType(grps(heatFuelField), FuelGroup))
         If heatElecField IsNot Nothing Then myClone.SetHeatElec(CType(grps(heatElecField), ElecGroup))
-        ' Assigning Zones builds the clone's members through the Zones setter.
+        ' Assigning Zones builds the clone's members through the Zones setter, which sets them up
+        ' with the defaults; the components copied after it keep this system's values.
         myClone.Zones = newZones
+        myClone.Exchanger = Exchanger.Clone(myClone, Nothing, dcs, grps)
+        myClone.HeatingCoil = HeatingCoil.Clone(myClone, Nothing, dcs, grps)
+        myClone.Optimiser = Optimiser.Clone(myClone, Nothing, dcs, grps)
+        myClone.PreHeatCoil = PreHeatCoil.Clone(myClone, Nothing, dcs, grps)
+        myClone.SupplyFan = SupplyFan.Clone(myClone, Nothing, dcs, grps)
+        myClone.InitComponents()
 
         For Each _mem As npoHeatingVentilationMember In myClone.Members
             ' Each new member is matched back to the original member by its zone GUID.
             Dim mem As npoHeatingVentilationMember = CType(Me.FindMemberByGUID(_mem.Zone.GUID), npoHeatingVentilationMember)
             _mem.Description = mem.Description
             _mem.InitComponents()
+            ' Reading ZoneHeating gives direct electric the current project's group, which is
+            ' still this one's, so the clone's own group goes back on.
+            If heatElecField IsNot Nothing Then _mem.ZoneHeating.Group = myClone.HeatElec
             _mem.HeatingCoil.ParentObject = myClone
             _mem.Zone.System = myClone
         Next

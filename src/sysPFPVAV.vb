@@ -1378,7 +1378,8 @@ Public Class sysPFPVAV
 
     ''' <summary>
     ''' Copies this system into sys, a new system of its own type. A baseline subclass gives it
-    ''' with its circuits set, because its Zones setter sets its members up on them.
+    ''' with its circuits set, since its Zones setter sets the members up on them with its
+    ''' defaults; the components are copied after that, so they keep this system's values.
     ''' </summary>
     Protected Function CloneInto(ByVal sys As sysPFPVAV, ByVal zones As Dictionary(Of String, Zone), ByVal grps As Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
         sys.Description = Me.Description
@@ -1388,6 +1389,16 @@ Public Class sysPFPVAV
         ' system.
         sys.GUID = Me.GUID
         sys.ExcludeFromExport = Me.ExcludeFromExport
+        Dim newZones As New Collections.ObjectModel.Collection(Of Zone)
+        For Each z As Zone In Me.Zones
+            ' Every served zone must be a key in the map, otherwise the lookup throws
+            ' KeyNotFoundException.
+            newZones.Add(zones(z.GUID))
+        Next
+        ' The Zones setter creates default members with an 8 ACH terminal fan. The loop below then
+        ' overwrites their parts with clones of the matching source member.
+        sys.Zones = newZones
+
         sys.ExtractFan = DirectCast(Me.ExtractFan.Clone(sys, Nothing, dcs, grps), compFan)
         sys.FreshAirFan = DirectCast(Me.FreshAirFan.Clone(sys, Nothing, dcs, grps), compFan)
         sys.Exchanger = DirectCast(Me.Exchanger.Clone(sys, Nothing, dcs, grps), compExchanger)
@@ -1398,16 +1409,6 @@ Public Class sysPFPVAV
         ' Must follow the property assignments. The constructor filled Components with its own
         ' default parts, and this rebuild swaps in the cloned ones.
         sys.InitComponents()
-
-        Dim newZones As New Collections.ObjectModel.Collection(Of Zone)
-        For Each z As Zone In Me.Zones
-            ' Every served zone must be a key in the map, otherwise the lookup throws
-            ' KeyNotFoundException.
-            newZones.Add(zones(z.GUID))
-        Next
-        ' The Zones setter creates default members with an 8 ACH terminal fan. The loop below then
-        ' overwrites their parts with clones of the matching source member.
-        sys.Zones = newZones
 
         Dim m As sysPFPVAVMember
         For Each m In sys.Members

@@ -1469,7 +1469,8 @@ Public Class sysVAV
 
     ''' <summary>
     ''' Copies this system into result, a new system of its own type. A baseline subclass gives it
-    ''' with its circuits set, because its Zones setter sets its members up on them.
+    ''' with its circuits set, since its Zones setter sets the members up on them with its
+    ''' defaults; the components are copied after that, so they keep this system's values.
     ''' </summary>
     Protected Function CloneInto(ByVal result As sysVAV, ByVal zoneMap As System.Collections.Generic.Dictionary(Of String, Zone), ByVal grps As System.Collections.Generic.Dictionary(Of BaseGroup, BaseGroup), ByVal dcs As System.Collections.Generic.Dictionary(Of DesignCondition, DesignCondition)) As HVACSystem
         result.Description = Me.Description
@@ -1479,6 +1480,16 @@ Public Class sysVAV
         result.GUID = Me.GUID
         result.ExcludeFromExport = Me.ExcludeFromExport
 
+
+        ' Now the zones
+        Dim z_ones As New System.Collections.ObjectModel.Collection(Of Zone)
+        For Each z As Zone In Zones
+            ' Every zone must have its GUID in zoneMap. A missing key throws KeyNotFoundException.
+            z_ones.Add(zoneMap(z.GUID))
+        Next
+        ' The Zones setter creates one fresh member per zone, bound to result. The loop below then
+        ' copies the per-branch settings onto them.
+        result.Zones = z_ones
 
         ' Component clones get the new system as owner and share the design-condition and group
         ' maps.
@@ -1493,16 +1504,6 @@ Public Class sysVAV
         ' Must follow the component assignments. The constructor already filled Components with
         ' default components, and this rebuilds the list from the clones.
         result.InitComponents()
-
-        ' Now the zones
-        Dim z_ones As New System.Collections.ObjectModel.Collection(Of Zone)
-        For Each z As Zone In Zones
-            ' Every zone must have its GUID in zoneMap. A missing key throws KeyNotFoundException.
-            z_ones.Add(zoneMap(z.GUID))
-        Next
-        ' The Zones setter creates one fresh member per zone, bound to result. The loop below then
-        ' copies the per-branch settings onto them.
-        result.Zones = z_ones
 
         ' Each new member is matched to its source branch by zone GUID. Radiator and damper are
         ' cloned, and the mapped zone is re-pointed at the clone.

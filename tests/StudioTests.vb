@@ -96,13 +96,14 @@ Public Class StudioTests
 
     ''' <summary>
     ''' A studio's Finish stores its model through ExportTPDxModel, which saves a copy of it: the
-    ''' baseline systems come back of their own types, with their members, on the copy's plant.
+    ''' baseline systems come back of their own types, with their members and edited values, on
+    ''' the copy's plant.
     ''' </summary>
     <Test()> _
     Public Sub ExportTPDxModelKeepsBaselineSystemsOnTheirPlant()
         Dim model As New Model
         model.ForceModel(LaunchClientType.NPOStudio)
-        Dim systems As HVACSystem() = {New npoPTAC(model), New npoPSZAC(model), New npoPackVAVReheat(model), New npoVAVPFP(model), New npoSystem9(model)}
+        Dim systems As HVACSystem() = {New npoPTAC(model), New npoPSZAC(model), New npoPackVAVReheat(model), New npoVAVPFP(model), New npoSystem9(model), New npoSystem10(model)}
         For Each sys As HVACSystem In systems
             Dim zones As New ObjectModel.Collection(Of Zone)
             For Each name As String In {" east", " west"}
@@ -113,6 +114,8 @@ Public Class StudioTests
             sys.Zones = zones
             model.Systems.Add(sys)
         Next
+        CType(systems(2), npoPackVAVReheat).Exchanger.SensibleEfficiency = 0.62
+        CType(systems(4), npoSystem9).SupplyFan.SFP = 0.99
         Dim file As String = Path.Combine(folder, "baseline.tpdx")
         model.ExportTPDxModel(file, model)
 
@@ -133,7 +136,13 @@ Public Class StudioTests
         Dim pfp As npoVAVPFP = CType(read(3), npoVAVPFP)
         Assert.That(plant.Circuits, Has.Member(pfp.CoolingCircuit))
         Assert.That(plant.ElectricGroups, Has.Member(pfp.HeatingCircuit))
-        Assert.That(plant.FuelGroups, Has.Member(CType(read(4), npoSystem9).HeatFuel))
+        Assert.That(packaged.Exchanger.SensibleEfficiency, [Is].EqualTo(0.62))
+        Dim system9 As npoSystem9 = CType(read(4), npoSystem9)
+        Assert.That(plant.FuelGroups, Has.Member(system9.HeatFuel))
+        Assert.That(system9.SupplyFan.SFP, [Is].EqualTo(0.99))
+        Assert.That(system9.SupplyFan.ParentObject, [Is].SameAs(system9))
+        ' Read from the member's list, as the design conditions page does, not through ZoneHeating.
+        Assert.That(plant.ElectricGroups, Has.Member(read(5).Members(0).Components.OfType(Of compZoneHeating)().Single().Group))
         tpdxGlobals.CloseProject()
     End Sub
 
