@@ -227,6 +227,7 @@ Public Class compWSChiller
         obj.Setpoint = Setpoint
         obj.SupplyTempReset = SupplyTempReset
         obj.MotorEfficiency = MotorEfficiency
+        If FuelSource IsNot Nothing Then obj.FuelSource = srcs(FuelSource)
         obj.EfficiencyProfile.Clear()
 
         ' Each point is copied into a new COPPoint so the clone does not share points with the

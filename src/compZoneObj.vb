@@ -115,13 +115,18 @@ Public ReadOnly Property DutyValue() As Double
                 node.SerialiseIndex(Of HeatGroup)("HeatGroup", tpdxGlobals.TheProject.Plantroom.HeatGroups, GroupField, AddressOf SetGroup)
             ElseIf TypeOf (GroupField) Is ElecGroup Then
                 node.SerialiseIndex(Of ElecGroup)("ElecGroup", tpdxGlobals.TheProject.Plantroom.ElectricGroups, GroupField, AddressOf SetGroup)
+            ElseIf TypeOf (GroupField) Is FuelGroup Then
+                node.SerialiseIndex(Of FuelGroup)("FuelGroup", tpdxGlobals.TheProject.Plantroom.FuelGroups, GroupField, AddressOf SetGroup)
             End If
         Else
-            ' On reading, the heat group is tried first. The electric key is read only if no heat
-            ' group was resolved, so GroupField must be Nothing when loading starts.
+            ' On reading, the heat group is tried first, then the electric and the fuel key, each
+            ' only if no group was resolved, so GroupField must be Nothing when loading starts.
             node.SerialiseIndex(Of HeatGroup)("HeatGroup", tpdxGlobals.TheProject.Plantroom.HeatGroups, GroupField, AddressOf SetGroup)
             If GroupField Is Nothing Then
                 node.SerialiseIndex(Of ElecGroup)("ElecGroup", tpdxGlobals.TheProject.Plantroom.ElectricGroups, GroupField, AddressOf SetGroup)
+            End If
+            If GroupField Is Nothing Then
+                node.SerialiseIndex(Of FuelGroup)("FuelGroup", tpdxGlobals.TheProject.Plantroom.FuelGroups, GroupField, AddressOf SetGroup)
             End If
         End If
         node.Serialise("SizeFraction", SizeFractionField)

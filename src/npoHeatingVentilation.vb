@@ -533,9 +533,12 @@ Public Class npoHeatingVentilation
         myClone.InitComponents()
 
         For Each _mem As npoHeatingVentilationMember In myClone.Members
-            ' Each new member is matched back to the original member by its zone GUID.
+            ' Each new member is matched back to the original member by its zone GUID, and takes
+            ' clones of its damper and zone heating.
             Dim mem As npoHeatingVentilationMember = CType(Me.FindMemberByGUID(_mem.Zone.GUID), npoHeatingVentilationMember)
             _mem.Description = mem.Description
+            _mem.Damper = CType(mem.Damper.Clone(myClone, Nothing, dcs, grps), compDamper)
+            _mem.ZoneHeating = CType(mem.ZoneHeating.Clone(myClone, Nothing, dcs, grps), compZoneHeating)
             _mem.InitComponents()
             ' Reading ZoneHeating gives direct electric the current project's group, which is
             ' still this one's, so the clone's own group goes back on.

@@ -111,6 +111,7 @@ Public Class ProjectFileTests
                 Assert.That(member.Parent, [Is].SameAs(read))
                 Assert.That(member.Components.Select(Function(c) c.ParentObject), Has.All.SameAs(member))
             Next
+            If TypeOf read Is npoSystem9 Then Assert.That(read.Members.Select(Function(m) m.Components.OfType(Of compZoneHeating)().Single().Group), Has.All.Not.Null.And.SameAs(CType(read, npoSystem9).HeatFuel))
         Next
     End Sub
 End Class

@@ -116,6 +116,10 @@ Public Class StudioTests
         Next
         CType(systems(2), npoPackVAVReheat).Exchanger.SensibleEfficiency = 0.62
         CType(systems(4), npoSystem9).SupplyFan.SFP = 0.99
+        CType(systems(4).Members(0), npoHeatingVentilationMember).ZoneHeating.SizeFraction = 1.15
+        Dim gas As New FuelSource(tpdxEnums.FuelType.NaturalGas) With {.Name = "Mains gas"}
+        model.Plantroom.FuelSources.Add(gas)
+        CType(CType(systems(3), npoVAVPFP).CoolingCircuit, npoCooling).Chiller.FuelSource = gas
         Dim file As String = Path.Combine(folder, "baseline.tpdx")
         model.ExportTPDxModel(file, model)
 
@@ -136,11 +140,13 @@ Public Class StudioTests
         Dim pfp As npoVAVPFP = CType(read(3), npoVAVPFP)
         Assert.That(plant.Circuits, Has.Member(pfp.CoolingCircuit))
         Assert.That(plant.ElectricGroups, Has.Member(pfp.HeatingCircuit))
+        Assert.That(plant.FuelSources, Has.Member(CType(pfp.CoolingCircuit, npoCooling).Chiller.FuelSource))
         Assert.That(packaged.Exchanger.SensibleEfficiency, [Is].EqualTo(0.62))
         Dim system9 As npoSystem9 = CType(read(4), npoSystem9)
         Assert.That(plant.FuelGroups, Has.Member(system9.HeatFuel))
         Assert.That(system9.SupplyFan.SFP, [Is].EqualTo(0.99))
         Assert.That(system9.SupplyFan.ParentObject, [Is].SameAs(system9))
+        Assert.That(CType(system9.Members(0), npoHeatingVentilationMember).ZoneHeating.SizeFraction, [Is].EqualTo(1.15))
         ' Read from the member's list, as the design conditions page does, not through ZoneHeating.
         Assert.That(plant.ElectricGroups, Has.Member(read(5).Members(0).Components.OfType(Of compZoneHeating)().Single().Group))
         tpdxGlobals.CloseProject()
