@@ -383,7 +383,7 @@ Public Class CustomFuelSource
     ''' </summary>
     Public Overrides Sub Export(ByVal ec As TPD.EnergyCentre)
         If AlreadyExported Then Return
-        Dim new_fs As TPD.FuelSource = ec.AddFuelSourceFromLib(TPDObject)
+        Dim new_fs As TPD.FuelSource = ec.AddFuelSourceFromLib(COMObject)
         EDSL.Controls.FileAccess.ClearCOMObject(TPDObject)
         ' GUID keeps the library identity used by the lookup, and ExportGUID holds the identity of
         ' the copy in the energy centre.
