@@ -20,7 +20,9 @@ Public Class PVEditor
         If edSvc IsNot Nothing Then
 
             'ShowDialog creates a modal dialog.
-            edSvc.ShowDialog(New frmPVEditor(value.profiles))
+            Using frm As New frmPVEditor(value.profiles)
+                edSvc.ShowDialog(frm)
+            End Using
 
         End If
 

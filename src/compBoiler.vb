@@ -576,7 +576,9 @@ Public Class BoilerEditor
         Dim svc As System.Windows.Forms.Design.IWindowsFormsEditorService = CType(provider.GetService(GetType(System.Windows.Forms.Design.IWindowsFormsEditorService)), System.Windows.Forms.Design.IWindowsFormsEditorService)
 
         If Not svc Is Nothing Then
-            svc.ShowDialog(New frmBoilerEditor(value.profiles))
+            Using frm As New frmBoilerEditor(value.profiles)
+                svc.ShowDialog(frm)
+            End Using
         End If
         Return value
     End Function

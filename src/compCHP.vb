@@ -498,7 +498,9 @@ Public Class CHPEditor
         Dim wfes As IWindowsFormsEditorService = provider.GetService(GetType(IWindowsFormsEditorService))
 
         If Not wfes Is Nothing Then
-            wfes.ShowDialog(New frmCHPEditor(value.profiles))
+            Using frm As New frmCHPEditor(value.profiles)
+                wfes.ShowDialog(frm)
+            End Using
         End If
         ' The same wrapper is returned, so any change made in the dialog has to reach the grid
         ' through the shared list.

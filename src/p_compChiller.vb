@@ -423,7 +423,9 @@ Public Class ChillerEditor
         If svc IsNot Nothing Then
             ' value is returned as is, so any change must be made by the dialog on the list it
             ' receives.
-            svc.ShowDialog(New frmChillerEditor(DirectCast(value.profiles, List(Of COPPoint))))
+            Using frm As New frmChillerEditor(DirectCast(value.profiles, List(Of COPPoint)))
+                svc.ShowDialog(frm)
+            End Using
         End If
         Return value
     End Function
@@ -572,7 +574,9 @@ Public Class ChillerProfileEditor
             ' value must expose a profiles member, as ChillerProfilesObject does, because it
             ' is read late-bound. The same value is returned, so changes must be made in place
             ' on the collection.
-            svc.ShowDialog(New frmChillerProfileEditor(DirectCast(value.profiles, Collection(Of compChillerProfile))))
+            Using frm As New frmChillerProfileEditor(DirectCast(value.profiles, Collection(Of compChillerProfile)))
+                svc.ShowDialog(frm)
+            End Using
         End If
         Return value
     End Function

@@ -954,11 +954,13 @@ Public Class pnlStageCoolCircs
             ' Try and load an existing profile - should have been created when the grid was populated
             Dim frmCEdit As New frmChillerProfileEditor(pgCircuit.SelectedGridItem.Value.profiles)
             frmCEdit.ShowDialog()
+            frmCEdit.Dispose()
         End If
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(compAbsChiller.AbsChillerProfilesObject) Then
             ' Try and load an existing profile - should have been created when the grid was populated
             Dim frmCEdit As New frmChillerEditor(pgCircuit.SelectedGridItem.Value.profiles)
             frmCEdit.ShowDialog()
+            frmCEdit.Dispose()
         End If
     End Sub
 

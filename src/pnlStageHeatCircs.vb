@@ -1259,10 +1259,12 @@ Public Class pnlStageHeatCircs
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(compBoiler.BoilerProfilesObject) Then
             Dim frmBoil As New frmBoilerEditor(CType(pgCircuit.SelectedGridItem.Value.profiles, Collections.ObjectModel.Collection(Of compBoilerProfile)))
             frmBoil.ShowDialog()
+            frmBoil.Dispose()
         End If
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(compCHP.CHPProfileObject) Then
             Dim frmBoil As New frmCHPEditor(CType(pgCircuit.SelectedGridItem.Value.profiles, List(Of EfficiencyPoint)))
             frmBoil.ShowDialog()
+            frmBoil.Dispose()
         End If
     End Sub
 

@@ -1001,6 +1001,7 @@ Imports EDSL.Controls.Tree
             Dim pv As New frmPVEditor(pgCircuit.SelectedGridItem.Value.profiles)
 
             pv.ShowDialog()
+            pv.Dispose()
         End If
 
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(Turbine.TurbineProfileObject) Then
@@ -1008,6 +1009,7 @@ Imports EDSL.Controls.Tree
             Dim pv As New frmTurbineEditor(pgCircuit.SelectedGridItem.Value.profiles)
 
             pv.ShowDialog()
+            pv.Dispose()
         End If
     End Sub
 
