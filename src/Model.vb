@@ -247,6 +247,9 @@ Public Class Model
         Next
         For Each rn As Renewable In Me.Plantroom.Renewables
             Dim newrn As Renewable = rn.Clone(fuelsourcedictionary)
+            If TypeOf rn Is PVPanel AndAlso CType(rn, PVPanel).DesignCondition IsNot Nothing Then
+                CType(newrn, PVPanel).DesignCondition = designconddictionary(CType(rn, PVPanel).DesignCondition)
+            End If
             renewdictionary.Add(rn, newrn)
             newModel.Plantroom.Renewables.Add(newrn)
         Next
