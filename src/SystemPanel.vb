@@ -406,6 +406,7 @@ Partial Public Class SystemPanel
 
                 Next
             End If
+            g.Dispose()
             ' Image changes only after every component has been drawn.
             Image = _imgSystem
             Refresh()
