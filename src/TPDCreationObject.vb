@@ -123,6 +123,7 @@ Imports System.Runtime.InteropServices
         Catch ex As Exception
 
             MsgBox(rm.GetString("LBL_FailedCreatingTPDFile"))
+            isCancelled = True
             Exit Sub
         End Try
 
@@ -208,6 +209,7 @@ Imports System.Runtime.InteropServices
 
         Catch ex As Exception
             MsgBox(String.Format(rm.GetString("FMT_FailedImportingTSDMessage"), ex.Message))
+            ReportProgress(MSG_COMPLETE, -1)
             Exit Sub
         End Try
 
@@ -237,7 +239,7 @@ Imports System.Runtime.InteropServices
             ReportProgress(MSG_DC, 0)
             'design condition
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -262,7 +264,7 @@ Imports System.Runtime.InteropServices
             ReportProgress(MSG_FUEL, 0)
             'fuel sources
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -293,7 +295,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -314,7 +316,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -338,7 +340,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -353,7 +355,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -365,7 +367,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -378,7 +380,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -391,7 +393,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -442,7 +444,7 @@ Imports System.Runtime.InteropServices
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -732,7 +734,7 @@ HVACContinues:
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -745,7 +747,7 @@ HVACContinues:
             Next
 
             If _genThread.CancellationPending Or isCancelled Then
-                FileAccess.ClearCOMObject(tpdDoc)
+                If (TPDxGlobals.LaunchClient <> tpdxEnums.LaunchClientType.Systems) Then FileAccess.ClearCOMObject(tpdDoc)
                 tpdDoc = Nothing
                 ReportProgress(MSG_COMPLETE, -1)
                 Exit Sub
@@ -773,6 +775,7 @@ HVACContinues:
         Catch ex As Exception
 
             MsgBox(String.Format(rm.GetString("FMT_FailedAtStepMsgErrorMsg"), stepFailedAt, ex.Message))
+            ReportProgress(MSG_COMPLETE, -1)
             Exit Sub
         End Try
 
