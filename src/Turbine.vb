@@ -243,9 +243,9 @@ Public Class Turbine
 		GUID = Turb.GUID
 		TPDObject = Turb
 
-		' The base efficiency is 1 with earlier modifiers removed. The profile is added to it as
+		' The base efficiency is 0 with earlier modifiers removed. The profile is added to it as
 		' an additive table keyed on the 10 m wind speed.
-		Turb.Efficiency.Value = 1 : Turb.Efficiency.ClearModifiers()
+		Turb.Efficiency.Value = 0 : Turb.Efficiency.ClearModifiers()
 		Dim Tbl As ProfileDataModifierTable = Turb.Efficiency.AddModifierTable()
 		Tbl.Multiplier = tpdProfileDataModifierMultiplier.tpdProfileDataModifierAdditive
 		Tbl.SetVariable(1, tpdProfileDataVariableType.tpdProfileVariableTenMMWindSpeed)
@@ -316,8 +316,9 @@ Public Class TurbineEditor
     Public Overrides Function EditValue(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal provider As System.IServiceProvider, ByVal value As Object) As Object
         Dim svc As IWindowsFormsEditorService = CType(provider.GetService(GetType(IWindowsFormsEditorService)), IWindowsFormsEditorService)
         If Not svc Is Nothing Then
-            Dim F As New frmTurbineEditor(value.profiles)
-            svc.ShowDialog(F)
+            Using F As New frmTurbineEditor(value.profiles)
+                svc.ShowDialog(F)
+            End Using
         End If
         Return value
     End Function

@@ -55,7 +55,11 @@ Public Class RenewablesPageTests
 
         Dim doc As New TPD.TPDDoc
         doc.Create(Path.Combine(folder, "plant.tpd"))
-        pv.Export(doc.EnergyCentre.AddPlantRoom(), New Drawing.Point(100, 100))
+        Dim room As TPD.PlantRoom = doc.EnergyCentre.AddPlantRoom()
+        pv.Export(room, New Drawing.Point(100, 100))
+        ' A turbine's efficiency profile is added to a base of 0.
+        Dim turbine As TPD.WindTurbine = CType(New Turbine().Export(room, New Drawing.Point(200, 100)), TPD.WindTurbine)
+        Assert.That(turbine.Efficiency.Value, [Is].EqualTo(0))
         doc.Save()
         doc.Close()
         Dim reopened As New TPD.TPDDoc
