@@ -494,7 +494,7 @@ Public Class compAirSourceHeatPump
             End If
         Else
             ash.CoolingCapacity.Type = TPD.tpdSizedVariable.tpdcvValue
-            ash.CoolingCapacity.Method = CType(CoolDutyField, TPD.tpdSizeMethod)
+            ash.CoolingCapacity.Value = CoolDutyField
             ash.CoolingPower.Value = CoolPowerField
             ash.HeatingCapacity.Value = HeatDutyField
             ash.HeatingPower.Value = HeatPowerField
