@@ -210,6 +210,7 @@ Public Class compBoiler
         Next
 
         co.GUID = GUID
+        co.MinTemp = MinTemp
         co.Setpoint = Setpoint
         co.SupplyTempReset = SupplyTempReset
 
