@@ -284,6 +284,7 @@ Public Class compChilledBeam
         ' Duty is copied as its display string, so -1 comes back as Sized. Under UKBRStudio the
         ' setter forces -1, so a fixed duty becomes Sized in the copy.
         o.Duty = Duty
+        o.SizeFraction = SizeFraction
 
         ' Dictionary lookup throws KeyNotFoundException unless dcs holds this condition as a key.
         ' The same holds for grps and CoolGroup below.
