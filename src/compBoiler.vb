@@ -193,9 +193,7 @@ Public Class compBoiler
         co.GroupType = GroupType
 
         co.DesignDeltaT = DesignDeltaT
-        ' Duty is copied via its display string, so the clone is subject to the same launch-client
-        ' rules as the setter.
-        co.Duty = Duty
+        co.DutyField = DutyField
         co.DesignPressureDrop = DesignPressureDrop
         co.ControlStrategy = ControlStrategy
 

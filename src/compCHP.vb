@@ -296,9 +296,7 @@ Public Property DesignPressureDrop() As Double
         Dim chp As New compCHP
         chp.Capacity = Capacity
         chp.DesignDeltaT = DesignDeltaT
-        ' This copy goes through the string property, so it is formatted and parsed again and
-        ' follows the launch-client rule above. Under UKBRStudio the copy always ends up sized.
-        chp.Duty = Duty
+        chp.DutyField = DutyField
         chp.DesignPressureDrop = DesignPressureDrop
         chp.Setpoint = Setpoint
         chp.HeatPowerRatio = HeatPowerRatio

@@ -281,9 +281,7 @@ Public Class compChilledBeam
         o.Type = Type
         o.InductionRatio = InductionRatio
         o.BypassFactor = BypassFactor
-        ' Duty is copied as its display string, so -1 comes back as Sized. Under UKBRStudio the
-        ' setter forces -1, so a fixed duty becomes Sized in the copy.
-        o.Duty = Duty
+        o.DutyField = DutyField
         o.SizeFraction = SizeFraction
 
         ' Dictionary lookup throws KeyNotFoundException unless dcs holds this condition as a key.

@@ -251,9 +251,9 @@ Public Class compCoolCoil
         coolCoil.BypassFactor = Me.BypassFactor
 
         coolCoil.GroupType = Me.GroupType
-        ' Duty is copied as its display string through the setter. The clone's duty therefore
-        ' depends on LaunchClient, and under UKBRStudio it always becomes sized.
-        coolCoil.Duty = Me.Duty
+        ' Duty is copied as its stored value, so the clone keeps the same sized or fixed duty
+        ' whatever the LaunchClient.
+        coolCoil.DutyField = Me.DutyField
         coolCoil.GUID = Me.GUID
         coolCoil.Name = Me.Name
         coolCoil.HasSetpoint = Me.HasSetpoint

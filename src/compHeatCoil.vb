@@ -370,9 +370,7 @@ Public Class compHeatCoil
         Dim y As New compHeatCoil
 
         y.GroupType = Me.GroupType
-        ' Duty is copied through its string form, so it goes back through the converter and the
-        ' client rules in the setter. Under UKBRStudio the copy is always sized.
-        y.Duty = Me.Duty
+        y.DutyField = Me.DutyField
         ' The clone keeps the same GUID until its own export overwrites it.
         y.GUID = Me.GUID
         y.Name = Me.Name

@@ -71,7 +71,7 @@ Public Class compPreHeat
         ' This copies through the getter, so under UKBRStudio the clone is stored as disabled.
         comp.Enabled = Me.Enabled
         comp.GroupType = Me.GroupType
-        comp.Duty = Duty
+        comp.DutyField = DutyField
         comp.GUID = Me.GUID
         comp.Name = Name
         comp.HasSetpoint = Me.HasSetpoint

@@ -219,9 +219,7 @@ Public Class compWSChiller
         obj.CapacityRight = CapacityRight
         obj.DesignDeltaTLeft = DesignDeltaTLeft
         obj.DesignDeltaTRight = DesignDeltaTRight
-        ' The duty is copied through its display string, so the launch-client rules apply. Under
-        ' UKBRStudio the clone is always sized.
-        obj.Duty = Duty
+        obj.DutyField = DutyField
         obj.DesignPressureDropLeft = DesignPressureDropLeft
         obj.DesignPressureDropRight = DesignPressureDropRight
         obj.Setpoint = Setpoint

@@ -220,9 +220,7 @@ Public Class compChiller
         ch.Name = Name
         ch.Capacity = Capacity
         ch.DesignDeltaT = Me.DesignDeltaT
-        ' Duty is copied through its text form and setter, not the raw field, so the copy
-        ' depends on LaunchClient. Under UKBRStudio it always becomes sized.
-        ch.Duty = Me.Duty
+        ch.DutyField = Me.DutyField
         ch.DesignPressureDrop = Me.DesignPressureDrop
         ch.Setpoint = Me.Setpoint
         ch.SupplyTempReset = Me.SupplyTempReset
