@@ -237,7 +237,7 @@ Public Class compDryCooler
                 End If
             Else
                 .MaxFlowRate.Type = eserver.tpdSizedVariable.tpdSizedVariableValue
-                .MaxFlowRate.Method = CType(CInt(MaxFlowRateField), eserver.tpdSizeMethod)
+                .MaxFlowRate.Value = MaxFlowRateField
             End If
             If Me.FuelSource IsNot Nothing Then
                 v.SetFuelSource(1, Me.FuelSource.TPDObject)
