@@ -377,6 +377,7 @@ Public Class compHeatCoil
         y.HasSetpoint = Me.HasSetpoint
         y.HasTargetTemp = Me.HasTargetTemp
         y.DeltaT = Me.DeltaT
+        y.TargetTemp = Me.TargetTemp
         y.SizeFraction = Me.SizeFraction
         ' ParentObject must be assigned before HeatingGroup below, because the HeatingGroup setter
         ' reads ParentObject under UKBRStudio.
