@@ -422,6 +422,8 @@ Public Class compOptimiser
         y.MaxFreshAir = Me.MaxFreshAir
         y.Setpoint = Me.Setpoint
         y.Behaviour = Me.Behaviour
+        y.Capacity = Me.Capacity
+        y.FlowType = Me.FlowType
         y.HighLimitShutoff = Me.HighLimitShutoff
 
 
