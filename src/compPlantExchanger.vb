@@ -172,10 +172,9 @@ Public Class compPlantExchanger
         comp.RightPort = Me.RightPort.Clone
         comp.Efficiency = Me.Efficiency
         comp.Bypass = Me.Bypass
-        comp.SetpointPosition = Me.SetpointPosition
-        ' If this exchanger has no bypass, the getter returns the unused label. It does not parse,
-        ' so the clone's stored setpoint becomes 0.
-        comp.Setpoint = Me.Setpoint
+        comp.SetpointPositionField = Me.SetpointPositionField
+        ' The stored setpoint is copied as is, whatever the getter would show without a bypass.
+        comp.SetpointField = Me.SetpointField
         comp.LeftPort.Parent = comp
         comp.RightPort.Parent = comp
         ' Return the clone
