@@ -149,6 +149,7 @@ Public Class compPump
 
     Public Overrides Function Clone(ByVal sys As HVACBase, ByVal srcs As System.Collections.Generic.Dictionary(Of FuelSource, FuelSource), ByVal dcs As System.Collections.Generic.Dictionary(Of DesignCondition, DesignCondition), ByVal grps As System.Collections.Generic.Dictionary(Of BaseGroup, BaseGroup)) As compBase
         Dim pump As New compPump
+        pump.Name = Me.Name
         pump.Capacity = Me.Capacity
         pump.GroupType = GroupType
         pump.DesignFlowRate = Me.DesignFlowRate
