@@ -207,12 +207,12 @@ Public Class frmCHPEditor
                 End If
             Next
             'IF THERE IS NO POINT FOR 0% THEN ADD ONE
-            If ParentField.First.X > 0 Then
+            If Not e.Cancel AndAlso ParentField.First.X > 0 Then
                 Dim val As Double = ParentField.First.Y
                 ParentField.Insert(0, New EfficiencyPoint(0, val))
             End If
             'IF THERE IS NO POINT FOR 100% THEN ADD ONE
-            If ParentField.Last.X < 100 Then
+            If Not e.Cancel AndAlso ParentField.Last.X < 100 Then
                 Dim val As Double = ParentField.Last.Y
                 ParentField.Add(New EfficiencyPoint(100, val))
             End If
