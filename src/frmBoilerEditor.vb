@@ -829,10 +829,8 @@ Public Class frmBoilerEditor
                 Return d.ToString
             End Get
             Set(ByVal val As String)
-                ' When the text does not parse, Double.TryParse sets its result to 0 and VB writes
-                ' that back through the ByRef property, so invalid input sets the capacity to 0.
-                ' FormClosing then rejects the zero capacity.
-                Double.TryParse(val, Boiler.Capacity)
+                Dim newcap As Double
+                If Double.TryParse(val, newcap) Then Boiler.Capacity = newcap
                 frm.SelectBoiler(frm.SelectedBoiler)
                 frm.InitCombination()
             End Set

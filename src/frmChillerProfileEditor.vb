@@ -255,8 +255,7 @@ Public Class frmChillerProfileEditor
             End Get
             Set(ByVal value As String)
                 Dim newcap As Double = Chiller.Capacity
-                Double.TryParse(value, newcap)
-                Chiller.Capacity = newcap
+                If Double.TryParse(value, newcap) Then Chiller.Capacity = newcap
 
                 frm.InitCombination()
             End Set
