@@ -297,13 +297,13 @@ Public Class frmHost
                 Dim extra As String = ""
 
                 'ensure file name is not already in use
-                Do While File.Exists(filepath.Replace(".tsd", extra & ".tpdx"))
+                Do While File.Exists(Strings.Replace(filepath, ".tsd", extra & ".tpdx", 1, -1, CompareMethod.Text))
                     appendNumber += 1
                     extra = "(" & appendNumber.ToString & ")"
                 Loop
                 ' Example: for C:\jobs\a.tsd, with a.tpdx and a(1).tpdx already present, the new
                 ' project is C:\jobs\a(2).tpdx.
-                tpdxFilePath = filepath.Replace(".tsd", extra & ".tpdx")
+                tpdxFilePath = Strings.Replace(filepath, ".tsd", extra & ".tpdx", 1, -1, CompareMethod.Text)
                 NewProject(tpdxFilePath)
 
             Else
@@ -482,9 +482,11 @@ Public Class frmHost
                                 systemsToAdd.Add(szone)
                             Else
                                 Dim zload As TPD.ZoneLoad = szone.GetZoneLoad(1)
-                                Dim myZone As Zone = zdict(zload.GUID)
-                                newModel.Zones.Remove(myZone)
-                                zdict.Remove(zload.GUID)
+                                If zdict.ContainsKey(zload.GUID) Then
+                                    Dim myZone As Zone = zdict(zload.GUID)
+                                    newModel.Zones.Remove(myZone)
+                                    zdict.Remove(zload.GUID)
+                                End If
                             End If
                         End While
 
@@ -497,6 +499,7 @@ Public Class frmHost
         'Configure system Zone (IDispatch problem workaround)
         For Each sysZone As TPD.SystemZone In systemsToAdd
             Dim zload As TPD.ZoneLoad = sysZone.GetZoneLoad(1)
+            If Not zdict.ContainsKey(zload.GUID) Then Continue For
             Dim myZone As Zone = zdict(zload.GUID)
             Dim tpdSys As TPD.System = sysZone.GetSystem
             'Remove unassigned zone group from zone
@@ -895,11 +898,13 @@ Public Class frmHost
                                     Dim doc As New TPD.TPDDoc
                                     'Use active project to update paths
                                     If activePath = TheProject.TPDFilePath Then
+                                        EDSL.Controls.FileAccess.ClearCOMObject(doc)
                                         doc = activeDoc
                                     Else
                                         'Open project at previous tpd path and change tsd path
                                         If Not doc.Open(TheProject.TPDFilePath) Then
                                             MsgBox(rm.GetString("STR_TPDFileCouldNotBeOpenedTSD"), MsgBoxStyle.Critical)
+                                            EDSL.Controls.FileAccess.ClearCOMObject(doc)
                                             Exit Sub
                                         End If
                                     End If
@@ -966,10 +971,12 @@ Public Class frmHost
                                     'use project document if active
                                     Dim prjdoc As New TPD.TPDDoc
                                     If activePath = TheProject.TPDFilePath Then
+                                        EDSL.Controls.FileAccess.ClearCOMObject(prjdoc)
                                         prjdoc = activeDoc
                                     Else
                                         If Not prjdoc.Open(TheProject.TPDFilePath) Then
                                             MsgBox(rm.GetString("STR_TPDFileCouldNotBeOpenedTBD"), MsgBoxStyle.Critical)
+                                            EDSL.Controls.FileAccess.ClearCOMObject(prjdoc)
                                             Exit Sub
                                         End If
                                     End If
@@ -1073,7 +1080,7 @@ Public Class frmHost
     Private Sub tsdImportThread_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles tsdImportThread.RunWorkerCompleted
         WizardForm1.UnlockControls()
         btnAddTSD.Enabled = True
-        If CType(e.Result, Boolean) Then
+        If e.Error Is Nothing AndAlso CType(e.Result, Boolean) Then
             progImport.Visible = False
             lblImport.Visible = False
         Else

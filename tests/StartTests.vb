@@ -128,13 +128,13 @@ Public Class StartTests
         host.dlgOpen.FileName = tsd
         closer.Start()
         press()
-        closer.Stop()
         Dim until As DateTime = DateTime.Now.AddSeconds(20)
         Do Until host.btnAddTSD.Enabled OrElse DateTime.Now > until
             Application.DoEvents()
             Threading.Thread.Sleep(10)
         Loop
         Application.DoEvents()
+        closer.Stop()
     End Sub
 
     <Test()> _
@@ -215,6 +215,23 @@ Public Class StartTests
         Assert.That(tpdxGlobals.TheProject.TSDs, [Is].EqualTo({tsd}))
         Assert.That(host.lvwTSD.Items.Count, [Is].EqualTo(1))
         Assert.That(tpdxGlobals.TheProject.Zones.Count, [Is].EqualTo(2))
+    End Sub
+
+    <Test()> _
+    Public Sub AnUpperCaseResultsFileMakesItsProjectAndOneThatFailsToImportIsReported()
+        Dim tsd As String = Path.Combine(folder, "SITE.TSD")
+        File.Move(WriteInputs(), tsd)
+        Dim bad As String = Path.Combine(folder, "annex.tsd")
+        File.WriteAllLines(bad, {"building site.tbd", "zonedata Z3"})
+        NewDocument()
+        host.Show()
+        PressNext()
+        AddTsd(tsd, AddressOf PressNext)
+        AddTsd(bad, AddressOf host.btnAddTSD.PerformClick)
+
+        Assert.That(tpdxGlobals.TheProjectPath, [Is].EqualTo(Path.Combine(folder, "SITE.tpdx")))
+        Assert.That(messages, [Is].EqualTo({rm.GetString("STR_ImportFailed") & ControlChars.NewLine & rm.GetString("STR_FixIssuesTSDAndRestart")}))
+        Assert.That(tpdxGlobals.TheProject.TSDs, [Is].EqualTo({tsd}))
     End Sub
 
     <Test()> _
