@@ -177,7 +177,7 @@ Public Class hcHeatPumpCT
         HeatPump.Name = String.Format(rm.GetString("FMT_NameHeatPump"), Name)
         Pump.Name = String.Format(rm.GetString("FMT_NamePump"), Name)
         ' Export components
-        Dim ct As TPD.CoolingTower = plnt.AddCoolingTower()
+        Dim ct As TPD.CoolingTower = CoolingTower.Export(plnt, True)
         Dim pmp As TPD.Pump = Pump.Export(plnt, True)
         Dim rfg As TPD.RefrigerantGroup = RefrigerantGroup.TPDObject
         Dim hp As TPD.HeatPump = HeatPump.Export(plnt, True)
@@ -206,6 +206,7 @@ Public Class hcHeatPumpCT
         hcahp.RefrigerantGroup = grps(RefrigerantGroup)
         hcahp.PumpField = Pump.Clone(Nothing, srcs, Nothing, Nothing)
         hcahp.HeatPump = HeatPump.Clone(Nothing, srcs, Nothing, Nothing)
+        hcahp.CoolingTower = CoolingTower.Clone(Nothing, srcs, Nothing, Nothing)
         ' Rebuilds the list from the cloned fields in place of the constructor's defaults.
         hcahp.InitComponents()
         ' This is set after the group because the setter writes that group's design pressure drop.
