@@ -63,12 +63,11 @@ Public Class hcircBoilerCHP2Port
             CHP.DesignPressureDrop = 25 'this should be used by the user
             HeatExchanger.RightPort.PressureDrop = 25
             Port.PressureDrop = 25
-            ' With the fixed drops this always gives (25 + 25 + 25) / 0.712, about 105.3, whatever
-            ' the length.
-            CHPPump.PeakPressure = (CHP.DesignPressureDrop + HeatExchanger.RightPort.PressureDrop + Port.PressureDrop) / 0.712
-
             ' Port2 is dereferenced here, so it must be assigned before CircuitLength is set.
             Port2.PressureDrop = 25
+            ' With the fixed drops this always gives (25 + 25 + 25 + 25) / 0.712, about 140.4, whatever
+            ' the length.
+            CHPPump.PeakPressure = (CHP.DesignPressureDrop + HeatExchanger.RightPort.PressureDrop + Port.PressureDrop + Port2.PressureDrop) / 0.712
         End Set
     End Property
     <OurCategoryAttribute("LBL_Circuit")> _
