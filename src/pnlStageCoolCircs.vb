@@ -18,6 +18,7 @@ Public Class pnlStageCoolCircs
     Dim bInit As Boolean = False
 
     Private rm As System.Resources.ResourceManager = My.Resources.Resources.ResourceManager
+    Private shownImage As Bitmap = Nothing
 
     Public Overrides Function Initialise() As Boolean
         ' Bad data is purged before the trees are built, so nodes are never made for it.
@@ -719,6 +720,8 @@ Public Class pnlStageCoolCircs
         If loadimage IsNot Nothing Then
             circPanel.SetSystemImage(loadimage)
             circPanel.Init()
+            If shownImage IsNot Nothing Then shownImage.Dispose()
+            shownImage = loadimage
         Else
             circPanel.Image = Nothing
             circPanel.Refresh()

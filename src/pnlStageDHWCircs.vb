@@ -31,6 +31,7 @@ Public Class pnlStageDHWCircs
     ''' </summary>
     Private bInit As Boolean = False
     Private rm As Resources.ResourceManager = My.Resources.ResourceManager
+    Private shownImage As Bitmap = Nothing
 
     ''' <summary>
     ''' Purges bad data and rebuilds both trees. Selects the first circuit only when nothing is
@@ -648,18 +649,23 @@ Public Class pnlStageDHWCircs
             ' "TPDx.hdcirc_chp_d.png". Types with no image name set find no resource stream and
             ' clear the picture.
             imageName = Me.GetType.Namespace & "." & imageName & ".png"
-            Dim imgStream As IO.Stream = Me.GetType.Assembly.GetManifestResourceStream(imageName)
-            If imgStream Is Nothing Then
-                Exit Try
-            Else
-                img = New Bitmap(imgStream)
-            End If
+            Using imgStream As IO.Stream = Me.GetType.Assembly.GetManifestResourceStream(imageName)
+                If imgStream Is Nothing Then
+                    Exit Try
+                Else
+                    Using srcImg As New Bitmap(imgStream)
+                        img = New Bitmap(srcImg)
+                    End Using
+                End If
+            End Using
         Catch ex As Exception
 
         End Try
         If img IsNot Nothing Then
             circPanel.SetSystemImage(img)
             circPanel.Init()
+            If shownImage IsNot Nothing Then shownImage.Dispose()
+            shownImage = img
         Else
             circPanel.Image = Nothing
             circPanel.Refresh()
@@ -827,10 +833,12 @@ Public Class pnlStageDHWCircs
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(compBoiler.BoilerProfilesObject) Then
             Dim frm As New frmBoilerEditor(pgCircuit.SelectedGridItem.Value.profiles)
             frm.ShowDialog()
+            frm.Dispose()
         End If
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(compCHP.CHPProfileObject) Then
             Dim frm As New frmCHPEditor(pgCircuit.SelectedGridItem.Value.profiles)
             frm.ShowDialog()
+            frm.Dispose()
         End If
     End Sub
 

@@ -19,6 +19,7 @@ Public Class pnlStageHeatCircs
     Dim bInit As Boolean = False
 
     Dim rm As ResourceManager = My.Resources.ResourceManager
+    Dim shownImage As Drawing.Bitmap = Nothing
 
     Public Overrides Function Initialise() As Boolean
 
@@ -847,6 +848,8 @@ Public Class pnlStageHeatCircs
 
             circPanel.SetSystemImage(g)
             circPanel.Init()
+            If shownImage IsNot Nothing Then shownImage.Dispose()
+            shownImage = g
         Else
             circPanel.Image = Nothing
             circPanel.Refresh()

@@ -158,6 +158,7 @@ Imports EDSL.Controls.Tree
     Private bInit As Boolean = False
 
     Private rm As Resources.ResourceManager = My.Resources.ResourceManager
+    Private shownImage As Bitmap = Nothing
 
     ''' <summary>
     ''' The project is purged and the trees rebuilt on every entry, then the first source is
@@ -960,6 +961,8 @@ Imports EDSL.Controls.Tree
         If img IsNot Nothing Then
             circPanel.SetSystemImage(img)
             circPanel.Init()
+            If shownImage IsNot Nothing Then shownImage.Dispose()
+            shownImage = img
         Else
             circPanel.Image = Nothing
             circPanel.Refresh()

@@ -62,6 +62,7 @@ Public Class pnlStageSystems
 #End Region
     Private WithEvents sysModel As New TreeModel
     Private rm As System.Resources.ResourceManager = My.Resources.ResourceManager
+    Private shownImage As Image = Nothing
 #Region " Windows Form Designer generated code "
 
     ''' <summary>
@@ -1111,11 +1112,14 @@ Public Class pnlStageSystems
         If Not node.IsSystem Then node = CType(node.Parent, SystemNode)
         Dim sys As SystemType = CType(node.Tag.Type, SystemType)
         Dim comps As New ObjectModel.Collection(Of SystemPanel.Component)
-        Me.imgSystem.SetSystemImage(GetSystemImage(sys))
+        Dim img As Image = GetSystemImage(sys)
+        Me.imgSystem.SetSystemImage(img)
         ' An empty component list is set before Init, so no hotspots from the previous system
         ' remain.
         Me.imgSystem.Components = comps
         Me.imgSystem.Init()
+        If shownImage IsNot Nothing Then shownImage.Dispose()
+        shownImage = img
         ' The sizing is chosen after the new image is set, because the choice depends on the
         ' image's size.
         FitImage()
