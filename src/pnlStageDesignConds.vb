@@ -106,7 +106,7 @@ Partial Public Class pnlStageDesignConds
         ' The index follows the order of the items added in the constructor: 0 none, 1 heating, 2
         ' cooling, 3 electrical, 4 renewable.
         Dim filter As Integer = combFilter.SelectedIndex
-        ' Electrical = filter 3 (also when no filter)
+        ' Electrical = filter 1 or filter 3 (also when no filter)
         ' Fuel groups = filter 1 (also when no filter)
         ' Heating groups = filter 1 (also when no filter)
         ' Cooling groups = filter 2 (also when no filter)
@@ -134,7 +134,7 @@ Partial Public Class pnlStageDesignConds
         Next
 
         Dim node As DesNode
-        If filter = 0 Or filter = 3 Then
+        If filter = 0 Or filter = 1 Or filter = 3 Then
             ' electric groups 
             Dim grp As ElecGroup
             For Each grp In tpdxGlobals.theProject.plantroom.ElectricGroups
@@ -346,8 +346,10 @@ Partial Public Class pnlStageDesignConds
                                             Exit Select
                                         Catch e As Exception
                                             cmp1.DesignCondition = Nothing
-                                            groups(cmp1.CoolGroup).Nodes.Add(node)
-                                            Exit Select
+                                            If Not cmp1.CoolGroup Is Nothing Then
+                                                groups(cmp1.CoolGroup).Nodes.Add(node)
+                                                Exit Select
+                                            End If
                                         End Try
                                     End If
                                     ' A sized coil that has no condition, no cool group and no
@@ -381,8 +383,10 @@ Partial Public Class pnlStageDesignConds
                                             Exit Select
                                         Catch e As Exception
                                             cmp2.DesignCondition = Nothing
-                                            groups(cmp2.Group).Nodes.Add(node)
-                                            Exit Select
+                                            If Not cmp2.Group Is Nothing Then
+                                                groups(cmp2.Group).Nodes.Add(node)
+                                                Exit Select
+                                            End If
                                         End Try
                                     End If
                                     If Not cmp2.Group Is Nothing Then
@@ -417,8 +421,10 @@ Partial Public Class pnlStageDesignConds
                                             Exit Select
                                         Catch e As Exception
                                             cmp3.DesignCondition = Nothing
-                                            groups(cmp3.HeatingGroup).Nodes.Add(node)
-                                            Exit Select
+                                            If Not cmp3.HeatingGroup Is Nothing Then
+                                                groups(cmp3.HeatingGroup).Nodes.Add(node)
+                                                Exit Select
+                                            End If
                                         End Try
                                     End If
                                     ' Precedence when more than one group is set: heating group,
@@ -449,8 +455,10 @@ Partial Public Class pnlStageDesignConds
                                             Exit Select
                                         Catch e As Exception
                                             cmp4.DesignCondition = Nothing
-                                            groups(cmp4.CoolGroup).Nodes.Add(node)
-                                            Exit Select
+                                            If Not cmp4.CoolGroup Is Nothing Then
+                                                groups(cmp4.CoolGroup).Nodes.Add(node)
+                                                Exit Select
+                                            End If
                                         End Try
                                     End If
                                     If Not cmp4.CoolGroup Is Nothing Then
@@ -492,8 +500,10 @@ Partial Public Class pnlStageDesignConds
                                                 Exit Select
                                             Catch e As Exception
                                                 cmp1.DesignCondition = Nothing
-                                                groups(cmp1.CoolGroup).Nodes.Add(node)
-                                                Exit Select
+                                                If Not cmp1.CoolGroup Is Nothing Then
+                                                    groups(cmp1.CoolGroup).Nodes.Add(node)
+                                                    Exit Select
+                                                End If
                                             End Try
                                         End If
                                         If Not cmp1.CoolGroup Is Nothing Then
@@ -522,8 +532,10 @@ Partial Public Class pnlStageDesignConds
                                                 Exit Select
                                             Catch e As Exception
                                                 cmp2.DesignCondition = Nothing
-                                                groups(cmp2.Group).Nodes.Add(node)
-                                                Exit Select
+                                                If Not cmp2.Group Is Nothing Then
+                                                    groups(cmp2.Group).Nodes.Add(node)
+                                                    Exit Select
+                                                End If
                                             End Try
                                         End If
                                         If Not cmp2.Group Is Nothing Then
@@ -562,8 +574,10 @@ Partial Public Class pnlStageDesignConds
                                                 Exit Select
                                             Catch e As Exception
                                                 cmp3.DesignCondition = Nothing
-                                                groups(cmp3.HeatingGroup).Nodes.Add(node)
-                                                Exit Select
+                                                If Not cmp3.HeatingGroup Is Nothing Then
+                                                    groups(cmp3.HeatingGroup).Nodes.Add(node)
+                                                    Exit Select
+                                                End If
                                             End Try
                                         End If
                                         ' Member coils use a different precedence: heating group,
@@ -598,8 +612,10 @@ Partial Public Class pnlStageDesignConds
                                                 Exit Select
                                             Catch e As Exception
                                                 cmp4.DesignCondition = Nothing
-                                                groups(cmp4.CoolGroup).Nodes.Add(node)
-                                                Exit Select
+                                                If Not cmp4.CoolGroup Is Nothing Then
+                                                    groups(cmp4.CoolGroup).Nodes.Add(node)
+                                                    Exit Select
+                                                End If
                                             End Try
                                         End If
                                         If Not cmp4.CoolGroup Is Nothing Then

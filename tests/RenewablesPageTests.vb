@@ -257,4 +257,18 @@ Public Class RenewablesPageTests
         Assert.That(condition.StartHour, [Is].EqualTo(31 * 24 + 1))
         Assert.That(condition.EndHour, [Is].EqualTo(59 * 24))
     End Sub
+    <Test()> _
+    Public Sub HeatingFilterListsACoilWhoseOnlyGroupIsElectric()
+        Dim cav As New sysCAVRooftop With {.Name = "AHU"}
+        tpdxGlobals.TheProject.Systems.Add(cav)
+        cav.AddZone(tpdxGlobals.TheProject.Zones(0))
+        Dim coil As compHeatCoil = CType(cav.Members(0), sysCAVRooftopMember).HeatingCoil
+        coil.ElecGroup = New ElecGroup With {.Name = "Panel heaters"}
+        tpdxGlobals.TheProject.Plantroom.ElectricGroups.Add(coil.ElecGroup)
+        Dim page As pnlStageDesignConds = OpenPage(Of pnlStageDesignConds)()
+        page.combFilter.SelectedIndex = 1
+
+        Dim row As TreeNodeAdv = page.tvwComponents.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is coil.ElecGroup)
+        Assert.That(row.Children.Select(Function(r) CType(r.Tag, Node).Tag), [Is].EqualTo({coil}))
+    End Sub
 End Class
