@@ -353,6 +353,19 @@ Public Class pnlStageExport
         End If
     End Sub
 
+    Private Declare Function RestoreWindowLong Lib "user32" Alias "SetWindowLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
+
+    Private Sub pnlStageExport_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If IsHooked Then
+            RestoreWindowLong(gHW, GWL_WNDPROC, lpPrevWndProc)
+            IsHooked = False
+        End If
+        If _control IsNot Nothing Then
+            _control.Dispose()
+            _control = Nothing
+        End If
+    End Sub
+
     Private Sub ItemDone()
         Dim node As SystemNode = tvwSystems.Root.Children(nodeIndex).Tag
         node.Image = imgsIcons.Images.Item("tick")
