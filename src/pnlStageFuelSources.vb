@@ -216,11 +216,13 @@ Partial Public Class pnlStageFuelSources
                 If fulgrp.FuelSource Is Nothing Then
                     If tpdxGlobals.LaunchClient = LaunchClientType.UKBRStudio Then
                         Dim src As FuelSource = Nothing
-                        ' There is no type filter and no Exit For, so the last source in the list
-                        ' is taken whatever its type. Natural Gas is created only when the
-                        ' plantroom has no sources at all.
+                        ' There is no Exit For, so if there are several natural gas sources the
+                        ' last one in the list wins. Natural Gas is created only when the
+                        ' plantroom has no natural gas source.
                         For Each nsrc As FuelSource In tpdxGlobals.TheProject.Plantroom.FuelSources
-                            src = nsrc
+                            If nsrc.Type = FuelType.NaturalGas Then
+                                src = nsrc
+                            End If
                         Next
                         If src Is Nothing Then
                             src = New FuelSource
