@@ -163,7 +163,7 @@ Public Class pnlStageSystems
             End If
         Next sys
         Me.tvwSystems.Model = sysModel
-        Me.tvwSystems.SelectedNode = Me.tvwSystems.Root.Children.Item(0)
+        If Me.tvwSystems.Root.Children.Count > 0 Then Me.tvwSystems.SelectedNode = Me.tvwSystems.Root.Children.Item(0)
     End Sub
 
     Private Sub tvwSystems_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tvwSystems.SelectionChanged
