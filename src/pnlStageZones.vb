@@ -148,6 +148,7 @@ Public Partial Class pnlStageZones
     Private zoneModelField As New TreeModel()
     Private systemModelField As New TreeModel()
     Private rm As System.Resources.ResourceManager = My.Resources.ResourceManager
+    Private draggingFromZones As Boolean = False
     ''' <summary>
     ''' Rebuilds both trees from TheProject and resets the drop mode to the first item. Exceptions
     ''' are written to the console and not passed on.
@@ -424,7 +425,12 @@ Public Partial Class pnlStageZones
             zoneNodes.Add(node.Tag)
 
         Next
-        tvwZones.DoDragDrop(zoneNodes, DragDropEffects.All)
+        draggingFromZones = True
+        Try
+            tvwZones.DoDragDrop(zoneNodes, DragDropEffects.All)
+        Finally
+            draggingFromZones = False
+        End Try
 
     End Sub
 
@@ -996,6 +1002,9 @@ Public Partial Class pnlStageZones
     ''' </summary>
     Private Sub tvwZones_DragDrop(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles tvwZones.DragDrop
         ' get the selected zones and remove those zones from the list
+        If draggingFromZones Then
+            Return
+        End If
 
         Dim data As Collection(Of ZoneNode) = GetSelectedZones()
 
