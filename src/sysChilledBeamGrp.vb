@@ -392,6 +392,7 @@ Public Class sysChilledBeamGrp
                 c2con.AddDayType(d)
                 HumSensor.AddDayType(d)
                 HumSensorSignal.AddDayType(d)
+                hc1.AddDayType(d)
             Next
 
             ' The group holds one damper and one zone. Its multiplicity makes a copy for each
