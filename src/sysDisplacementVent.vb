@@ -383,7 +383,7 @@ Public Class sysDisplacementVent
         cntProp2.AddNode(350, 190)
         coolCover.Band = 0.5
         coolCover.ControlType = TPD.tpdControlType.tpdThrottleExhaust
-        coolCover.Gradient = 0
+        coolCover.Gradient = 1
         coolCover.Max = 1
         coolCover.Min = 0
         coolCover.SensorArc1 = absSenArc2
