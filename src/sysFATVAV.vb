@@ -1035,7 +1035,8 @@ Public Class sysFATVAV
             cNotCool.AddDayType(dt)
             cMinHeat.AddDayType(dt)
             cMax.AddDayType(dt)
-            If Not Optimiser.Behaviour = MixingBoxType.MixingBox Then
+            If Not (LaunchClient = LaunchClientType.UKBRStudio And _
+                Optimiser.Behaviour = MixingBoxType.MixingBox) Then
                 cPassThrough.AddDayType(dt)
             End If
         Next
