@@ -647,8 +647,8 @@ Public Class sysFATVAV
                 ' Zone flow sizing takes the member's coil temperature differences. This is
                 ' skipped for UKBR Studio.
                 If mem.FreshAirFan.FanType = FanType.Sized Then
-                    sysZone.FlowRate.SizeValue1 = mem.HeatingCoil.DeltaT
-                    sysZone.FlowRate.SizeValue2 = mem.CoolingCoil.DeltaT
+                    zone2.FlowRate.SizeValue1 = mem.HeatingCoil.DeltaT
+                    zone2.FlowRate.SizeValue2 = mem.CoolingCoil.DeltaT
                 End If
             End If
         Next
@@ -1077,8 +1077,8 @@ Public Class sysFATVAV
             d3.MinimumFlowType = TPD.tpdFlowRateType.ftMinOpen
             sys.Multiplicity = mem.Multiplicity
             If mem.FreshAirFan.FanType = FanType.Sized Then
-                sysZone.FlowRate.SizeValue1 = mem.HeatingCoil.DeltaT
-                sysZone.FlowRate.SizeValue2 = mem.CoolingCoil.DeltaT
+                zone2.FlowRate.SizeValue1 = mem.HeatingCoil.DeltaT
+                zone2.FlowRate.SizeValue2 = mem.CoolingCoil.DeltaT
             End If
         Next
 

@@ -635,9 +635,9 @@ Public Overrides ReadOnly Property TypeStr() As String
             If smem.TerminalFan.FanType = tpdxEnums.FanType.Sized Then
                 ' Sized terminal fans take their design flow from the coils' design conditions.
                 ' Otherwise the design flow is the terminal fan's fixed rate.
-                zon.FlowRate.Method = TPD.tpdSizeFlowMethod.tpdSizeFlowMethod_SizedFlowrate
-                zon.FlowRate.SizeValue1 = smem.TerminalFan.SizingDeltaT
-                zon.FlowRate.SizeValue2 = smem.TerminalFan.SizingDeltaT
+                mzon.FlowRate.Method = TPD.tpdSizeFlowMethod.tpdSizeFlowMethod_SizedFlowrate
+                mzon.FlowRate.SizeValue1 = smem.TerminalFan.SizingDeltaT
+                mzon.FlowRate.SizeValue2 = smem.TerminalFan.SizingDeltaT
                 ' Design conditions are optional, and a coil without one adds nothing.
                 If smem.HeatingCoil.DesignCondition IsNot Nothing Then
                     fcu.DesignFlowRate.AddDesignCondition(smem.HeatingCoil.DesignCondition.TPDObject)

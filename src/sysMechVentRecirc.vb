@@ -424,8 +424,8 @@ Public Class sysMechVentRecirc
             ' multiplicity.
             sys.Multiplicity = member.Multiplicity
             If LaunchClient <> LaunchClientType.UKBRStudio AndAlso FreshAirFan.FanType = FanType.Sized Then
-                SysZone.FlowRate.SizeValue1 = HeatingCoil.DeltaT
-                SysZone.FlowRate.SizeValue2 = FreshAirFan.SizingDeltaT
+                memberZone.FlowRate.SizeValue1 = HeatingCoil.DeltaT
+                memberZone.FlowRate.SizeValue2 = FreshAirFan.SizingDeltaT
             End If
         Next
         ' UKBRStudio exports stop here and keep the default flow rate types.
