@@ -331,7 +331,7 @@ Public Class sysFancoilGrp
         CType(c3, TPD.IController).Min = 0
         CType(c3, TPD.IController).SensorArc1 = sArc8
         CType(c3, TPD.IController).SensorType = TPD.tpdSensorType.tpdSENSORCOMPSPTEMP
-        CType(c3, TPD.IController).SensorPresetType = TPD.tpdSensorPresetType.tpdSenPRSTHWS
+        CType(c3, TPD.IController).SensorPresetType = TPD.tpdSensorPresetType.tpdSenPRSTCHWS
         c10 = CType(sys, TPD.ISystem).AddController
         CType(c10, TPD.IController).SetPosition(660, 150)
         CType(c10, TPD.IController).AddControlArc(HC1)
@@ -344,7 +344,7 @@ Public Class sysFancoilGrp
         CType(c10, TPD.IController).Min = 0
         CType(c10, TPD.IController).SensorArc1 = sArc10
         CType(c10, TPD.IController).SensorType = TPD.tpdSensorType.tpdSENSORCOMPSPTEMP
-        CType(c10, TPD.IController).SensorPresetType = TPD.tpdSensorPresetType.tpdSenPRSTCHWS
+        CType(c10, TPD.IController).SensorPresetType = TPD.tpdSensorPresetType.tpdSenPRSTHWS
         c2 = CType(sys, TPD.ISystem).AddController
         CType(c2, TPD.IController).SetPosition(240, 60)
         ctrlarc = CType(c2, TPD.IController).AddControlArc(Ex)
@@ -435,8 +435,8 @@ Public Class sysFancoilGrp
             CType(fan3, TPD.IFan).Pressure = sm.TerminalFan.Pressure
             Dim ZE As TPD.SystemZone = sm.Zone.Export(CType(gp, TPD.IComponentGroup).GetComponent(2 + Me.Members.IndexOf(sm) * 7 + 2), False)
             If sm.FreshAirFan.FanType = tpdxEnums.FanType.Sized Then
-                CType(SZ1, TPD.ISystemZone).FlowRate.SizeValue1 = sm.TermHeatingCoil.DeltaT
-                CType(SZ1, TPD.ISystemZone).FlowRate.SizeValue2 = sm.TermCoolingCoil.DeltaT
+                CType(ZE, TPD.ISystemZone).FlowRate.SizeValue1 = sm.TermHeatingCoil.DeltaT
+                CType(ZE, TPD.ISystemZone).FlowRate.SizeValue2 = sm.TermCoolingCoil.DeltaT
             End If
             CType(sys, TPD.ISystem).Multiplicity = sm.Multiplicity
         Next
