@@ -535,8 +535,8 @@ Public Class sysFancoilHeatingOnly
 
             If varMem.TerminalFan.FanType = tpdxEnums.FanType.Sized Then
                 varEN3.DesignFlowType = TPD.tpdFlowRateType.tpdFlowRateTypeAtKneeOfCurve
-                varSZ.FlowRate.SizeValue1 = varMem.TerminalFan.SizingDeltaT
-                varSZ.FlowRate.SizeValue2 = varMem.TerminalFan.SizingDeltaT
+                varMemSZ.FlowRate.SizeValue1 = varMem.TerminalFan.SizingDeltaT
+                varMemSZ.FlowRate.SizeValue2 = varMem.TerminalFan.SizingDeltaT
             End If
             If varMem.FreshAirFan.FanType = tpdxEnums.FanType.Sized Then
                 varEN2.DesignFlowType = TPD.tpdFlowRateType.tpdFlowRateTypeFixedBHP
