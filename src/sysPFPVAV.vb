@@ -1263,15 +1263,15 @@ Public Class sysPFPVAV
                 c6.AddDayType(dt)
                 c1.AddDayType(dt)
             End If
-            ' The ASHRAE controllers exist only when IsAshrae is set. Reached through Export, cOpt
-            ' is created on every non-ASHRAE path, but it gets day types only when the behaviour
-            ' is not MixingBox.
+            ' The ASHRAE controllers exist only when IsAshrae is set. cOpt gets day types under
+            ' the same test that created it.
             If Me.IsAshrae Then
                 c14.AddDayType(dt)
                 c15.AddDayType(dt)
                 c13.AddDayType(dt)
                 c6a.AddDayType(dt)
-            ElseIf Me.Optimiser.Behaviour <> tpdxEnums.MixingBoxType.MixingBox Then
+            ElseIf Not (tpdxGlobals.LaunchClient = tpdxEnums.LaunchClientType.UKBRStudio And _
+                                Me.Optimiser.Behaviour = tpdxEnums.MixingBoxType.MixingBox) Then
                 cOpt.AddDayType(dt)
             End If
         Next
