@@ -1335,7 +1335,7 @@ Public Class sysVAV
                 c_high_limit_shutoff.AddDayType(dt)
                 c_ashrae_min.AddDayType(dt)
             Else
-                If Optimiser.Behaviour <> MixingBoxType.MixingBox Then
+                If Not (LaunchClient = LaunchClientType.UKBRStudio And Optimiser.Behaviour = MixingBoxType.MixingBox) Then
                     c_optimiser.AddDayType(dt)
                 End If
             End If
