@@ -350,8 +350,8 @@ Public Class sysVRFGrpMechVent
             ' For UKBRStudio the zone flow sizing values and the indoor position are left unset.
             If LaunchClient <> tpdxEnums.LaunchClientType.UKBRStudio Then
                 If m.Fan.FanType = tpdxEnums.FanType.Sized Then
-                    sysZone.FlowRate.SizeValue1 = m.Fan.SizingDeltaT
-                    sysZone.FlowRate.SizeValue2 = m.Fan.SizingDeltaT
+                    z.FlowRate.SizeValue1 = m.Fan.SizingDeltaT
+                    z.FlowRate.SizeValue2 = m.Fan.SizingDeltaT
                 End If
                 fcu.ZonePosition = TPD.tpdZoneComponentPosition.tpdIndoor
             End If
