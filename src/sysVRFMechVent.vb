@@ -80,8 +80,10 @@ Public Class sysVRFMechVent
                 mbr.Exchanger = FM.Exchanger.Clone(Me, Nothing, Nothing, Nothing)
                 mbr.TerminalFlowRate = FM.TerminalFlowRate
                 mbr.PreHeatCoil = FM.PreHeatCoil.Clone(Me, Nothing, Nothing, Nothing)
+                mbr.Fan = FM.Fan.Clone(Me, Nothing, Nothing, Nothing)
                 If FM.ExtractFan.ElecGroup IsNot Nothing Then mbr.ExtractFan.ElecGroup = FM.ExtractFan.ElecGroup
                 If FM.FreshAirFan.ElecGroup IsNot Nothing Then mbr.FreshAirFan.ElecGroup = FM.FreshAirFan.ElecGroup
+                If FM.Fan.ElecGroup IsNot Nothing Then mbr.Fan.ElecGroup = FM.Fan.ElecGroup
                 If FM.HeatingCoil.HeatingGroup IsNot Nothing Then mbr.HeatingCoil.HeatingGroup = FM.HeatingCoil.HeatingGroup
                 If FM.CoolingCoil.CoolGroup IsNot Nothing Then mbr.CoolingCoil.CoolGroup = FM.CoolingCoil.CoolGroup
                 If FM.PreHeatCoil.HeatingGroup IsNot Nothing Then mbr.PreHeatCoil.HeatingGroup = FM.PreHeatCoil.HeatingGroup
@@ -92,6 +94,7 @@ Public Class sysVRFMechVent
                 HC.ParentObject = Me
                 Dim CC As compCoolCoil = mbr.CoolingCoil
                 CC.ParentObject = Me
+                mbr.Fan.ParentObject = Me
                 Dim ZN As Zone = mbr.Zone
                 ZN.System = Me
             End If
