@@ -147,15 +147,27 @@ Module tpdxGlobals
         _thread.ReportProgress(3, rm.GetString("LBL_ImportingZones"))
         ' Zones must be imported before surfaces, because new surfaces look up their zone with
         ' ZoneByGUID. That lookup only finds zones that ImportZones has added to the project.
-        If ImportZones(tsdDoc, tbdDoc) = False Then Return False
+        If ImportZones(tsdDoc, tbdDoc) = False Then
+            EDSL.Controls.FileAccess.ClearCOMObject(tbdDoc)
+            EDSL.Controls.FileAccess.ClearCOMObject(tsdDoc)
+            Return False
+        End If
 
         'now deal with surfaces
         _thread.ReportProgress(4, rm.GetString("LBL_ImportingSurfaces"))
-        If ImportSurfaces(tsdDoc, tbdDoc) = False Then Return False
+        If ImportSurfaces(tsdDoc, tbdDoc) = False Then
+            EDSL.Controls.FileAccess.ClearCOMObject(tbdDoc)
+            EDSL.Controls.FileAccess.ClearCOMObject(tsdDoc)
+            Return False
+        End If
 
         'create design days for each of the files in the tbd file
         _thread.ReportProgress(5, rm.GetString("LBL_ImportingDesignDays"))
-        If ImportDesignDays(tbdDoc) = False Then Return False
+        If ImportDesignDays(tbdDoc) = False Then
+            EDSL.Controls.FileAccess.ClearCOMObject(tbdDoc)
+            EDSL.Controls.FileAccess.ClearCOMObject(tsdDoc)
+            Return False
+        End If
 
         'now finalize
         EDSL.Controls.FileAccess.ClearCOMObject(tbdDoc)
@@ -464,11 +476,12 @@ Module tpdxGlobals
             os.CreateObjectLibrary(strFileName, ExistingFileAction.Overwrite)
             os.Open(strFileName)
             ' Only a clone of the given model is stored. TheProject keeps its previous value, and
-            ' errors here produce no message.
+            ' errors here are shown in a message.
             os.Add(tpdxModel.Clone)
             SaveProject()
 
         Catch ex As Exception
+            MsgBox(String.Format(rm.GetString("FMT_ErrorNewingMessage"), ex.Message))
         End Try
     End Sub
 
@@ -484,9 +497,9 @@ Module tpdxGlobals
         Dim strFileName As String
 
         s = strPath
-        ' Only "/" separates parts. For example, "a/b/c.tpdx" gives "c.tpdx", but a path using
-        ' only backslashes is returned whole.
-        strParts = s.Split("/"c)
+        ' Both "/" and "\" separate parts. For example, "a/b/c.tpdx" gives "c.tpdx", and so
+        ' does "a\b\c.tpdx".
+        strParts = s.Split("/"c, "\"c)
         strFileName = strParts(strParts.Length - 1)
 
         Return strFileName
