@@ -1,4 +1,4 @@
-' Issue 9: the heating, cooling and DHW circuit pages (pnlStageHeatCircs, pnlStageCoolCircs, pnlStageDHWCircs) and the boiler editor driven through their own handlers inside frmHost's wizard.
+' The heating, cooling and DHW circuit pages (pnlStageHeatCircs, pnlStageCoolCircs, pnlStageDHWCircs) and the boiler editor driven through their own handlers inside frmHost's wizard.
 Imports System.IO
 Imports System.ComponentModel
 Imports System.Reflection

@@ -1,4 +1,4 @@
-' Export to the host document (jobs 13 and 4): the export page's Generate writes a project into a document through TPDCreationObject, and frmHost's DoTPDImport rebuilds a project from it.
+' Export to the host document: the export page's Generate writes a project into a document through TPDCreationObject, and frmHost's DoTPDImport rebuilds a project from it.
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection

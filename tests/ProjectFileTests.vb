@@ -1,4 +1,4 @@
-' Issue 5: the project file (.tpdx) made, saved and opened through tpdxGlobals, and frmHost.Export's zipped XML read back through XmlWrapperReader.
+' The project file (.tpdx) made, saved and opened through tpdxGlobals, and frmHost.Export's zipped XML read back through XmlWrapperReader.
 Imports System.IO
 Imports TPDx
 

@@ -1,4 +1,4 @@
-' Issue 10: the renewables, fuel sources and design conditions pages, and the PV and turbine profile editors, driven through their own handlers inside frmHost.
+' The renewables, fuel sources and design conditions pages, and the PV and turbine profile editors, driven through their own handlers inside frmHost.
 Imports System.IO
 Imports System.ComponentModel
 Imports System.Reflection

@@ -1,4 +1,4 @@
-' Issue 7: the start: frmHost launched on the host's document, its Next from the welcome page to the project type, a new project made from a results file through Add .tsd, and an existing project opened.
+' The start: frmHost launched on the host's document, its Next from the welcome page to the project type, a new project made from a results file through Add .tsd, and an existing project opened.
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms

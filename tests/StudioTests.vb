@@ -1,4 +1,4 @@
-' Issue 12: the studio clients: what the launch client a studio host hands in changes, the document a model writes itself through Model.CreateTPD, and the example's studio host on a Systems project.
+' The studio clients: what the launch client a studio host hands in changes, the document a model writes itself through Model.CreateTPD, and the example's studio host on a Systems project.
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Windows.Forms

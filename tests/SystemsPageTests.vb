@@ -1,4 +1,4 @@
-' Issue 8: the zone assignment page (pnlStageZones) and the air-side systems page (pnlStageSystems) driven through their own handlers inside frmHost's wizard.
+' The zone assignment page (pnlStageZones) and the air-side systems page (pnlStageSystems) driven through their own handlers inside frmHost's wizard.
 Imports System.IO
 Imports System.ComponentModel
 Imports System.Reflection
