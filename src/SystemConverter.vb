@@ -21,7 +21,6 @@ Public Class SystemConverter
         ' value must not be Nothing, because the type check below needs it.
         t = value.GetType
 
-        'CARBON40-742
         Dim hvacType As Boolean = False
         Dim pumpConfig As Boolean = False
         Dim demandControl As Boolean = False
@@ -34,7 +33,6 @@ Public Class SystemConverter
         Dim shellCore As Boolean = False
         Dim regsOKRange As Boolean = False
 
-        'CARBON54-286
         If tpdxGlobals.LaunchClient = tpdxEnums.LaunchClientType.UKBRStudio Then
 
             'We always show the out-of-range flag now - the default value is set automatically by Xpert depending on the Systen type
@@ -44,9 +42,9 @@ Public Class SystemConverter
             ' listed type matches no Case and keeps every flag False except regsOKRange.
             Select Case True
                 Case t Is GetType(sysOccupiedUnheatedMember)
-                    'RS-2141 - Pump Config does not apply to RIE systems. Treat the same as NVENT but without the heating stuff ...
-                    'CARBON54-78 - Pump Config (pumping options) now apply to System level, but not ventilation (only cooling)
-                    'CARBON54-141 - Removed Pump Config
+                    'Pump Config does not apply to RIE systems. Treat the same as NVENT but without the heating stuff ...
+                    'Pump Config (pumping options) now apply to System level, but not ventilation (only cooling)
+                    'Removed Pump Config
                     hvacType = True
                     pumpConfig = False
                     demandControl = False
@@ -78,7 +76,7 @@ Public Class SystemConverter
                     dhwType = True
                     fanType = False
                     shellCore = True
-                Case t Is GetType(sysExtractOnlyMember) 'CARBON54-36 - Extracct fan
+                Case t Is GetType(sysExtractOnlyMember) 'Extract fan
                     Dim eom As sysExtractOnlyMember = DirectCast(value, sysExtractOnlyMember)
                     Select Case eom.ZoneHeating.Type
                         Case rm.GetString("LBL_Radiator")
@@ -111,7 +109,7 @@ Public Class SystemConverter
                     t Is GetType(sysMixedModeMember), t Is GetType(sysChilledCeilingChilledBeamMember), t Is GetType(sysDisplacementVentMember)
                     hvacType = True
                     pumpConfig = True
-                    'CARBON54-294 - Show Automatically set after selecting a Zone Type
+                    'Show Automatically set after selecting a Zone Type
                     demandControl = True
                     airFlowReg = True
                     coolingType = True
@@ -146,7 +144,7 @@ Public Class SystemConverter
                 Case DemandControlType.EnhancedNaturalVentilation, DemandControlType.None
                     airFlowReg = False
                 Case DemandControlType.ControlGasSensor, DemandControlType.ControlOccupancySensor
-                    'RS-1320 - If DCV is ticked and DVC type is GO or OC, you need Air Flow Regulation -  woohooo :)
+                    'If DCV is ticked and DVC type is GO or OC, you need Air Flow Regulation -  woohooo :)
                     airFlowReg = True
             End Select
 
@@ -216,7 +214,6 @@ Public Class SystemConverter
                         newCol.Add(pd)
                     End If
 
-                    'CARBON54-416 
                 Case "Monitoring for out-of-range values"
                     If regsOKRange = True Then
                         newCol.Add(pd)
@@ -319,7 +316,7 @@ Public Class SystemConverter
                     newCol.Add(pd)
                 Case rm.GetString("LBL_Name")
                     newCol.Add(pd)
-                Case rm.GetString("LBL_ECVAV") ' RS-1332
+                Case rm.GetString("LBL_ECVAV")
                     newCol.Add(pd)
             End Select
         Next

@@ -312,7 +312,7 @@ Public Class hdcircBoiler1TankSHW
         Dim DayType As TPD.PlantDayType
         Dim SHWPumpCtlArc As TPD.PlantControlArc
 
-        ' TD-11 user override control for SHW pump
+        ' User override control for SHW pump
         Dim SHWChainArc As TPD.PlantControlArc
         Dim TWDHWArc As TPD.PlantControlArc
 
@@ -606,7 +606,7 @@ Public Class hdcircBoiler1TankSHW
         Next
 
         ' Create the heating demand results only (on the boiler)
-        ' TD-4 Back calculate to obtain the hourly results according to the heating split
+        ' Back calculate to obtain the hourly results according to the heating split
         ' also calculate the total heating annual energy to renormalise the boiler capacities
         Dim annualheating As Double = 0
 
@@ -627,7 +627,7 @@ Public Class hdcircBoiler1TankSHW
             boilers.Add(hdemand)
         Next
 
-        ' TD-9 Renormalise boiler capacities when boiler profiles specified
+        ' Renormalise boiler capacities when boiler profiles specified
         ' in TPDx but disabled in BRUKL...
         ' -------------------------------
         ' replace the boiler capacities accounting for smaller heat demand (can not be larger)

@@ -243,10 +243,8 @@ Public Class sysCAVReheat
     ''' </summary>
     Public Overrides Sub Export(ByVal doc As TPD.TPDDoc, ByVal plant As TPD.PlantRoom)
 
-        ' ITEM 5A
         ExtractFan.FlowRate = FreshAirFan.FlowRate
 
-        ' ITEM 20
         Optimiser.MaxFreshAir = FreshAirFan.FlowRate
 
         ' iRad ends as the lowest zone upper limit and iDamp as the highest zone lower limit. With

@@ -9,8 +9,8 @@ Public Class sysVRFMember
   Private FreshAirFlowRateField As Double = 0
   Private TerminalFlowRateField As Double = 0 ' L/s, if UseGivenTerminalFlowRate = true
   ' Variables for model-writing purposes
-  Private FAFanObject As TPD.Fan = Nothing ' t1912: we'll use these to set schedules on the terminal fan
-  Private ZoneField As Zone = Nothing ' t1916: TPD write is complicated. Store this here.
+  Private FAFanObject As TPD.Fan = Nothing ' We'll use these to set schedules on the terminal fan
+  Private ZoneField As Zone = Nothing ' TPD write is complicated. Store this here.
 
   Private rm As Resources.ResourceManager = My.Resources.ResourceManager
 
@@ -240,7 +240,7 @@ Public Class sysVRFMember
     node.Serialise("FreshAirFlowRate", FreshAirFlowRateField)
     node.Serialise("TerminalFlowRate", TerminalFlowRateField)
 
-    ' t2041: serialise from index instead of by value
+    ' Serialise from index instead of by value
     node.SerialiseIndex(Of Zone)("Zone", tpdxGlobals.TheProject.Zones, ZoneField, AddressOf SetZone)
 
     ' Post serialisation - initialise components
