@@ -58,7 +58,7 @@ Public Class sysVRFMember
 
       FanField = New compFan(Me, True, True, False)
       FanField.SFP = 0.6
-      FanField.FanType = tpdxEnums.FanType.Sized ' t1288: models are being written with blanks for fan assumptions.
+      FanField.FanType = tpdxEnums.FanType.Sized ' Models are being written with blanks for fan assumptions.
     End If
 
     ' Next, ensure Components list is populated with the coils and fan
@@ -74,10 +74,10 @@ Public Class sysVRFMember
   ''' </summary>
   Public Overrides Sub InitBRUKL()
     ' These assignments overwrite any compliance settings the member already had.
-    Me.HVACType.Type = Global.TPDx.hvacType.Smss ' t1128: set type to SMSS to ensure that component SIs aren't forced to NULL values
-    Me.PumpConfigType.Type = enumPumpConfig.CSP ' t1128: pipework is shown on model for fan coils
+    Me.HVACType.Type = Global.TPDx.hvacType.Smss ' Set type to SMSS to ensure that component SIs aren't forced to NULL values
+    Me.PumpConfigType.Type = enumPumpConfig.CSP ' Pipework is shown on model for fan coils
     Me.DemandControlType.Type = Global.TPDx.DemandControlType.None
-    Me.CoolingConfigType.Type = hvacTypeCooling.SmsaciVRF ' t1178: new DX option has been produced
+    Me.CoolingConfigType.Type = hvacTypeCooling.SmsaciVRF ' New DX option has been produced
     Me.DHWConfigType.Type = hvacTypeDHW.DFng
     Me.HeatingConfigType.Type = hvacTypeHeating.BNBNG
     Me.HeatSourceConfigType.Type = hvacHeatSource.LTHWb
@@ -192,7 +192,7 @@ Public Class sysVRFMember
     End Set
   End Property
 
-  ' t1546 required for use in VRF terminal FA fan
+  ' Required for use in VRF terminal FA fan
   <Browsable(True)>
   <OurDisplayName("LBL_TerminalFlowRate")>
   <OurCategory("LBL_Components")>
