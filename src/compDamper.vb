@@ -1,6 +1,4 @@
 Imports TPD
-Imports eserver = TPD
-Imports eframe = EDSL.Controls
 
 ''' <summary>
 ''' Damper component. Capacity is its only own value, and it is hidden from the grid.
@@ -63,12 +61,12 @@ Public Class compDamper
     End Function
 
     Public Overrides Function Export(ByVal schematic As Object, ByVal bAdd As Boolean) As Object
-        Dim v As eserver.Damper
+        Dim v As TPD.Damper
         If bAdd Then
             Dim sys As TPD.System = CType(schematic, TPD.System)
             v = sys.AddDamper
         Else
-            v = CType(schematic, eserver.Damper)
+            v = CType(schematic, TPD.Damper)
         End If
         ' Capacity is sent, with a value flow type, only for the UKBRStudio client. Every other
         ' client gets the pump design flow type and no capacity.

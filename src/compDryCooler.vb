@@ -1,5 +1,4 @@
 Imports TPD
-Imports eserver = TPD
 Imports System.ComponentModel
 Imports System.Drawing.Design
 Imports TasConv
@@ -230,13 +229,13 @@ Public Class compDryCooler
             ' That condition's TPDObject must be a DesignConditionLoad, or DirectCast throws
             ' InvalidCastException.
             If MaxFlowRateField = -1 Then
-                .MaxFlowRate.Type = eserver.tpdSizedVariable.tpdSizedVariableSized
+                .MaxFlowRate.Type = TPD.tpdSizedVariable.tpdSizedVariableSized
                 .MaxFlowRate.SizeFraction = SizeFractionField
                 If Me.DesignCondition IsNot Nothing Then
-                    .MaxFlowRate.AddDesignCondition(DirectCast(Me.DesignCondition.TPDObject, eserver.DesignConditionLoad))
+                    .MaxFlowRate.AddDesignCondition(DirectCast(Me.DesignCondition.TPDObject, TPD.DesignConditionLoad))
                 End If
             Else
-                .MaxFlowRate.Type = eserver.tpdSizedVariable.tpdSizedVariableValue
+                .MaxFlowRate.Type = TPD.tpdSizedVariable.tpdSizedVariableValue
                 .MaxFlowRate.Value = MaxFlowRateField
             End If
             If Me.FuelSource IsNot Nothing Then
