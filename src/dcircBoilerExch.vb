@@ -181,9 +181,9 @@ Public Class dcircBoilerExch
 
         ' Only the DHW type is carried to the new regulations object, which replaces the mapped
         ' group's RegsObject.
-        Dim origBRUKLHeatCirc As BRUKL_DHWCirc = Me.DHWGroup.RegsObject
+        Dim origBRUKLDHWCirc As BRUKL_DHWCirc = Me.DHWGroup.RegsObject
         Dim newReg As New BRUKL_DHWCirc
-        newReg.DHWType = New BRUKLDHWType(origBRUKLHeatCirc.DHWType.Type)
+        newReg.DHWType = New BRUKLDHWType(origBRUKLDHWCirc.DHWType.Type)
         result.DHWGroup.RegsObject = newReg
 
         Return result

@@ -129,11 +129,11 @@ Public Class dcircTank
         rv.Tank = CType(Tank.Clone(Nothing, srcs, Nothing, Nothing), compTank)
         rv.Pump = CType(Pump.Clone(Nothing, srcs, Nothing, Nothing), compPump)
         rv.CircuitLength = CircuitLength
-        Dim rbdg As BRUKL_DHWCirc = CType(DHWGroup.RegsObject, BRUKL_DHWCirc)
+        Dim srcRegs As BRUKL_DHWCirc = CType(DHWGroup.RegsObject, BRUKL_DHWCirc)
         ' A new regs object that copies only the DHW type.
-        Dim rbnd As New BRUKL_DHWCirc
-        rbnd.DHWType = New BRUKLDHWType(rbdg.DHWType.Type)
-        rv.DHWGroup.RegsObject = rbnd
+        Dim newRegs As New BRUKL_DHWCirc
+        newRegs.DHWType = New BRUKLDHWType(srcRegs.DHWType.Type)
+        rv.DHWGroup.RegsObject = newRegs
         Return rv
     End Function
     Sub SetDHWGroup(y As DHWGroup)

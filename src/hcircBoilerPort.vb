@@ -151,13 +151,13 @@ Public Class hcircBoilerPort
         ' Set after the group and components are assigned, because the setter writes their
         ' pressure drops.
         rv.CircuitLength = CircuitLength
-        Dim rbgh As BRUKL_HeatCirc = CType(HeatGroup.RegsObject, BRUKL_HeatCirc)
-        Dim rbnh As New BRUKL_HeatCirc
+        Dim srcRegs As BRUKL_HeatCirc = CType(HeatGroup.RegsObject, BRUKL_HeatCirc)
+        Dim newRegs As New BRUKL_HeatCirc
         ' The clone gets its own regs object, carrying only the source's heat source and heating
         ' types.
-        rbnh.HeatSource = New BRUKLHeatSource(rbgh.HeatSource.Type)
-        rbnh.HeatingType = New BRUKLHeatingType(rbgh.HeatingType.Type)
-        rv.HeatGroup.RegsObject = rbnh
+        newRegs.HeatSource = New BRUKLHeatSource(srcRegs.HeatSource.Type)
+        newRegs.HeatingType = New BRUKLHeatingType(srcRegs.HeatingType.Type)
+        rv.HeatGroup.RegsObject = newRegs
         Return rv
     End Function
     Public Overrides Sub Serialise(node As XmlWrapper)

@@ -146,24 +146,24 @@ Public Class hcircOneBoiler
         plnt.AddPipe(pacomp, 1, pa, 1)
 
 
-        Dim pxn3 As TPD.PlantController = plnt.AddController
+        Dim pumpController As TPD.PlantController = plnt.AddController
         ' The controller acts on the pump from a sensor on the heating group.
-        Dim pcc As TPD.PlantControlArc = pxn3.AddControlArc(paP)
-        Dim pasens As TPD.PlantSensorArc = pxn3.AddSensorArcToComponent(pacomp, 1)
-        pxn3.SetPosition(offset.X + 180, offset.Y + 110)
-        pxn3.Band = 0.1
-        pxn3.ControlType = 0
-        pxn3.Gradient = 1
-        pxn3.Max = 1
-        pxn3.Min = 0
-        pxn3.SensorArc1 = pasens
-        pxn3.SensorType = 10
-        pxn3.Setpoint = 0.2
+        Dim pcc As TPD.PlantControlArc = pumpController.AddControlArc(paP)
+        Dim pasens As TPD.PlantSensorArc = pumpController.AddSensorArcToComponent(pacomp, 1)
+        pumpController.SetPosition(offset.X + 180, offset.Y + 110)
+        pumpController.Band = 0.1
+        pumpController.ControlType = 0
+        pumpController.Gradient = 1
+        pumpController.Max = 1
+        pumpController.Min = 0
+        pumpController.SensorArc1 = pasens
+        pumpController.SensorType = 10
+        pumpController.Setpoint = 0.2
         Dim pdt As TPD.PlantDayType
         ' Day types are 1-based; adding all of them keeps the controller active on every day type.
         For i As Integer = 1 To plnt.GetEnergyCentre().GetCalendar().GetDayTypeCount()
             pdt = plnt.GetEnergyCentre().GetCalendar().GetDayType(i)
-            pxn3.AddDayType(pdt)
+            pumpController.AddDayType(pdt)
         Next
 
     End Sub

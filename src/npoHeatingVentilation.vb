@@ -22,7 +22,7 @@ Public Class npoHeatingVentilation
     Sub New(proj As Model)
         Me.New()
         'Get shared fuel group if it exists
-        Dim FoundOne As Boolean = True
+        Dim isFirst As Boolean = True
         ' Baseline 9 shares one fuel group across systems. Other types share an electric heating
         ' group with any baseline 6, 8 or 10 system.
         If Type = SystemType.sysBaseline9 Then
@@ -30,13 +30,13 @@ Public Class npoHeatingVentilation
             For Each hSys As HVACSystem In proj.Systems
                 If Not hSys Is Me And hSys.GetType Is GetType(npoSystem9) Then
                     'Found one - let's share it
-                    FoundOne = False
+                    isFirst = False
                     Dim myHHsys As npoHeatingVentilation = CType(hSys, npoHeatingVentilation)
                     heatFuelField = myHHsys.HeatFuel
                     Exit For
                 End If
             Next
-            If FoundOne Then
+            If isFirst Then
                 'We'ld better create a new fuel group if this is the first HH system
                 Dim hFuel As FuelGroup = New FuelGroup
                 heatFuelField = hFuel
@@ -50,7 +50,7 @@ Public Class npoHeatingVentilation
                                        hSys.Type = SystemType.sysBaseline10) Then
 
                     'Found one - Let's share it
-                    FoundOne = False
+                    isFirst = False
                     If hSys.Type = SystemType.sysBaseline6 Then
                         Dim mySys As npoPackVAVPFP = CType(hSys, npoPackVAVPFP)
                         heatElecField = mySys.HeatingCircuit
@@ -66,7 +66,7 @@ Public Class npoHeatingVentilation
                 End If
             Next
 
-            If FoundOne Then
+            If isFirst Then
                 'We'ld better create a new electric group if this is the first HH system
                 Dim hElec As New ElecGroup
                 hElec.Name = rm.GetString("LBL_ElectricalGroupDirectElectric")
@@ -619,18 +619,18 @@ Public Class npoHeatingVentilation
     ''' A group is removed only when no other system still uses it.
     ''' </summary>
     Public Overrides Sub ClearSystem(ByVal newType As tpdxEnums.SystemType)
-        Dim FoundOne As Boolean = True
+        Dim isLast As Boolean = True
         If Type = SystemType.sysBaseline9 Then
             'Get shared fuel group if it exists
             For Each hSys As HVACSystem In TheProject.Systems
                 If Not hSys Is Me And hSys.Type = SystemType.sysBaseline9 Then
                     'Found one - let's share it
-                    FoundOne = False
+                    isLast = False
                     Exit For
                 End If
             Next
             ' This is the last baseline 9 system, so its fuel group is removed.
-            If FoundOne Then
+            If isLast Then
                 'This is the only sys9 remove the 'common fuel group'
                 TheProject.Plantroom.FuelGroups.Remove(heatFuelField)
             End If
@@ -638,17 +638,17 @@ Public Class npoHeatingVentilation
             'Get shared electric group if it exists
             If newType = SystemType.sysBaseline6 Or newType = SystemType.sysBaseline8 Then
                 'Don't need to do anything - way more efficient than a while loop
-                FoundOne = False
+                isLast = False
             Else
                 For Each hSys As HVACSystem In TheProject.Systems
                     If Not hSys Is Me And (hSys.Type = SystemType.sysBaseline6 Or hSys.Type = SystemType.sysBaseline8 Or hSys.Type = SystemType.sysBaseline10) Then
                         'Found one - Let's share it
-                        FoundOne = False
+                        isLast = False
                         Exit For
                     End If
                 Next
             End If
-            If FoundOne Then
+            If isLast Then
                 'We'll remove the electric group
                 TheProject.Plantroom.ElectricGroups.Remove(heatElecField)
             End If

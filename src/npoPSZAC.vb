@@ -21,14 +21,14 @@ Public Class npoPSZAC
   ''' circuits of the first other npoPSZAC found.
   ''' </summary>
   Public Sub New(ByVal proj As Model)
-    Dim reverse As Boolean = True
+    Dim isFirst As Boolean = True
     Dim r1 As RefGroup = Nothing
     Dim f1 As FuelGroup = Nothing
     For Each SysObj As HVACSystem In proj.Systems
       ' Only an exact npoPSZAC counts here, while ClearSystem matches on Type = sysBaseline3.
       ' Keep the two tests in step if subclasses are added.
       If Not SysObj Is Me And SysObj.GetType Is GetType(npoPSZAC) Then
-        reverse = False
+        isFirst = False
         Dim SsObj As npoPSZAC = DirectCast(SysObj, npoPSZAC)
         coolCircField = DirectCast(SsObj.CoolCircuit, hcHeatPump)
         r1 = coolCircField.RefrigerantGroup
@@ -38,7 +38,7 @@ Public Class npoPSZAC
       End If
     Next
 
-    If reverse Then
+    If isFirst Then
       r1 = New RefGroup
       coolCircField = New hcHeatPump(r1)
       ' The heat pump is locked and serves only cooling. Heating comes from the shared fuel
@@ -190,14 +190,14 @@ Public Class npoPSZAC
   Public Overrides Sub ClearSystem(ByVal newType As tpdxEnums.SystemType)
     ' Shared plant objects are removed only when no other sysBaseline3 system is left, because
     ' every remaining one still points at the same circuit and fuel group.
-    Dim reverse As Boolean = True
+    Dim isLast As Boolean = True
     For Each SysObj As HVACSystem In tpdxGlobals.TheProject.Systems
       If Not SysObj Is Me And SysObj.Type = tpdxEnums.SystemType.sysBaseline3 Then
-        reverse = False
+        isLast = False
         Exit For
       End If
     Next
-    If reverse Then
+    If isLast Then
       tpdxGlobals.TheProject.Plantroom.FuelGroups.Remove(heatCircField)
       tpdxGlobals.TheProject.Plantroom.RefrigerantGroups.Remove(coolCircField.RefrigerantGroup)
       tpdxGlobals.TheProject.Plantroom.Circuits.Remove(coolCircField)

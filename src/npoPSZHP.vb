@@ -217,18 +217,18 @@ Public Class npoPSZHP
     Public Overrides Sub ClearSystem(ByVal newType As tpdxEnums.SystemType)
 
         '' Check that this is the last system of this type
-        Dim found As Boolean = True
+        Dim isLast As Boolean = True
 
         For Each sys As HVACSystem In TheProject.Systems
             ' The shared circuit and refrigerant group leave the plant room only when no other
             ' sysBaseline4 system remains, because the others still use them.
             If sys IsNot Me And sys.Type = SystemType.sysBaseline4 Then
-                found = False
+                isLast = False
                 Exit For
             End If
         Next
 
-        If found Then
+        If isLast Then
             TheProject.Plantroom.RefrigerantGroups.Remove(circField.RefrigerantGroup)
             TheProject.Plantroom.Circuits.Remove(circField)
         End If

@@ -33,12 +33,12 @@ Public Class npoPTAC
         ' This stays True only when no other npoPTAC exists, and then fresh circuits are built.
         ' Otherwise the first match's circuit objects are reused, so all such systems share one
         ' cooling and one heating circuit.
-        Dim bFoundCirc As Boolean = True
+        Dim isFirst As Boolean = True
         Dim g As RefGroup = Nothing
         Dim eRefGrp As HeatGroup = Nothing
         For Each s As HVACSystem In proj.Systems
             If Not s Is Me And GetType(npoPTAC) Is s.GetType Then
-                bFoundCirc = False
+                isFirst = False
                 Dim a As npoPTAC = CType(s, npoPTAC)
                 coolCircField = CType(a.CoolCircuit, hcHeatPump)
                 g = coolCircField.RefrigerantGroup
@@ -48,7 +48,7 @@ Public Class npoPTAC
             End If
         Next
 
-        If bFoundCirc Then
+        If isFirst Then
             g = New RefGroup
             coolCircField = New hcHeatPump(g)
             coolCircField.Locked = True

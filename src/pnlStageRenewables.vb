@@ -1009,10 +1009,10 @@ Imports EDSL.Controls.Tree
 
         If pgCircuit.SelectedGridItem.Value.GetType Is GetType(Turbine.TurbineProfileObject) Then
             'NB The item changed event is raised even before the edit button is clicked - it needs handled first!
-            Dim pv As New frmTurbineEditor(pgCircuit.SelectedGridItem.Value.profiles)
+            Dim turbineEditor As New frmTurbineEditor(pgCircuit.SelectedGridItem.Value.profiles)
 
-            pv.ShowDialog()
-            pv.Dispose()
+            turbineEditor.ShowDialog()
+            turbineEditor.Dispose()
         End If
     End Sub
 

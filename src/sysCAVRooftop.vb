@@ -161,12 +161,12 @@ Public Class sysCAVRooftop
             tpdSys.Name = TypeStr & " - " & cMember.Zone.Name
             ' Create plant components
             ' Sup1 and Fan3 are straight off the mixing box - always exist
-            Dim tpdDuct13 As TPD.Junction = tpdSys.AddJunction
-            Dim tpdDuct33 As TPD.Junction = tpdSys.AddJunction
+            Dim tpdJunction13 As TPD.Junction = tpdSys.AddJunction
+            Dim tpdJunction33 As TPD.Junction = tpdSys.AddJunction
             ' Calls with True take the TPD system and return a newly added component.
             ' ExportOther's per-member calls instead pass an existing group component with False.
             Dim tpdOpt As TPD.Optimiser = CType(cMember.Optimiser.Export(tpdSys, True), TPD.Optimiser)
-            Dim tpdDuct23 As TPD.Junction = tpdSys.AddJunction
+            Dim tpdJunction23 As TPD.Junction = tpdSys.AddJunction
 
             Dim tpdHc As TPD.HeatingCoil = CType(cMember.HeatingCoil.Export(tpdSys, True), TPD.HeatingCoil)
             Dim tpdCc As TPD.CoolingCoil = CType(cMember.CoolingCoil.Export(tpdSys, True), TPD.CoolingCoil)
@@ -183,10 +183,10 @@ Public Class sysCAVRooftop
             Dim tpdControllerRec As TPD.Controller = tpdSys.AddController
             Dim tpdControllerHrc As TPD.Controller = tpdSys.AddController
             ' Position plant components
-            tpdDuct13.SetPosition(100, 110)
-            tpdDuct33.SetPosition(100, 190)
+            tpdJunction13.SetPosition(100, 110)
+            tpdJunction33.SetPosition(100, 190)
             tpdOpt.SetPosition(260, 100)
-            tpdDuct23.SetPosition(260, 200)
+            tpdJunction23.SetPosition(260, 200)
             tpdHc.SetPosition(380, 100)
             tpdCc.SetPosition(330, 100)
             tpdHrc.SetPosition(160, 100)
@@ -203,17 +203,17 @@ Public Class sysCAVRooftop
             tpdControllerHrc.SetPosition(330, 190)
             ' Set any component directions
             tpdFanR.SetDirection(TPD.tpdDirection.dirLeft)
-            tpdDuct33.SetDirection(TPD.tpdDirection.dirLeft)
-            tpdDuct23.SetDirection(TPD.tpdDirection.dirRight)
+            tpdJunction33.SetDirection(TPD.tpdDirection.dirLeft)
+            tpdJunction23.SetDirection(TPD.tpdDirection.dirRight)
 
             ' Add preheat where necessary
             If cMember.PreHeatCoil.Enabled Then
                 Dim tpdPre As TPD.HeatingCoil = CType(cMember.PreHeatCoil.Export(tpdSys, True), TPD.HeatingCoil)
                 tpdPre.SetPosition(130, 100)
-                tpdSys.AddDuct(tpdDuct13, 1, tpdPre, 1)
+                tpdSys.AddDuct(tpdJunction13, 1, tpdPre, 1)
                 tpdSys.AddDuct(tpdPre, 1, tpdHrc, 1)
             Else
-                tpdSys.AddDuct(tpdDuct13, 1, tpdHrc, 1)
+                tpdSys.AddDuct(tpdJunction13, 1, tpdHrc, 1)
             End If
             tpdSys.AddDuct(tpdHrc, 1, tpdOpt, 1)
             tpdSys.AddDuct(tpdOpt, 1, tpdCc, 1)
@@ -222,11 +222,11 @@ Public Class sysCAVRooftop
             Dim tpdDn1 As TPD.Duct = tpdSys.AddDuct(tpdHc, 1, tpdFanS, 1)
             Dim tpdDn2 As TPD.Duct = tpdSys.AddDuct(tpdFanS, 1, tpdZone, 1)
             Dim tpdDn3 As TPD.Duct = tpdSys.AddDuct(tpdZone, 1, tpdFanR, 1)
-            Dim tpdDn4 As TPD.Duct = tpdSys.AddDuct(tpdFanR, 1, tpdDuct23, 1)
+            Dim tpdDn4 As TPD.Duct = tpdSys.AddDuct(tpdFanR, 1, tpdJunction23, 1)
             tpdDn4.AddNode(270, 250)
-            tpdSys.AddDuct(tpdDuct23, 1, tpdHrc, 2)
-            tpdSys.AddDuct(tpdDuct23, 1, tpdOpt, 2)
-            tpdSys.AddDuct(tpdHrc, 2, tpdDuct33, 1)
+            tpdSys.AddDuct(tpdJunction23, 1, tpdHrc, 2)
+            tpdSys.AddDuct(tpdJunction23, 1, tpdOpt, 2)
+            tpdSys.AddDuct(tpdHrc, 2, tpdJunction33, 1)
 
             ' Fudge ducts
             tpdDn3.AddNode(730, 110)
@@ -366,12 +366,12 @@ Public Class sysCAVRooftop
         ' Create plant components
         Dim m0 As sysCAVRooftopMember = CType(Members.Item(0), sysCAVRooftopMember)
         ' Sup1 and Fan3 are straight off the mixing box - always exist
-        Dim tpdDuct13 As TPD.Junction = tpdSys.AddJunction
-        Dim tpdDuct33 As TPD.Junction = tpdSys.AddJunction
+        Dim tpdJunction13 As TPD.Junction = tpdSys.AddJunction
+        Dim tpdJunction33 As TPD.Junction = tpdSys.AddJunction
         ' The optimiser and exchanger are exported from the first member. Later the optimiser is
         ' exported again per member into its group copy, but the exchanger is not.
         Dim tpdOpt As TPD.Optimiser = CType(m0.Optimiser.Export(tpdSys, True), TPD.Optimiser)
-        Dim tpdDuct23 As TPD.Junction = tpdSys.AddJunction
+        Dim tpdJunction23 As TPD.Junction = tpdSys.AddJunction
         ' The coils, fans and zone are added blank here. Their settings are written per member
         ' into the group copies after grouping.
         Dim tpdHc As TPD.HeatingCoil = tpdSys.AddHeatingCoil()
@@ -385,10 +385,10 @@ Public Class sysCAVRooftop
         Dim tpdControllerSpC As TPD.Controller = tpdSys.AddController
         Dim tpdControllerUp As TPD.Controller = tpdSys.AddController
         ' Position plant components
-        tpdDuct13.SetPosition(100, 110)
-        tpdDuct33.SetPosition(100, 190)
+        tpdJunction13.SetPosition(100, 110)
+        tpdJunction33.SetPosition(100, 190)
         tpdOpt.SetPosition(260, 100)
-        tpdDuct23.SetPosition(260, 200)
+        tpdJunction23.SetPosition(260, 200)
         tpdHc.SetPosition(380, 100)
         tpdCc.SetPosition(330, 100)
         tpdHrc.SetPosition(160, 100)
@@ -401,17 +401,17 @@ Public Class sysCAVRooftop
         tpdControllerUp.SetPosition(350, 40)
         ' Set any component directions
         tpdFanR.SetDirection(TPD.tpdDirection.dirLeft)
-        tpdDuct33.SetDirection(TPD.tpdDirection.dirLeft)
-        tpdDuct23.SetDirection(TPD.tpdDirection.dirRight)
+        tpdJunction33.SetDirection(TPD.tpdDirection.dirLeft)
+        tpdJunction23.SetDirection(TPD.tpdDirection.dirRight)
 
         ' Add preheat where necessary
         If m0.PreHeatCoil.Enabled Then
             tpdPre = CType(m0.PreHeatCoil.Export(tpdSys, True), TPD.HeatingCoil)
             tpdPre.SetPosition(130, 100)
-            tpdSys.AddDuct(tpdDuct13, 1, tpdPre, 1)
+            tpdSys.AddDuct(tpdJunction13, 1, tpdPre, 1)
             tpdSys.AddDuct(tpdPre, 1, tpdHrc, 1)
         Else
-            tpdSys.AddDuct(tpdDuct13, 1, tpdHrc, 1)
+            tpdSys.AddDuct(tpdJunction13, 1, tpdHrc, 1)
         End If
         tpdSys.AddDuct(tpdHrc, 1, tpdOpt, 1)
         tpdSys.AddDuct(tpdOpt, 1, tpdCc, 1)
@@ -420,11 +420,11 @@ Public Class sysCAVRooftop
         Dim tpdDn1 As TPD.Duct = tpdSys.AddDuct(tpdHc, 1, tpdFanS, 1)
         Dim tpdDn2 As TPD.Duct = tpdSys.AddDuct(tpdFanS, 1, tpdZone, 1)
         Dim tpdDn3 As TPD.Duct = tpdSys.AddDuct(tpdZone, 1, tpdFanR, 1)
-        Dim tpdDn4 As TPD.Duct = tpdSys.AddDuct(tpdFanR, 1, tpdDuct23, 1)
+        Dim tpdDn4 As TPD.Duct = tpdSys.AddDuct(tpdFanR, 1, tpdJunction23, 1)
         tpdDn4.AddNode(270, 250)
-        tpdSys.AddDuct(tpdDuct23, 1, tpdHrc, 2)
-        tpdSys.AddDuct(tpdDuct23, 1, tpdOpt, 2)
-        tpdSys.AddDuct(tpdHrc, 2, tpdDuct33, 1)
+        tpdSys.AddDuct(tpdJunction23, 1, tpdHrc, 2)
+        tpdSys.AddDuct(tpdJunction23, 1, tpdOpt, 2)
+        tpdSys.AddDuct(tpdHrc, 2, tpdJunction33, 1)
 
         ' Fudge ducts
         tpdDn3.AddNode(730, 110)
@@ -515,9 +515,9 @@ Public Class sysCAVRooftop
         ' 4, heating coil 5, cooling coil 6, supply fan 8, extract fan 9, zone 10). Keep both in
         ' step.
         Dim Comps(9) As TPD.SystemComponent
-        Comps(0) = tpdDuct13
-        Comps(1) = tpdDuct33
-        Comps(2) = tpdDuct23
+        Comps(0) = tpdJunction13
+        Comps(1) = tpdJunction33
+        Comps(2) = tpdJunction23
         Comps(3) = tpdOpt
         Comps(4) = tpdHc
         Comps(5) = tpdCc

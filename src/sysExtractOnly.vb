@@ -147,8 +147,8 @@ Public Class sysExtractOnly
         s.Name = TypeStr + " - " + Name
         s.Multiplicity = Multiplicity
 
-        Dim top As Integer = 0
-        Dim yuk As Integer = 50
+        Dim x As Integer = 0
+        Dim y As Integer = 50
 
         For Each member As sysExtractOnlyMember In Me.Members
 
@@ -162,20 +162,20 @@ Public Class sysExtractOnly
             Dim Zx As TPD.SystemZone = member.Zone.Export(s, True)
             ' Clears only the flag bit with value 4 and keeps all other bits.
             Zx.Flags = Zx.Flags And (Not 4)
-            Zx.SetPosition(top + 220, yuk)
-            Fx.SetPosition(top + 300, yuk + 10)
+            Zx.SetPosition(x + 220, y)
+            Fx.SetPosition(x + 300, y + 10)
 
-            Jx.SetPosition(top + 380, yuk + 10)
+            Jx.SetPosition(x + 380, y + 10)
 
             s.AddDuct(Zx, 1, Fx, 1)
             s.AddDuct(Fx, 1, Jx, 1)
 
             member.ZoneHeating.Export(Zx, True)
 
-            yuk = yuk + 100
-            If (yuk > 2400) Then
-                yuk = 50
-                top = top + 300
+            y = y + 100
+            If (y > 2400) Then
+                y = 50
+                x = x + 300
             End If
 
             If (LaunchClient <> tpdxEnums.LaunchClientType.UKBRStudio) Then
