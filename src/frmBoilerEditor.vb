@@ -401,12 +401,12 @@ Public Class frmBoilerEditor
         ' draw, so the parameter must be set on each viewer.
         Dim falseParam As Microsoft.Reporting.WinForms.ReportParameter = New Microsoft.Reporting.WinForms.ReportParameter("isEfficiency", CStr(False))
         '
-        Dim oListTurue As New List(Of Microsoft.Reporting.WinForms.ReportParameter)
+        Dim oListTrue As New List(Of Microsoft.Reporting.WinForms.ReportParameter)
         Dim oListFalse As New List(Of Microsoft.Reporting.WinForms.ReportParameter)
-        oListTurue.Add(trueParam)
+        oListTrue.Add(trueParam)
         oListFalse.Add(falseParam)
         '
-        rptGraph.LocalReport.SetParameters(oListTurue)
+        rptGraph.LocalReport.SetParameters(oListTrue)
         rptCO2.LocalReport.SetParameters(oListFalse)
 
         '

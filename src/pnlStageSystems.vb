@@ -1198,8 +1198,8 @@ Public Class pnlStageSystems
         Dim s As IO.Stream = Me.GetType().Assembly.GetManifestResourceStream(strName)
         ' GDI+ needs the source stream to stay open for the bitmap's lifetime, so s must not be
         ' disposed while the image is in use.
-        Dim AdedImage As New Bitmap(s)
-        Return AdedImage
+        Dim addedImage As New Bitmap(s)
+        Return addedImage
     End Function
 
 

@@ -1482,14 +1482,14 @@ Public Class sysVAV
 
 
         ' Now the zones
-        Dim z_ones As New System.Collections.ObjectModel.Collection(Of Zone)
+        Dim newZones As New System.Collections.ObjectModel.Collection(Of Zone)
         For Each z As Zone In Zones
             ' Every zone must have its GUID in zoneMap. A missing key throws KeyNotFoundException.
-            z_ones.Add(zoneMap(z.GUID))
+            newZones.Add(zoneMap(z.GUID))
         Next
         ' The Zones setter creates one fresh member per zone, bound to result. The loop below then
         ' copies the per-branch settings onto them.
-        result.Zones = z_ones
+        result.Zones = newZones
 
         ' Component clones get the new system as owner and share the design-condition and group
         ' maps.

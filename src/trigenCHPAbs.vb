@@ -648,10 +648,10 @@ Public Class trigenCHPAbs
 
         Dim annualboilheat As Double
         annualboilheat = 0
-        Dim Booilprofsheat As New Dictionary(Of compBoilerProfile, Double)
+        Dim Boilprofsheat As New Dictionary(Of compBoilerProfile, Double)
         For Each calarray As ResultContainer In BackupDemand1
             annualboilheat = annualboilheat + calarray.GetAnnualValue
-            Booilprofsheat.Add(DirectCast(calarray.Obj, compBoilerProfile), calarray.GetAnnualValue)
+            Boilprofsheat.Add(DirectCast(calarray.Obj, compBoilerProfile), calarray.GetAnnualValue)
 
             ' Heating backup demand is added to the output while it is summed.
             chpRes.Add(calarray)
@@ -737,7 +737,7 @@ Public Class trigenCHPAbs
 
             ' Every profile in BoilerProfiles must appear in the heating boiler's demand
             ' results, or this lookup throws.
-            If annualboilheat <> 0 Then annualval = Booilprofsheat(calprop) / annualconsHeat * 100
+            If annualboilheat <> 0 Then annualval = Boilprofsheat(calprop) / annualconsHeat * 100
 
             Dim nProp As compBoilerProfile = calprop.Copy
             nProp.Capacity = annualval
