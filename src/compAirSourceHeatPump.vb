@@ -154,7 +154,7 @@ Public Class compAirSourceHeatPump
             If Me.Sized Then
                 retVal = rm.GetString("LBL_Sized")
             Else
-                retVal = CStr(converter.GetStringByValue(HeatDutyField, 51, 0, -1))
+                retVal = converter.GetStringByValue(HeatDutyField, 51, 0, -1)
             End If
             Return retVal
         End Get
@@ -166,7 +166,7 @@ Public Class compAirSourceHeatPump
                 RemoveSizing()
             Else
                 'This is where the default numeric entry is allowed.
-                HeatDutyField = CDbl(converter.GetValueByString(Value, 51, -1, 0))
+                HeatDutyField = converter.GetValueByString(Value, 51, -1, 0)
                 ' Must run after the assignment. Otherwise a sentinel left in another field would
                 ' keep Sized True and hide the number just entered.
                 RemoveSizing()
@@ -289,7 +289,7 @@ Public Class compAirSourceHeatPump
             Return converter.GetStringByValue(StandbyPowerField, 51, 0, -1)
         End Get
         Set(ByVal Value As String)
-            StandbyPowerField = CDbl(converter.GetValueByString(Value, 51, -1, 0))
+            StandbyPowerField = converter.GetValueByString(Value, 51, -1, 0)
         End Set
     End Property
 
@@ -302,7 +302,7 @@ Public Class compAirSourceHeatPump
             If Me.Sized Then
                 retVal = rm.GetString("LBL_Sized")
             Else
-                retVal = CStr(converter.GetStringByValue(CoolDutyField, 51, 0, -1))
+                retVal = converter.GetStringByValue(CoolDutyField, 51, 0, -1)
             End If
             Return retVal
         End Get

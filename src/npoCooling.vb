@@ -221,11 +221,11 @@ Public Class npoCooling
         TowerPump.Name = String.Format(rm.GetString("FMT_NameCoolingTowerPump"), Me.Name)
 
         Dim grp1 As TPD.CoolingGroup = CType(CoolGroup.TPDObject, TPD.CoolingGroup)
-        Dim chlrpmp As TPD.Pump = CType(ChillerPump.Export(CType(plnt, Object), True), TPD.Pump)
-        Dim chlr1 As TPD.WaterSourceChiller = CType(Chiller.Export((CType(plnt, Object)), True), TPD.WaterSourceChiller)
+        Dim chlrpmp As TPD.Pump = CType(ChillerPump.Export(plnt, True), TPD.Pump)
+        Dim chlr1 As TPD.WaterSourceChiller = CType(Chiller.Export(plnt, True), TPD.WaterSourceChiller)
 
-        Dim ctpump As TPD.Pump = CType(TowerPump.Export(CType(plnt, Object), True), TPD.Pump)
-        Dim cltwr As TPD.CoolingTower = CType(CoolingTower.Export((CType(plnt, Object)), True), TPD.CoolingTower)
+        Dim ctpump As TPD.Pump = CType(TowerPump.Export(plnt, True), TPD.Pump)
+        Dim cltwr As TPD.CoolingTower = CType(CoolingTower.Export(plnt, True), TPD.CoolingTower)
 
         ' Types 1 to 6, and any unlisted value including -1, keep the component defaults.
         Select Case SystemType

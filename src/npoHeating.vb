@@ -39,8 +39,8 @@ Public Class npoHeating
         ' Requires HeatGroup and its TPDObject to exist already, because the group is not exported
         ' here.
         Dim grp1 As TPD.HeatingGroup = CType(HeatGroup.TPDObject, TPD.HeatingGroup)
-        Dim hpump1 As TPD.Pump = CType(Pump.Export(CType(plnt, Object), True), TPD.Pump)
-        Dim hblr1 As TPD.MultiBoiler = CType(Boiler.Export(CType(plnt, Object), True), TPD.MultiBoiler)
+        Dim hpump1 As TPD.Pump = CType(Pump.Export(plnt, True), TPD.Pump)
+        Dim hblr1 As TPD.MultiBoiler = CType(Boiler.Export(plnt, True), TPD.MultiBoiler)
 
         Select Case SystemType
             Case 1, 5, 7 'from M6.66, seemed like major differences between 1,2,3,4, nov2011

@@ -75,8 +75,8 @@ Public Class npoHeatingVentilation
             End If
 
             ' Only the electric branch assigns the group to the system-level coils.
-            HeatingCoil.ElecGroup = CType(heatElecField, ElecGroup)
-            PreHeatCoil.ElecGroup = CType(heatElecField, ElecGroup)
+            HeatingCoil.ElecGroup = heatElecField
+            PreHeatCoil.ElecGroup = heatElecField
         End If
 
     End Sub

@@ -354,8 +354,8 @@ Public Class npoPTAC
             s.AddDuct(jn3, 1, exch, 2)
             s.AddDuct(jn3, 1, opt, 2)
             s.AddDuct(exch, 2, jn2, 1)
-            CType(locDuctOpt, TPD.Duct).AddNode(730, 110)
-            CType(locDuctOpt, TPD.Duct).AddNode(730, 260)
+            locDuctOpt.AddNode(730, 110)
+            locDuctOpt.AddNode(730, 260)
 
             'CA's and SA's
             Dim caOpt As TPD.ControlArc

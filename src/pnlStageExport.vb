@@ -255,7 +255,7 @@ Public Class pnlStageExport
         Select Case uMsg
 
             Case 1126
-                Select Case CInt(wParam)
+                Select Case wParam
                     Case 0
                     Case 1
                     Case 2
@@ -276,7 +276,7 @@ Public Class pnlStageExport
                 End Select
 
             Case 1337
-                Select Case CInt(wParam)
+                Select Case wParam
                     Case 1000
 
                     Case 1001

@@ -32,10 +32,10 @@ Public Class sysFancoilHeatingOnlyMember
 
     Private Sub Init(ByVal bNotional As Boolean)
         ExchangerField = New compExchanger
-        FreshAirFanField = New compFan(CType(Me, HVACBase), False, True, True)
-        ExtractFanField = New compFan(CType(Me, HVACBase), False, True, True)
-        TerminalFanField = New compFan(CType(Me, HVACBase), False, True, False)
-        HeatingCoilField = New compHeatCoil(CType(Me, HVACBase))
+        FreshAirFanField = New compFan(Me, False, True, True)
+        ExtractFanField = New compFan(Me, False, True, True)
+        TerminalFanField = New compFan(Me, False, True, False)
+        HeatingCoilField = New compHeatCoil(Me)
 
         ExchangerField.Name = rm.GetString("LBL_Exchanger")
         FreshAirFanField.Name = rm.GetString("LBL_FreshAirFan")

@@ -831,8 +831,8 @@ Public Class sysVAV
         Else
             ' With an unsized optimiser, both fans take the optimiser's minimum fresh-air rate as
             ' their minimum flow.
-            CType((CType(freshfan.MinimumFlowRate, TPD.ISizedFlowVariable)), TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
-            CType((CType(extract_fan.MinimumFlowRate, TPD.ISizedFlowVariable)), TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
+            CType(freshfan.MinimumFlowRate, TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
+            CType(extract_fan.MinimumFlowRate, TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
         End If
         ' A sized supply fan makes both fans and the optimiser take design flow from the attached
         ' zones.
@@ -1451,8 +1451,8 @@ Public Class sysVAV
             freshfan.MinimumFlowType = TPD.tpdFlowRateType.tpdFRT_PCDESIGN
             extract_fan.MinimumFlowType = TPD.tpdFlowRateType.tpdFRT_PCDESIGN
         Else
-            CType((CType(freshfan.MinimumFlowRate, TPD.ISizedFlowVariable)), TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
-            CType((CType(extract_fan.MinimumFlowRate, TPD.ISizedFlowVariable)), TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
+            CType(freshfan.MinimumFlowRate, TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
+            CType(extract_fan.MinimumFlowRate, TPD.ISizedFlowVariable).Value = CType(CType(op, TPD.IOptimiser).MinFreshAirRate, TPD.ISizedFlowVariable).Value
         End If
         If FreshAirFan.FanType = FanType.Sized Then
             freshfan.DesignFlowType = TPD.tpdFlowRateType.tpdFRT_ATTACHED_ZONES
