@@ -277,47 +277,47 @@ Public Class pnlStageExport
 
             Case 1337
                 Select Case wParam
-                    Case 1000
+                    Case TPDCreationObject.MSG_STARTING
 
-                    Case 1001
+                    Case TPDCreationObject.MSG_FILECREATED
                         ItemDone()
 
-                    Case 1002
+                    Case TPDCreationObject.MSG_IMPORTINGTSD
 
-                    Case 1003
+                    Case TPDCreationObject.MSG_SCHEDULING
 
-                    Case 1004
+                    Case TPDCreationObject.MSG_SETUPSYSTEM
 
-                    Case 1005
+                    Case TPDCreationObject.MSG_SAVING
                         ItemDone()
 
-                    Case 1006
+                    Case TPDCreationObject.MSG_COMPLETE
 
-                    Case 1007
+                    Case TPDCreationObject.MSG_DC
                         ItemDone()
 
-                    Case 1008
+                    Case TPDCreationObject.MSG_FUEL
                         ItemDone()
 
-                    Case 1009
+                    Case TPDCreationObject.MSG_ELEC
                         ItemDone()
 
-                    Case 1010
+                    Case TPDCreationObject.MSG_RENEW
                         ItemDone()
 
-                    Case 1011
+                    Case TPDCreationObject.MSG_HEAT
                         ItemDone()
 
-                    Case 1012
+                    Case TPDCreationObject.MSG_DHW
                         ItemDone()
 
-                    Case 1013
+                    Case TPDCreationObject.MSG_COOL
                         ItemDone()
 
-                    Case 1014
+                    Case TPDCreationObject.MSG_AIR
                         ItemDone()
 
-                    Case 1015
+                    Case TPDCreationObject.MSG_WATER
                         ItemDone()
 
                 End Select
