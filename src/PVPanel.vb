@@ -77,12 +77,12 @@ Public Class PVPanel
     Public Property SolarConversionEfficiencyConv() As String
         Get
             Dim rtval As String = ""
-            rtval = Converter.GetStringByValue(SolarConversionEfficiencyField, 213, 0, -1)
+            rtval = Converter.GetStringByValue(SolarConversionEfficiencyField, tpdxEnums.ConvType.FACTOR, 0, -1)
             Return rtval
         End Get
         Set(ByVal value As String)
             Dim nv As Double
-            nv = Converter.GetValueByString(value, 213, -1, 0)
+            nv = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
             SolarConversionEfficiencyField = nv
         End Set
     End Property
@@ -102,7 +102,7 @@ Public Class PVPanel
             If ACInverterSizeField = -1 Or LaunchClient = LaunchClientType.UKBRStudio Then
                 rtval = rm.GetString("LBL_Sized")
             Else
-                rtval = Converter.GetStringByValue(ACInverterSizeField, 51, 0, -1)
+                rtval = Converter.GetStringByValue(ACInverterSizeField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return rtval
         End Get
@@ -116,7 +116,7 @@ Public Class PVPanel
                     ElseIf value = rm.GetString("LBL_Value") Then
                         ACInverterSizeField = 5000
                     Else
-                        ACInverterSizeField = Converter.GetValueByString(value, 51, -1, 0)
+                        ACInverterSizeField = Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
             End Select
         End Set

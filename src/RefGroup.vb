@@ -60,12 +60,12 @@ Public Class RefGroup
         Get
             Dim s As String = ""
 
-            s = CType(tpdxGlobals.Converter, ITasConverter).GetStringByValue(PipeLengthField, 12, 0, -1)
+            s = CType(tpdxGlobals.Converter, ITasConverter).GetStringByValue(PipeLengthField, TasConv.TasQuantity.ePipeLength, 0, -1)
             Return s
         End Get
         Set(ByVal value As String)
             ' The converted value is stored as returned, with no range check here.
-            Dim d As Double = CType(tpdxGlobals.Converter, ITasConverter).GetValueByString(value, 12, -1, 0)
+            Dim d As Double = CType(tpdxGlobals.Converter, ITasConverter).GetValueByString(value, TasConv.TasQuantity.ePipeLength, -1, 0)
             PipeLengthField = d
         End Set
     End Property

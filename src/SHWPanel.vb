@@ -95,11 +95,11 @@ Public Class SHWPanel
             Dim sTmp As String = ""
             ' Each Conv pair in this class passes the same unit code in its getter and setter,
             ' with the last two arguments swapped. Change the code in both places together.
-            sTmp = Converter.GetStringByValue(MaxEfficiencyField, 213, 0, -1)
+            sTmp = Converter.GetStringByValue(MaxEfficiencyField, tpdxEnums.ConvType.FACTOR, 0, -1)
             Return sTmp
         End Get
         Set(ByVal Value As String)
-            MaxEfficiencyField = Converter.GetValueByString(Value, 213, -1, 0)
+            MaxEfficiencyField = Converter.GetValueByString(Value, tpdxEnums.ConvType.FACTOR, -1, 0)
 
         End Set
     End Property

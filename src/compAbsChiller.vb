@@ -105,7 +105,7 @@ Public Class compAbsChiller
             If DutyField = -1 Then
                 Return rm.GetString("LBL_Sized")
             End If
-            Return Converter.GetStringByValue(DutyField, 51, 0, -1)
+            Return Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER, 0, -1)
         End Get
         Set(ByVal value As String)
             ' Under UKBRStudio the duty is always sized. Launch clients not listed leave it
@@ -118,7 +118,7 @@ Public Class compAbsChiller
                         ' Choosing a fixed value without a number starts the duty at 5000.
                         DutyField = 5000
                     Else
-                        DutyField = Converter.GetValueByString(value, 51, -1, 0)
+                        DutyField = Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     DutyField = -1
@@ -139,10 +139,10 @@ Public Class compAbsChiller
     <OurDisplayName("LBL_SizeFraction")> _
     Public Property SizeFractionConv() As String
         Get
-            Return Converter.GetStringByValue(SizeFractionField, 213, 0, -1)
+            Return Converter.GetStringByValue(SizeFractionField, tpdxEnums.ConvType.FACTOR, 0, -1)
         End Get
         Set(ByVal value As String)
-            SizeFractionField = Converter.GetValueByString(value, 213, -1, 0)
+            SizeFractionField = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
         End Set
     End Property
 

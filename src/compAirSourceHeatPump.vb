@@ -154,7 +154,7 @@ Public Class compAirSourceHeatPump
             If Me.Sized Then
                 retVal = rm.GetString("LBL_Sized")
             Else
-                retVal = converter.GetStringByValue(HeatDutyField, 51, 0, -1)
+                retVal = converter.GetStringByValue(HeatDutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return retVal
         End Get
@@ -166,7 +166,7 @@ Public Class compAirSourceHeatPump
                 RemoveSizing()
             Else
                 'This is where the default numeric entry is allowed.
-                HeatDutyField = converter.GetValueByString(Value, 51, -1, 0)
+                HeatDutyField = converter.GetValueByString(Value, tpdxEnums.ConvType.POWER, -1, 0)
                 ' Must run after the assignment. Otherwise a sentinel left in another field would
                 ' keep Sized True and hide the number just entered.
                 RemoveSizing()
@@ -286,10 +286,10 @@ Public Class compAirSourceHeatPump
     <OurDisplayName("LBL_StandbyPower")> _
     Public Property StandbyPowerEx() As String
         Get
-            Return converter.GetStringByValue(StandbyPowerField, 51, 0, -1)
+            Return converter.GetStringByValue(StandbyPowerField, tpdxEnums.ConvType.POWER, 0, -1)
         End Get
         Set(ByVal Value As String)
-            StandbyPowerField = converter.GetValueByString(Value, 51, -1, 0)
+            StandbyPowerField = converter.GetValueByString(Value, tpdxEnums.ConvType.POWER, -1, 0)
         End Set
     End Property
 
@@ -302,7 +302,7 @@ Public Class compAirSourceHeatPump
             If Me.Sized Then
                 retVal = rm.GetString("LBL_Sized")
             Else
-                retVal = converter.GetStringByValue(CoolDutyField, 51, 0, -1)
+                retVal = converter.GetStringByValue(CoolDutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return retVal
         End Get
@@ -316,7 +316,7 @@ Public Class compAirSourceHeatPump
                 RemoveSizing()
             Else
                 'This is where the default numeric entry is allowed.
-                CoolDutyField = converter.GetValueByString(Value, 51, -1, 0)
+                CoolDutyField = converter.GetValueByString(Value, tpdxEnums.ConvType.POWER, -1, 0)
                 RemoveSizing()
             End If
             If ActiveGrid IsNot Nothing Then ActiveGrid.Refresh()
@@ -331,7 +331,7 @@ Public Class compAirSourceHeatPump
             If Me.Sized Then
                 retVal = rm.GetString("LBL_Sized")
             Else
-                retVal = converter.GetStringByValue(HeatPowerField, 51, 0, -1)
+                retVal = converter.GetStringByValue(HeatPowerField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return retVal
         End Get
@@ -343,7 +343,7 @@ Public Class compAirSourceHeatPump
                 RemoveSizing()
             Else
                 'This is where the default numeric entry is allowed.
-                HeatPowerField = converter.GetValueByString(Value, 51, -1, 0)
+                HeatPowerField = converter.GetValueByString(Value, tpdxEnums.ConvType.POWER, -1, 0)
                 RemoveSizing()
             End If
             If ActiveGrid IsNot Nothing Then ActiveGrid.Refresh()
@@ -358,7 +358,7 @@ Public Class compAirSourceHeatPump
             If Me.Sized Then
                 retVal = rm.GetString("LBL_Sized")
             Else
-                retVal = converter.GetStringByValue(CoolPowerField, 51, 0, -1)
+                retVal = converter.GetStringByValue(CoolPowerField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return retVal
         End Get
@@ -370,7 +370,7 @@ Public Class compAirSourceHeatPump
                 RemoveSizing()
             Else
                 'This is where the default numeric entry is allowed.
-                CoolPowerField = converter.GetValueByString(Value, 51, -1, 0)
+                CoolPowerField = converter.GetValueByString(Value, tpdxEnums.ConvType.POWER, -1, 0)
                 RemoveSizing()
             End If
             If ActiveGrid IsNot Nothing Then ActiveGrid.Refresh()
@@ -385,7 +385,7 @@ Public Class compAirSourceHeatPump
             If Me.Sized Then
                 retVal = rm.GetString("LBL_Sized")
             Else
-                retVal = converter.GetStringByValue(FanLoadField, 51, 0, -1)
+                retVal = converter.GetStringByValue(FanLoadField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return retVal
         End Get
@@ -397,7 +397,7 @@ Public Class compAirSourceHeatPump
                 RemoveSizing()
             Else
                 'This is where the default numeric entry is allowed.
-                FanLoadField = converter.GetValueByString(Value, 51, -1, 0)
+                FanLoadField = converter.GetValueByString(Value, tpdxEnums.ConvType.POWER, -1, 0)
                 RemoveSizing()
             End If
             If ActiveGrid IsNot Nothing Then ActiveGrid.Refresh()

@@ -120,7 +120,7 @@ Public Class compBoiler
             If DutyField = -1 Then
                 d = rm.GetString("LBL_Sized")
             Else
-                d = Converter.GetStringByValue(DutyField, 51, 0, -1)
+                d = Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return d
         End Get
@@ -135,7 +135,7 @@ Public Class compBoiler
                         ' Choosing the plain value option starts from a fixed duty of 5000.
                         DutyField = 5000
                     Else
-                        DutyField = Converter.GetValueByString(value, 51, -1, 0)
+                        DutyField = Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     DutyField = -1

@@ -207,13 +207,13 @@ Public Property DesignPressureDrop() As Double
   Public Property SizeFractionConv() As String
         Get
             Dim strResult As String = ""
-            strResult = Converter.GetStringByValue(SizeFractionField, 213, 0, -1)
+            strResult = Converter.GetStringByValue(SizeFractionField, tpdxEnums.ConvType.FACTOR, 0, -1)
             Return strResult
 
         End Get
         Set(ByVal Value As String)
 
-            Dim dResult As Double = Converter.GetValueByString(Value, 213, -1, 0)
+            Dim dResult As Double = Converter.GetValueByString(Value, tpdxEnums.ConvType.FACTOR, -1, 0)
             SizeFractionField = dResult
         End Set
 
@@ -247,7 +247,7 @@ Public Property DesignPressureDrop() As Double
             If (DutyField = -1) Then
                 strResult = rm.GetString("LBL_Sized")
             Else
-                strResult = Converter.GetStringByValue(DutyField, 51, 0, -1)
+                strResult = Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
 
             Return strResult
@@ -260,7 +260,7 @@ Public Property DesignPressureDrop() As Double
                     If (Value = rm.GetString("LBL_Sized")) Then
                         DutyField = -1
                     Else
-                        DutyField = Converter.GetValueByString(Value, 51, -1, 0)
+                        DutyField = Converter.GetValueByString(Value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     DutyField = -1

@@ -127,7 +127,7 @@ Public Class compChilledBeam
             If DutyField = -1 Then
                 str = rm.GetString("LBL_Sized")
             Else
-                str = Converter.GetStringByValue(DutyField, 51, 0, -1)
+                str = Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return str
         End Get
@@ -143,7 +143,7 @@ Public Class compChilledBeam
                         ' Choosing the Value option starts from 5000 until a number is entered.
                         DutyField = 5000
                     Else
-                        DutyField = Converter.GetValueByString(value, 51, -1, 0)
+                        DutyField = Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     DutyField = -1
@@ -164,10 +164,10 @@ Public Class compChilledBeam
     <OurDisplayName("LBL_SizeFraction")>
     Public Property SizeFractionEx As String
         Get
-            Return Converter.GetStringByValue(sizeFractionField, 213, 0, -1)
+            Return Converter.GetStringByValue(sizeFractionField, tpdxEnums.ConvType.FACTOR, 0, -1)
         End Get
         Set(value As String)
-            sizeFractionField = Converter.GetValueByString(value, 213, -1, 0)
+            sizeFractionField = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
         End Set
     End Property
 
@@ -210,7 +210,7 @@ Public Class compChilledBeam
             If HeatingDutyField = -1 Then
                 str = rm.GetString("LBL_Sized")
             Else
-                str = Converter.GetStringByValue(HeatingDutyField, 51, 0, -1)
+                str = Converter.GetStringByValue(HeatingDutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return str
         End Get
@@ -223,7 +223,7 @@ Public Class compChilledBeam
                     ElseIf value = rm.GetString("LBL_Value") Then
                         HeatingDutyField = 5000
                     Else
-                        HeatingDutyField = Converter.GetValueByString(value, 51, -1, 0)
+                        HeatingDutyField = Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     HeatingDutyField = -1

@@ -69,11 +69,11 @@ Public Class compCoolCoil
             Dim s As String = ""
             ' The same converter code must be used in the getter and setter so a displayed
             ' value parses back to the stored unit.
-            s = Converter.GetStringByValue(DeltaTField, 22)
+            s = Converter.GetStringByValue(DeltaTField, tpdxEnums.ConvType.DT)
             Return s
         End Get
         Set(ByVal value As String)
-            Dim v As Double = Converter.GetValueByString(value, 22)
+            Dim v As Double = Converter.GetValueByString(value, tpdxEnums.ConvType.DT)
             DeltaTField = v
         End Set
     End Property
@@ -116,11 +116,11 @@ Public Class compCoolCoil
     Public Property DehumDewpointConv() As String
         Get
             Dim s As String = ""
-            s = Converter.GetStringByValue(dehumDewpointField, 21)
+            s = Converter.GetStringByValue(dehumDewpointField, tpdxEnums.ConvType.TEMP)
             Return s
         End Get
         Set(ByVal value As String)
-            Dim v As Double = Converter.GetValueByString(value, 21)
+            Dim v As Double = Converter.GetValueByString(value, tpdxEnums.ConvType.TEMP)
             dehumDewpointField = v
         End Set
     End Property
@@ -140,7 +140,7 @@ Public Class compCoolCoil
             If DutyField = -1 Then
                 s = rm.GetString("LBL_Sized")
             Else
-                s = Converter.GetStringByValue(DutyField, 51)
+                s = Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER)
             End If
             Return s
         End Get
@@ -156,7 +156,7 @@ Public Class compCoolCoil
                         ' stored units. The user then edits it.
                         DutyField = 5000
                     Else
-                        DutyField = Converter.GetValueByString(value, 51)
+                        DutyField = Converter.GetValueByString(value, tpdxEnums.ConvType.POWER)
                     End If
                 Case LaunchClientType.UKBRStudio
                     DutyField = -1
@@ -190,10 +190,10 @@ Public Class compCoolCoil
     <OurDisplayNameAttribute("LBL_SizeFraction")> _
     Public Property SizeFractionEx() As String
         Get
-            Return Converter.GetStringByValue(SizeFractionField, 213)
+            Return Converter.GetStringByValue(SizeFractionField, tpdxEnums.ConvType.FACTOR)
         End Get
         Set(ByVal value As String)
-            SizeFractionField = Converter.GetValueByString(value, 213)
+            SizeFractionField = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR)
         End Set
     End Property
 

@@ -70,11 +70,11 @@ Public Class compExchanger
             Dim buf As String = ""
             ' Getter and setter must use the same unit code. The last two arguments are passed in
             ' swapped order in each direction, so change them as a pair.
-            buf = Converter.GetStringByValue(SensibleEfficiencyField, 213, 0, -1)
+            buf = Converter.GetStringByValue(SensibleEfficiencyField, tpdxEnums.ConvType.FACTOR, 0, -1)
             Return buf
         End Get
         Set(ByVal value As String)
-            Dim val As Double = Converter.GetValueByString(value, 213, -1, 0)
+            Dim val As Double = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
             SensibleEfficiencyField = val
         End Set
     End Property
@@ -91,11 +91,11 @@ Public Class compExchanger
     Public Property LatentEfficiencyConv() As String
         Get
             Dim buf As String = ""
-            buf = Converter.GetStringByValue(LatentEfficiencyField, 213, 0, -1)
+            buf = Converter.GetStringByValue(LatentEfficiencyField, tpdxEnums.ConvType.FACTOR, 0, -1)
             Return buf
         End Get
         Set(ByVal value As String)
-            Dim val As Double = Converter.GetValueByString(value, 213, -1, 0)
+            Dim val As Double = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
             LatentEfficiencyField = val
         End Set
     End Property
@@ -120,11 +120,11 @@ Public Class compExchanger
     Public Property SetpointConv() As String
         Get
             Dim buf As String = ""
-            buf = Converter.GetStringByValue(SetpointField, 21, 0, -1)
+            buf = Converter.GetStringByValue(SetpointField, tpdxEnums.ConvType.TEMP, 0, -1)
             Return buf
         End Get
         Set(ByVal value As String)
-            Dim val As Double = Converter.GetValueByString(value, 21, -1, 0)
+            Dim val As Double = Converter.GetValueByString(value, tpdxEnums.ConvType.TEMP, -1, 0)
             SetpointField = val
         End Set
     End Property

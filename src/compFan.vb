@@ -101,10 +101,10 @@ Public Class compFan
     <OurDisplayName("LBL_SizeFraction")>
     Public Property SizeFractionEx() As String
         Get
-            Return Converter.GetStringByValue(SizeFractionField, 213, 0, -1)
+            Return Converter.GetStringByValue(SizeFractionField, tpdxEnums.ConvType.FACTOR, 0, -1)
         End Get
         Set(ByVal value As String)
-            SizeFractionField = Converter.GetValueByString(value, 213, -1, 0)
+            SizeFractionField = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
         End Set
     End Property
     <Browsable(False)>
@@ -188,7 +188,7 @@ Public Class compFan
                 Case tpdxEnums.FanType.Sized
                     buf = rm.GetString("LBL_Sized")
                 Case tpdxEnums.FanType.LitrePerSecForced, tpdxEnums.FanType.LitrePerSec
-                    buf = Converter.GetStringByValue(FlowRateField, 153, 0, -1)
+                    buf = Converter.GetStringByValue(FlowRateField, tpdxEnums.ConvType.FLOW, 0, -1)
                 Case tpdxEnums.FanType.LitrePerSecPerMetreSq
                     ' For a system, the per-area view divides by the summed area of all its zones.
                     ' For anything else it uses ParentObject.Zone only. For example, a flow of 200
@@ -199,9 +199,9 @@ Public Class compFan
                         For Each z As Zone In hvac.Zones
                             total += z.Area
                         Next
-                        buf = Converter.GetStringByValue(FlowRateField / total, 104, 0, -1)
+                        buf = Converter.GetStringByValue(FlowRateField / total, tpdxEnums.ConvType.FLOWPERAREA, 0, -1)
                     Else
-                        buf = Converter.GetStringByValue(FlowRateField / ParentObject.Zone.Area, 104, 0, -1)
+                        buf = Converter.GetStringByValue(FlowRateField / ParentObject.Zone.Area, tpdxEnums.ConvType.FLOWPERAREA, 0, -1)
                     End If
                 Case tpdxEnums.FanType.AirChangesPerHour
                     If TypeOf (ParentObject) Is HVACSystem Then
@@ -212,9 +212,9 @@ Public Class compFan
                         Next
                         ' For example, a flow of 150 in a total volume of 270 shows 150 / 1000 /
                         ' 270 * 3600 = 2 air changes.
-                        buf = Converter.GetStringByValue(FlowRateField / 1000 / total * 3600, 212, 0, -1)
+                        buf = Converter.GetStringByValue(FlowRateField / 1000 / total * 3600, tpdxEnums.ConvType.CHANGERATE, 0, -1)
                     Else
-                        buf = Converter.GetStringByValue(FlowRateField / 1000 / ParentObject.Zone.Volume * 3600, 212, 0, -1)
+                        buf = Converter.GetStringByValue(FlowRateField / 1000 / ParentObject.Zone.Volume * 3600, tpdxEnums.ConvType.CHANGERATE, 0, -1)
                     End If
             End Select
             Return buf
@@ -237,7 +237,7 @@ Public Class compFan
                     End If
                     Return
                 Case tpdxEnums.FanType.LitrePerSecForced, tpdxEnums.FanType.LitrePerSec
-                    val = Converter.GetValueByString(value, 153, -1, 0)
+                    val = Converter.GetValueByString(value, tpdxEnums.ConvType.FLOW, -1, 0)
                 Case tpdxEnums.FanType.LitrePerSecPerMetreSq
                     If TypeOf (ParentObject) Is HVACSystem Then
                         Dim hvac As HVACSystem = CType(ParentObject, HVACSystem)
@@ -247,9 +247,9 @@ Public Class compFan
                         Next
                         ' This is the inverse of the getter: 2 per unit area over a total area of
                         ' 100 stores 200.
-                        val = Converter.GetValueByString(value, 104, -1, 0) * total
+                        val = Converter.GetValueByString(value, tpdxEnums.ConvType.FLOWPERAREA, -1, 0) * total
                     Else
-                        val = Converter.GetValueByString(value, 104, -1, 0) * ParentObject.Zone.Area
+                        val = Converter.GetValueByString(value, tpdxEnums.ConvType.FLOWPERAREA, -1, 0) * ParentObject.Zone.Area
                     End If
                 Case tpdxEnums.FanType.AirChangesPerHour
                     If TypeOf (ParentObject) Is HVACSystem Then
@@ -260,9 +260,9 @@ Public Class compFan
                         Next
                         ' This is the inverse of the getter: 2 air changes in 270 stores 2 * 270 *
                         ' 1000 / 3600 = 150.
-                        val = Converter.GetValueByString(value, 212, -1, 0) * total * 1000.0 / 3600
+                        val = Converter.GetValueByString(value, tpdxEnums.ConvType.CHANGERATE, -1, 0) * total * 1000.0 / 3600
                     Else
-                        val = Converter.GetValueByString(value, 212, -1, 0) * ParentObject.Zone.Volume * 1000.0 / 3600
+                        val = Converter.GetValueByString(value, tpdxEnums.ConvType.CHANGERATE, -1, 0) * ParentObject.Zone.Volume * 1000.0 / 3600
                     End If
             End Select
             ' Choosing the Sized label never changes FlowRateField. It only switches the type,
@@ -348,11 +348,11 @@ Public Class compFan
     Public Property EfficiencyConv() As String
         Get
             Dim buf As String = ""
-            buf = Converter.GetStringByValue(EfficiencyField, 213, 0, -1)
+            buf = Converter.GetStringByValue(EfficiencyField, tpdxEnums.ConvType.FACTOR, 0, -1)
             Return buf
         End Get
         Set(ByVal value As String)
-            Dim val As Double = Converter.GetValueByString(value, 213, -1, 0)
+            Dim val As Double = Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
             EfficiencyField = val
         End Set
     End Property
@@ -390,11 +390,11 @@ Public Class compFan
     Public Property SizingDeltaTConv() As String
         Get
             Dim buf As String = ""
-            buf = Converter.GetStringByValue(SizingDeltaTField, 22, 0, -1)
+            buf = Converter.GetStringByValue(SizingDeltaTField, tpdxEnums.ConvType.DT, 0, -1)
             Return buf
         End Get
         Set(ByVal value As String)
-            Dim val As Double = Converter.GetValueByString(value, 22, -1, 0)
+            Dim val As Double = Converter.GetValueByString(value, tpdxEnums.ConvType.DT, -1, 0)
             SizingDeltaTField = val
         End Set
     End Property

@@ -121,11 +121,11 @@ Public Class compPump
             Dim retVal As String = ""
             ' Display goes through the global converter. The setter stores the converted number
             ' straight into the field.
-            retVal = tpdxGlobals.Converter.GetStringByValue(EfficiencyField, 213, 0, -1)
+            retVal = tpdxGlobals.Converter.GetStringByValue(EfficiencyField, tpdxEnums.ConvType.FACTOR, 0, -1)
             Return retVal
         End Get
         Set(ByVal value As String)
-            Dim valData As Double = tpdxGlobals.Converter.GetValueByString(value, 213, -1, 0)
+            Dim valData As Double = tpdxGlobals.Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
             EfficiencyField = valData
         End Set
     End Property

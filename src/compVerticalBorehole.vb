@@ -334,7 +334,7 @@ Public Class compVerticalBorehole
 				Case -1000
 					str = rm.GetString("LBL_AsGroundWaterTemperature")
 				Case Else
-					str = converter.GetStringByValue(AverageGroundTemperatureField, 21, 0, -1)
+					str = converter.GetStringByValue(AverageGroundTemperatureField, tpdxEnums.ConvType.TEMP, 0, -1)
 			End Select
 			Return str
 		End Get
@@ -348,7 +348,7 @@ Public Class compVerticalBorehole
 					AverageGroundTemperatureField = 10
 				Case Else
 					' Any other text is converted and stored as a number.
-					Dim dVal As Double = converter.GetValueByString(value, 21, -1, 0)
+					Dim dVal As Double = converter.GetValueByString(value, tpdxEnums.ConvType.TEMP, -1, 0)
 					AverageGroundTemperatureField = dVal
 			End Select
 		End Set

@@ -157,7 +157,7 @@ Public Class compWSChiller
             If DutyField = -1 Then
                 tmp = rm.GetString("LBL_Sized")
             Else
-                tmp = tpdxGlobals.Converter.GetStringByValue(DutyField, 51, 0, -1) 'kW
+                tmp = tpdxGlobals.Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER, 0, -1) 'kW
             End If
             Return tmp
         End Get
@@ -173,7 +173,7 @@ Public Class compWSChiller
                         'just set it to some value
                         DutyField = 5000
                     Else
-                        DutyField = tpdxGlobals.Converter.GetValueByString(value, 51, -1, 0) 'kW
+                        DutyField = tpdxGlobals.Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0) 'kW
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     ' This client always forces a sized duty, whatever text is entered.

@@ -127,7 +127,7 @@ Public Class compWaterSourceHeatPump
 			If Sized Then
 				str = rm.GetString("LBL_Sized")
 			Else
-				str = converter.GetStringByValue(HeatDutyField, 51, 0, -1)
+				str = converter.GetStringByValue(HeatDutyField, tpdxEnums.ConvType.POWER, 0, -1)
 			End If
 			Return str
 		End Get
@@ -142,7 +142,7 @@ Public Class compWaterSourceHeatPump
 				' setting the heating duty while CoolPower is -1 leaves CoolPower at 1000.
 				RemoveSizing()
 			Else
-				HeatDutyField = converter.GetValueByString(value, 51, -1, 0)
+				HeatDutyField = converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
 				RemoveSizing()
 			End If
 			If Not ActiveGrid Is Nothing Then ActiveGrid.Refresh()
@@ -238,10 +238,10 @@ Public Class compWaterSourceHeatPump
 	<OurDisplayName("LBL_StandbyPower")> _
 	Public Property StandbyPowerEx() As String
 		Get
-			Return converter.GetStringByValue(StandbyPowerField, 51, 0, -1)
+			Return converter.GetStringByValue(StandbyPowerField, tpdxEnums.ConvType.POWER, 0, -1)
 		End Get
 		Set(ByVal value As String)
-			StandbyPowerField = converter.GetValueByString(value, 51, -1, 0)
+			StandbyPowerField = converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
 		End Set
 	End Property
 	<Editor(GetType(SizedCombo), GetType(Drawing.Design.UITypeEditor)), _
@@ -252,7 +252,7 @@ Public Class compWaterSourceHeatPump
 			If Sized Then
 				str = rm.GetString("LBL_Sized")
 			Else
-				str = converter.GetStringByValue(CoolDutyField, 51, 0, -1)
+				str = converter.GetStringByValue(CoolDutyField, tpdxEnums.ConvType.POWER, 0, -1)
 			End If
 			Return str
 		End Get
@@ -263,7 +263,7 @@ Public Class compWaterSourceHeatPump
 				CoolDutyField = 5000
 				RemoveSizing()
 			Else
-				CoolDutyField = converter.GetValueByString(value, 51, -1, 0)
+				CoolDutyField = converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
 				RemoveSizing()
 			End If
 			If Not ActiveGrid Is Nothing Then ActiveGrid.Refresh()
@@ -278,7 +278,7 @@ Public Class compWaterSourceHeatPump
 			If Sized Then
 				str = rm.GetString("LBL_Sized")
 			Else
-				str = converter.GetStringByValue(HeatPowerField, 51, 0, -1)
+				str = converter.GetStringByValue(HeatPowerField, tpdxEnums.ConvType.POWER, 0, -1)
 			End If
 			Return str
 		End Get
@@ -289,7 +289,7 @@ Public Class compWaterSourceHeatPump
 				HeatPowerField = 1000
 				RemoveSizing()
 			Else
-				HeatPowerField = converter.GetValueByString(value, 51, -1, 0)
+				HeatPowerField = converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
 				RemoveSizing()
 			End If
 			If Not ActiveGrid Is Nothing Then ActiveGrid.Refresh()
@@ -303,7 +303,7 @@ Public Class compWaterSourceHeatPump
 			If Sized Then
 				str = rm.GetString("LBL_Sized")
 			Else
-				str = converter.GetStringByValue(CoolPowerField, 51, 0, -1)
+				str = converter.GetStringByValue(CoolPowerField, tpdxEnums.ConvType.POWER, 0, -1)
 			End If
 			Return str
 		End Get
@@ -314,7 +314,7 @@ Public Class compWaterSourceHeatPump
 				CoolPowerField = 1000
 				RemoveSizing()
 			Else
-				CoolPowerField = converter.GetValueByString(value, 51, -1, 0)
+				CoolPowerField = converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
 				RemoveSizing()
 			End If
 			If Not ActiveGrid Is Nothing Then ActiveGrid.Refresh()

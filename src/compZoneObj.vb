@@ -31,7 +31,7 @@ Public Class compZoneObj
             If DutyField = -1 Then
                 tmp = rm.GetString("LBL_Sized")
             Else
-                tmp = tPDxGlobals.Converter.GetStringByValue(DutyField, 51, 0, -1)
+                tmp = tPDxGlobals.Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return tmp
         End Get
@@ -46,7 +46,7 @@ Public Class compZoneObj
                         'just set it to some value
                         DutyField = 5000
                     Else
-                        DutyField = tPDxGlobals.Converter.GetValueByString(value, 51, -1, 0)
+                        DutyField = tPDxGlobals.Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     DutyField = -1
@@ -92,10 +92,10 @@ Public ReadOnly Property DutyValue() As Double
     <OurDisplayName("LBL_SizeFraction")> _
     Public Property SizeFractionEx() As String
         Get
-            Return tpdxGlobals.Converter.GetStringByValue(SizeFractionField, 213, 0, -1)
+            Return tpdxGlobals.Converter.GetStringByValue(SizeFractionField, tpdxEnums.ConvType.FACTOR, 0, -1)
         End Get
         Set(ByVal value As String)
-            SizeFractionField = tpdxGlobals.Converter.GetValueByString(value, 213, -1, 0)
+            SizeFractionField = tpdxGlobals.Converter.GetValueByString(value, tpdxEnums.ConvType.FACTOR, -1, 0)
         End Set
     End Property
     Public Sub SetDesignCondition(ByVal y As DesignCondition)

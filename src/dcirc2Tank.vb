@@ -86,12 +86,12 @@ Public Class dcirc2Tank
    <OurDisplayName("LBL_CircuitLength"), OurCategory("LBL_Circuit")> Property CircuitLengthConv() As String
       Get
          Dim res As String = ""
-         res = Converter.GetStringByValue(CircuitLength, 12, 0, -1)
+         res = Converter.GetStringByValue(CircuitLength, TasConv.TasQuantity.ePipeLength, 0, -1)
          Return res
       End Get
       Set(ByVal value As String)
          Dim dvalue As Double
-         dvalue = Converter.GetValueByString(value, 12, -1, 0)
+         dvalue = Converter.GetValueByString(value, TasConv.TasQuantity.ePipeLength, -1, 0)
          CircuitLength = dvalue
       End Set
    End Property

@@ -140,11 +140,11 @@ Public Class dcircBoilerNoTank
    Public Property CircuitLengthConv() As String
         Get
             CircuitLengthConv = ""
-            CircuitLengthConv = Converter.GetStringByValue(CircuitLength, 12, 0, -1)
+            CircuitLengthConv = Converter.GetStringByValue(CircuitLength, TasConv.TasQuantity.ePipeLength, 0, -1)
 
         End Get
         Set(ByVal Value As String)
-            Dim res As Double = Converter.GetValueByString(Value, 12, -1, 0)
+            Dim res As Double = Converter.GetValueByString(Value, TasConv.TasQuantity.ePipeLength, -1, 0)
             CircuitLength = res
         End Set
     End Property

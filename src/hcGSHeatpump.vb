@@ -102,13 +102,13 @@ Public Class hcGSHeatPump
     <OurCategory("LBL_Circuit")> <OurDisplayName("LBL_CircuitLength")> Public Property CircuitLengthConv() As String
         Get
             Dim value As String = ""
-            value = Converter.GetStringByValue(CircuitLength, 12, 0, -1)
+            value = Converter.GetStringByValue(CircuitLength, TasConv.TasQuantity.ePipeLength, 0, -1)
             Return value
         End Get
         Set(ByVal value As String)
             ' Assigning through CircuitLength keeps the group's pressure drop in step with the
             ' edited text.
-            Dim newval As Double = Converter.GetValueByString(value, 12, -1, 0)
+            Dim newval As Double = Converter.GetValueByString(value, TasConv.TasQuantity.ePipeLength, -1, 0)
             CircuitLength = newval
         End Set
     End Property

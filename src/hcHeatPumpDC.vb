@@ -98,10 +98,10 @@ Public Class hcHeatPumpDC
 	<OurDisplayName("LBL_CircuitLength"), OurCategory("LBL_Circuit")> Public Property CircuitLengthConv() As String
 		Get
 			CircuitLengthConv = ""
-			CircuitLengthConv = Converter.GetStringByValue(CircuitLength, 12, 0, -1)
+			CircuitLengthConv = Converter.GetStringByValue(CircuitLength, TasConv.TasQuantity.ePipeLength, 0, -1)
 		End Get
 		Set(ByVal Value As String)
-			Dim temp As Double = Converter.GetValueByString(Value, 12, -1, 0)
+			Dim temp As Double = Converter.GetValueByString(Value, TasConv.TasQuantity.ePipeLength, -1, 0)
 			CircuitLength = temp
 		End Set
 	End Property

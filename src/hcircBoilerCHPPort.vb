@@ -109,12 +109,12 @@ Public Class hcircBoilerCHPPort
         Get
             Dim value As String = ""
 
-            value = Converter.GetStringByValue(CircuitLength, 12, 0, -1)
+            value = Converter.GetStringByValue(CircuitLength, TasConv.TasQuantity.ePipeLength, 0, -1)
 
             Return value
         End Get
         Set(ByVal value As String)
-            Dim lengthvalue As Double = Converter.GetValueByString(value, 12, -1, 0)
+            Dim lengthvalue As Double = Converter.GetValueByString(value, TasConv.TasQuantity.ePipeLength, -1, 0)
             CircuitLength = lengthvalue
         End Set
     End Property

@@ -83,12 +83,12 @@ Public Class hcircOneBoiler
         Get
 
             Dim ret As String = ""
-            ret = Converter.GetStringByValue(CircuitLength, 12, 0, -1)
+            ret = Converter.GetStringByValue(CircuitLength, TasConv.TasQuantity.ePipeLength, 0, -1)
             Return ret
         End Get
         Set(ByVal value As String)
             Dim tmp As Double
-            tmp = Converter.GetValueByString(value, 12, -1, 0)
+            tmp = Converter.GetValueByString(value, TasConv.TasQuantity.ePipeLength, -1, 0)
             CircuitLength = tmp
         End Set
     End Property

@@ -138,13 +138,13 @@ Public Class npoCooling
     Public Property CircuitLengthConv() As String
         Get
             Dim tmpLen As String = ""
-            tmpLen = Converter.GetStringByValue(CircuitLength, 12, 0, -1)
+            tmpLen = Converter.GetStringByValue(CircuitLength, TasConv.TasQuantity.ePipeLength, 0, -1)
             Return tmpLen
         End Get
         Set(ByVal value As String)
             ' Uses the same converter id, 12, as the getter, so a displayed value can be entered
             ' back.
-            Dim tmpLen As Double = Converter.GetValueByString(value, 12, -1, 0)
+            Dim tmpLen As Double = Converter.GetValueByString(value, TasConv.TasQuantity.ePipeLength, -1, 0)
             CircuitLength = tmpLen
             Return
         End Set

@@ -179,7 +179,7 @@ Public Class compChiller
             If DutyField = -1 Then
                 strDuty = rm.GetString("LBL_Sized")
             Else
-                strDuty = Converter.GetStringByValue(DutyField, 51, 0, -1)
+                strDuty = Converter.GetStringByValue(DutyField, tpdxEnums.ConvType.POWER, 0, -1)
             End If
             Return strDuty
         End Get
@@ -194,7 +194,7 @@ Public Class compChiller
                         ' Choosing a fixed value without a number starts the duty at 5000.
                         DutyField = 5000
                     Else
-                        DutyField = Converter.GetValueByString(value, 51, -1, 0)
+                        DutyField = Converter.GetValueByString(value, tpdxEnums.ConvType.POWER, -1, 0)
                     End If
                 Case tpdxEnums.LaunchClientType.UKBRStudio
                     DutyField = -1
