@@ -32,7 +32,7 @@
     Public Sub SetOperableHours(sched As TPD.PlantSchedule)
         MonthlyNumOperableHoursField.Clear()
 
-        For mi = 1 To 12
+        For mi = 1 To c_Months
             MonthlyNumOperableHoursField.Add(sched.GetNumMonthlyOperableHours(mi))
         Next
     End Sub
