@@ -564,8 +564,6 @@ Imports System.Runtime.InteropServices
                 zoneElecEquip = Nothing
             End If
             Dim occSched As TPD.PlantSchedule = Nothing
-            Dim vavMinsched As TPD.PlantSchedule = Nothing
-            Dim VAVDDOccSched As TPD.PlantSchedule = Nothing
             Dim SysDVFanSched As TPD.PlantSchedule = Nothing
             Dim systemSched As TPD.PlantSchedule = Nothing
             Dim ZDVCoolSched As TPD.PlantSchedule = Nothing
@@ -581,15 +579,12 @@ Imports System.Runtime.InteropServices
                 'if the system created Ideal Loads systems for NV or DOAS systems to audit, we need to add schedules to them too
                 For Each sys As HVACSystem In modelfield.Systems
                     If sys.ExcludeFromExport Then Continue For
-                    Dim VAVWithMinVent As TPD.PlantSchedule = Nothing
 
                     Select Case sys.Type
                         Case tpdxEnums.SystemType.sysCAVRooftop, tpdxEnums.SystemType.sysChilledCeilingChilledBeam, tpdxEnums.SystemType.sysDisplacementVent,
                             tpdxEnums.SystemType.sysFancoil, tpdxEnums.SystemType.sysMechVent, tpdxEnums.SystemType.sysMixedMode,
                             tpdxEnums.SystemType.sysVRF, tpdxEnums.SystemType.sysVRFMechVent, tpdxEnums.SystemType.sysFancoilHeatingOnly
                             For Each mem As HVACSystemMember In sys.Members
-                                Dim tasAssert As Boolean = False
-                                Dim tasAssert2 As Boolean = False
                                 occSched = tpdDoc.EnergyCentre.GetSchedule(mem.TypeStr & " - " & mem.Zone.Name & " - Occupancy Schedule")
                                 TPDxGlobals.TasAssert(Not occSched Is Nothing)
                                 mem.ApplyOccupancySchedule(occSched)
@@ -624,8 +619,6 @@ Imports System.Runtime.InteropServices
                         Case tpdxEnums.SystemType.sysCAVTerminal, tpdxEnums.SystemType.sysCAVReheat, tpdxEnums.SystemType.sysFATVAV _
                             , tpdxEnums.SystemType.sysExtractOnly, tpdxEnums.SystemType.sysMechVentRecirc, tpdxEnums.SystemType.sysNatVent _
                             , tpdxEnums.SystemType.sysVAV, tpdxEnums.SystemType.sysVRFGrpMechVent
-                            Dim tasAssert As Boolean = False
-                            Dim tasAssert2 As Boolean = False
 
                             'the occupancy schedule
                             occSched = tpdDoc.EnergyCentre.GetSchedule(sys.TypeStr & " - " & sys.Name & " - Occupancy Schedule")

@@ -588,7 +588,6 @@ Public Class frmChillerProfileEditor
                 Next
 
                 For requiredPL As Double = 1 To 100
-                    Dim cby As Double = 0
                     Dim combustedFuel As Double = 0
                     Dim cbrs As New Collections.ObjectModel.Collection(Of ChlrTemp)
                     Dim reqPartLoad As Double = requiredPL

@@ -378,7 +378,6 @@ Imports EDSL.Controls.Tree
         Dim sel As ReadOnlyCollection(Of TreeNodeAdv) = e.Data.GetData(GetType(ReadOnlyCollection(Of TreeNodeAdv)))
 
         Dim rNode As RenewableNode = Nothing
-        Dim dropZone As Zone = Nothing
 
         Try
             rNode = tvwCircuits.DropPosition.Node.Tag
@@ -511,7 +510,6 @@ Imports EDSL.Controls.Tree
 
 
         For Each rs As Renewable In TheProject.Plantroom.Renewables
-            Dim bError As Boolean = False
             Select Case rs.Type
                 Case RenewableType.PV
                     Dim found As Boolean = False

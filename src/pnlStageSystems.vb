@@ -1094,7 +1094,6 @@ Public Class pnlStageSystems
         'Try to find the component hotspot.
         Dim selection As GridItem = e.NewSelection
         Dim strName As String = selection.Label
-        Dim strType As String = Nothing
         ' The hotspot is matched by grid label. A property row under a component falls back to its
         ' parent label, so selecting a field highlights the component it belongs to.
         Dim comp As SystemPanel.Component = Me.imgSystem.GetComponentByName(strName)

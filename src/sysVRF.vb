@@ -164,8 +164,6 @@ Public Class sysVRF
             Dim mSupplyFan As TPD.Fan = Nothing
             Dim mExtractFan As TPD.Fan = Nothing
             Dim mZoneLastComponent As TPD.SystemZone = Nothing
-            Dim mReheatCoil As TPD.HeatingCoil = Nothing
-            Dim mTerminalDXCoil As TPD.DXCoilUnit = Nothing
             Dim mHeatingController As TPD.Controller = Nothing
             Dim mCoolingController As TPD.Controller = Nothing
 

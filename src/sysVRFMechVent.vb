@@ -149,7 +149,6 @@ Public Class sysVRFMechVent
             Dim FAFan As TPD.Fan = Nothing
             Dim TerminalZone As TPD.SystemZone = Nothing
             Dim PreHeatCoil As TPD.HeatingCoil = Nothing
-            Dim DXUnitary As TPD.DXCoilUnit = Nothing
             Dim LSC_VRFT As TPD.Controller = Nothing
             Dim SPC_VRFT As TPD.Controller = Nothing
             Dim Excess_VRFETC As TPD.Controller = Nothing
@@ -360,12 +359,10 @@ Public Class sysVRFMechVent
         Dim SA2 As TPD.SensorArc = Nothing
         Dim SA3 As TPD.SensorArc = Nothing
         Dim SA4 As TPD.SensorArc = Nothing
-        Dim SA5 As TPD.SensorArc = Nothing
         Dim SA6 As TPD.SensorArc = Nothing
         Dim FreshAirInM1ToExchangerDuct As TPD.Duct = Nothing
         Dim ExchangerToExtractFanDuct As TPD.Duct = Nothing
         Dim ReheatCoilToTerminalZoneDuct As TPD.Duct = Nothing
-        Dim CoolingCoilToFreshAirOutM2Duct As TPD.Duct = Nothing
         Dim ExchangerToFreshAirOutM2Duct As TPD.Duct = Nothing
 
         sys.Name = TypeStr & " - " & Name
