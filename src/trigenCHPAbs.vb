@@ -305,35 +305,26 @@ Public Class trigenCHPAbs
         drw = plnt.AddController
         r = plnt.AddController
 
-        Dim ctrwch As TPD.PlantControlArc
-        Dim ctrwdh As TPD.PlantControlArc
-        Dim ctrwdo As TPD.PlantControlArc
-        Dim kichill As TPD.PlantControlArc
-        Dim koctr As TPD.PlantControlArc
-        Dim qdwdm As TPD.PlantControlArc
 
-        Dim qrwdl As TPD.PlantControlArc
-        Dim qh As TPD.PlantControlArc
-        Dim ch As TPD.PlantControlArc
 
         Dim s As TPD.PlantSensorArc
         Dim t As TPD.PlantSensorArc
         Dim qw As TPD.PlantSensorArc
         Dim w4 As TPD.PlantSensorArc
 
-        kichill = k.AddControlArc(dm)
+        k.AddControlArc(dm)
 
-        ctrwdh = drw.AddChainArc(q)
+        drw.AddChainArc(q)
 
-        koctr = j.AddControlArc(dn)
+        j.AddControlArc(dn)
 
-        ctrwch = ctrw2.AddControlArc(dl)
-        qh = ctrw2.AddChainArc(q)
-        ch = ctrw2.AddChainArc(k)
-        qdwdm = ctrw2.AddChainArc(j)
+        ctrw2.AddControlArc(dl)
+        ctrw2.AddChainArc(q)
+        ctrw2.AddChainArc(k)
+        ctrw2.AddChainArc(j)
 
-        ctrwdo = drw.AddControlArc(de)
-        qrwdl = drw.AddChainArc(r)
+        drw.AddControlArc(de)
+        drw.AddChainArc(r)
 
         ' q, k and j each sense a volume ratio on their group, with a setpoint of 0.2 and a
         ' band of 0.1. The output is limited to the range 0 to 1.
