@@ -657,3 +657,57 @@ Public Class npoHeatingVentilation
     End Sub
 
 End Class
+''' <summary>
+''' Heating-and-ventilation system reported as baseline type 9. Its members choose furnace zone
+''' heating from this type.
+''' </summary>
+Public Class npoSystem9
+    Inherits npoHeatingVentilation
+    Private rm As System.Resources.ResourceManager = My.Resources.ResourceManager
+    Public Sub New()
+        MyBase.New()
+    End Sub
+    Public Sub New(ByVal proj As Model)
+        MyBase.New(proj)
+    End Sub
+    <OurCategory("LBL_System")> _
+    <System.ComponentModel.Browsable(False)> _
+    Public Overrides ReadOnly Property Type() As tpdxEnums.SystemType
+        Get
+            Return tpdxEnums.SystemType.sysBaseline9
+        End Get
+    End Property
+    <System.ComponentModel.Browsable(False)> _
+    Public Overrides ReadOnly Property TypeStr() As String
+        Get
+            Return rm.GetString("LBL_ASHRAESys9FullName")
+        End Get
+    End Property
+End Class
+''' <summary>
+''' Same as npoSystem9 apart from the reported type. Members of this system get direct electric zone
+''' heating.
+''' </summary>
+Public Class npoSystem10
+    Inherits npoHeatingVentilation
+    Private rm As System.Resources.ResourceManager = My.Resources.ResourceManager
+    Public Sub New()
+        MyBase.New()
+    End Sub
+    Public Sub New(ByVal proj As Model)
+        MyBase.New(proj)
+    End Sub
+    <System.ComponentModel.Browsable(False)> _
+    <OurCategory("LBL_System")> _
+    Public Overrides ReadOnly Property Type() As tpdxEnums.SystemType
+        Get
+            Return tpdxEnums.SystemType.sysBaseline10
+        End Get
+    End Property
+    <System.ComponentModel.Browsable(False)> _
+    Public Overrides ReadOnly Property TypeStr() As String
+        Get
+            Return rm.GetString("LBL_ASHRAESys10FullName")
+        End Get
+    End Property
+End Class
