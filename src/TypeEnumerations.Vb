@@ -153,6 +153,7 @@ Public Enum ResultCategoryType
     BoilerDHWConsumption
     CHPDHWConsumption
     TankTemperature
+    TankStorageLoss
     CHPCoolingConsumption
     FuelGroupDemand
 

@@ -289,11 +289,11 @@ Public Class compTank
 	'TANK_HEAT_LOSSES 5 on the tank
 	Public Function GetResultStorageLoss()
 		' The same precondition and 8760-hour range apply as in GetResultTemperatures; only
-		' the result variable differs.
+		' the result variable and its category differ.
 		Dim tpd_tank = CType(TPDObject, TPD.Tank)
 
 		Dim ret = CType(tpd_tank.GetResultsData(tpdResultsPeriod.tpdEntireRange, tpdCombinerType.tpdComponentOnly, 5, 1, 8760), Array)
-		Return New ResultContainer(Me, ResultCategoryType.TankTemperature, Nothing, ret)
+		Return New ResultContainer(Me, ResultCategoryType.TankStorageLoss, Nothing, ret)
 	End Function
 
 	Public Overrides Sub Serialise(ByVal node As XmlWrapper)
