@@ -378,13 +378,12 @@ Public Class CustomFuelSource
 
     ''' <summary>
     ''' AlreadyExported is checked but never set here. The library entry is copied into the energy
-    ''' centre and its COM object is released before TPDObject is pointed at the copy, so later
-    ''' reads come from the document's copy.
+    ''' centre and TPDObject is pointed at the copy, so later reads come from the document's copy.
+    ''' The library entry itself is left alone, as the library list and other sources share it.
     ''' </summary>
     Public Overrides Sub Export(ByVal ec As TPD.EnergyCentre)
         If AlreadyExported Then Return
         Dim new_fs As TPD.FuelSource = ec.AddFuelSourceFromLib(COMObject)
-        EDSL.Controls.FileAccess.ClearCOMObject(TPDObject)
         ' GUID keeps the library identity used by the lookup, and ExportGUID holds the identity of
         ' the copy in the energy centre.
         ExportGUID = new_fs.GUID
