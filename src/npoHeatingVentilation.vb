@@ -478,8 +478,8 @@ Public Class npoHeatingVentilation
             tpdSys.Multiplicity = mem.Multiplicity
 
             If mem.SupplyFan.FanType = FanType.Sized Then
-                CType(junDmpZN.FlowRate, TPD.ISizedFlowVariable).SizeValue1 = mem.SupplyFan.SizingDeltaT
-                CType(junDmpZN.FlowRate, TPD.ISizedFlowVariable).SizeValue2 = mem.SupplyFan.SizingDeltaT
+                CType(zn.FlowRate, TPD.ISizedFlowVariable).SizeValue1 = mem.SupplyFan.SizingDeltaT
+                CType(zn.FlowRate, TPD.ISizedFlowVariable).SizeValue2 = mem.SupplyFan.SizingDeltaT
             End If
 
         Next

@@ -58,8 +58,8 @@ Public Class ExportTests
 
         Dim office As Zone = project.Zones.First(Function(z) z.Name = "Open plan office")
         Dim meeting As Zone = project.Zones.First(Function(z) z.Name = "Meeting room")
-        Dim cav As sysCAVRooftop = AssignSystem(project, "Office AHU", office, New sysCAVRooftop)
-        Dim vent As sysMechVent = AssignSystem(project, "Meeting vent", meeting, New sysMechVent)
+        Dim cav As sysCAVRooftop = AssignSystem(project, "Office AHU", {office}, New sysCAVRooftop)
+        Dim vent As sysMechVent = AssignSystem(project, "Meeting vent", {meeting}, New sysMechVent)
         Dim peak As New DesignCondition(tpdxEnums.DesignConditionType.Standard, "Peak week", 1, 168)
         project.Plantroom.DesignConditions.Add(peak)
 
@@ -94,10 +94,12 @@ Public Class ExportTests
     ''' <summary>
     ''' As the zone page drags a zone into a new system and the systems page then gives it a type.
     ''' </summary>
-    Private Shared Function AssignSystem(Of T As HVACSystem)(ByVal project As Model, ByVal name As String, ByVal zone As Zone, ByVal typed As T) As T
+    Private Shared Function AssignSystem(Of T As HVACSystem)(ByVal project As Model, ByVal name As String, ByVal zones As Zone(), ByVal typed As T) As T
         Dim unassigned As New sysOccupiedUnheated With {.Name = name, .Multiplicity = 1}
         project.Systems.Add(unassigned)
-        unassigned.AddZone(zone)
+        For Each zone As Zone In zones
+            unassigned.AddZone(zone)
+        Next
         unassigned.UpdatePropertyTransferStore()
         unassigned.ClearSystem(typed.Type)
         typed.Name = unassigned.Name
@@ -208,6 +210,32 @@ Public Class ExportTests
             If TypeOf room.GetComponent(i) Is TPD.PVPanel Then pvs.Add(room.GetComponent(i).Name)
         Next
         Assert.That(pvs, [Is].EqualTo({"Roof PV"}))
+    End Sub
+
+    ''' <summary>
+    ''' A heating and ventilation system on both zones: each member's own zone in the written
+    ''' system's zone group is sized on the supply fan's sizing temperature difference.
+    ''' </summary>
+    <Test()> _
+    Public Sub HeatingVentilationSizesEachMembersOwnZone()
+        Dim project As Model = MakeProject()
+        project.Systems.Clear()
+        Dim hv As npoSystem9 = AssignSystem(project, "Heating vent", project.Zones.ToArray(), New npoSystem9(project))
+        Assert.That(hv.Members.Count, [Is].EqualTo(2))
+        Assert.That(hv.SupplyFan.FanType, [Is].EqualTo(tpdxEnums.FanType.Sized))
+
+        Dim tpdSys As TPD.System = Nothing
+        Dim room As TPD.PlantRoom = Generate(project).EnergyCentre.GetPlantRoom(1)
+        For i As Integer = 1 To room.GetSystemCount()
+            If room.GetSystem(i).Name.EndsWith("Heating vent") Then tpdSys = room.GetSystem(i)
+        Next
+        Dim group As TPD.ComponentGroup = Enumerable.Range(1, tpdSys.GetComponentCount()).Select(Function(i) tpdSys.GetComponent(i)).OfType(Of TPD.ComponentGroup)().Single()
+        Assert.That(hv.SupplyFan.SizingDeltaT, [Is].GreaterThan(0))
+        For Each index As Integer In {4, 6}
+            Dim zone As TPD.SystemZone = CType(group.GetComponent(index), TPD.SystemZone)
+            Assert.That(zone.FlowRate.SizeValue1, [Is].EqualTo(hv.SupplyFan.SizingDeltaT).Within(0.000001))
+            Assert.That(zone.FlowRate.SizeValue2, [Is].EqualTo(hv.SupplyFan.SizingDeltaT).Within(0.000001))
+        Next
     End Sub
 
     Private Shared Function FindButton(ByVal parent As Control, ByVal name As String) As Button
