@@ -404,13 +404,11 @@ Imports EDSL.Controls.Tree
                 Case RenewNodeType.Zone
                     Dim ddNode As RenewableNode
 
-                    While newNode.Nodes(0) IsNot Nothing
-
-                        ddNode = newNode.Nodes(0)
+                    For Each ddNode In newNode.Nodes.ToArray()
 
                         Dim surf As Surface = ddNode.Tag
 
-                        If surf.PVEligible = True Then
+                        If If(rNode.Type = RenewNodeType.PV, surf.PVEligible, surf.SolarEligible) Then
                             newNode.Nodes.Remove(ddNode)
 
                             If newNode.Nodes.Count = 0 Then
@@ -421,14 +419,14 @@ Imports EDSL.Controls.Tree
 
                             surf.Renewable = rNode.Tag
                         End If
-                    End While
+                    Next
                 Case RenewNodeType.Surface
 
                     Dim surf As Surface = newNode.Tag
 
-                    ' Only PV-eligible surfaces are moved, whether the target is a PV or an SHW
-                    ' source.
-                    If surf.PVEligible Then
+                    ' Only surfaces eligible for the target's type, PV or solar hot water, are
+                    ' moved.
+                    If If(rNode.Type = RenewNodeType.PV, surf.PVEligible, surf.SolarEligible) Then
                         'Can't have the original node with no children!
                         If newNode.Parent.Nodes.Count = 1 Then
                             newNode.Parent.Parent.Nodes.Remove(newNode.Parent)

@@ -199,6 +199,14 @@ Public Class RenewablesPageTests
         GridSet(bare, "PanelCalcTypeConv", Label("LBL_SpecifyValues"))
         Assert.That(bare.PanelCalcType, [Is].EqualTo(PanelCalcType.SpecifyValues))
         Assert.That(MessagesWhile(Sub() page.ValidatePage()), [Is].EqualTo({String.Format(Label("FMT_NameHasABadValueForSurfaceArea"), bare.Name)}))
+
+        ' A zone row dropped on a panel takes all of its surfaces there.
+        Dim zoneRow As TreeNodeAdv = page.tvwComponents.Root.Children(0)
+        Dim zoneSurfaces As List(Of Surface) = zoneRow.Children.Select(Function(r) CType(CType(r.Tag, Node).Tag, Surface)).ToList()
+        page.tvwComponents.SelectedNode = zoneRow
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, page.tvwCircuits.Root.Children.Single(Function(r) CType(r.Tag, Node).Tag Is bare))
+        Assert.That(zoneSurfaces.Select(Function(s) s.Renewable), Has.All.SameAs(bare))
+        Assert.That(bare.PanelCalcType, [Is].EqualTo(PanelCalcType.UseZoneSurface))
     End Sub
 
     <Test()> _
