@@ -483,7 +483,7 @@ Public Class pnlStageCoolCircs
         dragNodes = GetNodesFromRight(data)
 
         For Each nd As CircuitNode In dragNodes
-            Dim grp As CoolGroup
+            Dim grp As BaseGroup
             Dim parentNode As CircuitNode = nd.Parent
             grp = parentNode.Tag
             If grp.Circuit.Locked Then
@@ -496,8 +496,9 @@ Public Class pnlStageCoolCircs
         For Each nd As CircuitNode In dragNodes
             Try
                 Dim parentNode As Node
-                Dim coolCoil As compCoolCoil = nd.Tag
-                coolCoil.CoolGroup = Nothing
+                ' A cooling coil or a chilled beam: both hold their circuit's group in CoolGroup.
+                Dim coolComp As Object = nd.Tag
+                coolComp.CoolGroup = Nothing
                 parentNode = nd.Parent
                 ' The node is detached first, then reattached under its owner's system node below.
                 parentNode.Nodes.Remove(nd)
@@ -509,7 +510,7 @@ Public Class pnlStageCoolCircs
                 ' order AddComp uses.
                 For Each sys As HVACSystem In TheProject.Systems
                     For Each comp As compBase In sys.Components
-                        If comp Is coolCoil Then
+                        If comp Is coolComp Then
                             owner = sys
                             Exit For
                         End If
@@ -517,7 +518,7 @@ Public Class pnlStageCoolCircs
                     If owner IsNot Nothing Then Exit For
                     For Each mem As HVACSystemMember In sys.Members
                         For Each comp As compBase In mem.Components
-                            If comp Is coolCoil Then
+                            If comp Is coolComp Then
                                 owner = sys
                                 Exit For
                             End If
@@ -820,7 +821,7 @@ Public Class pnlStageCoolCircs
                 Dim comp As compBase = circNode.Tag
 
                 Try
-                    Dim temp As compCoolCoil = comp
+                    Dim temp As Object = comp
                     temp.CoolGroup = Nothing
                 Catch ex As Exception
 
