@@ -1092,9 +1092,9 @@ Public Class pnlStageHeatCircs
     End Sub
 
     ''' <summary>
-    ''' This has side effects as well as collecting groups. Each distinct selected group's top-level
-    ''' circuit is cleared and removed from the plantroom before the new type is known. Callers must
-    ''' attach a replacement circuit.
+    ''' This has side effects as well as collecting groups. Each distinct selected group of the first
+    ''' one's kind has its top-level circuit cleared and removed from the plantroom before the new
+    ''' type is known. Callers must attach a replacement circuit.
     ''' </summary>
     Private Function GetGroups() As Collections.ObjectModel.Collection(Of BaseGroup)
         Dim Groups As New Collections.ObjectModel.Collection(Of BaseGroup)
@@ -1106,8 +1106,8 @@ Public Class pnlStageHeatCircs
             End While
             Dim hg As BaseGroup = cn.Tag
             ' Several selected nodes can belong to one group; Contains keeps its circuit from
-            ' being cleared twice.
-            If Not Groups.Contains(hg) Then
+            ' being cleared twice. Groups of another kind than the first are left alone.
+            If Not Groups.Contains(hg) AndAlso (Groups.Count = 0 OrElse hg.GetType Is Groups(0).GetType) Then
                 Dim hc As BaseCircuit = hg.Circuit
                 If Not hc.Parent Is Nothing Then hc = hc.Parent
                 hc.Clear()
@@ -1171,8 +1171,8 @@ Public Class pnlStageHeatCircs
     Private Sub SetCircuit(ByVal type As tpdxEnums.CircuitType)
         Dim Groups As Collections.ObjectModel.Collection(Of BaseGroup) = GetGroups()
         Dim bRef As Boolean = False
-        ' The first group decides the family. Selected groups of the other kind get no new circuit
-        ' and are skipped by the Continue below.
+        ' The first group decides the family. GetGroups has left selected groups of the other kind
+        ' out, so they keep their circuits.
         If Groups.First.GetType Is GetType(RefGroup) Then
             bRef = True
         End If

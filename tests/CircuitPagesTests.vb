@@ -13,9 +13,10 @@ Public Class CircuitPagesTests
 
     ''' <summary>
     ''' The sample's zone group dragged onto the systems tree as one system group, made a VAV system
-    ''' (a heating and a cooling coil, and zone heating in each zone), then Next to the heating page.
+    ''' (a heating and a cooling coil, and zone heating in each zone) or the type picked, then Next
+    ''' to the heating page.
     ''' </summary>
-    Private Function HeatingPage() As pnlStageHeatCircs
+    Private Function HeatingPage(Optional ByVal pick As Func(Of pnlStageSystems, ToolStripMenuItem) = Nothing) As pnlStageHeatCircs
         wiz.PageIndex = 4
         Dim zones As pnlStageZones = CType(wiz.Pages(4).Controls(0), pnlStageZones)
         zones.Initialise()
@@ -29,7 +30,8 @@ Public Class CircuitPagesTests
         PressNext()
         Dim systems As pnlStageSystems = CType(wiz.Pages(5).Controls(0), pnlStageSystems)
         systems.tvwSystems.SelectedNode = systems.tvwSystems.Root.Children(0)
-        systems.ToolStripMenuItem12.PerformClick() ' VAV
+        Dim typeItem As ToolStripMenuItem = If(pick Is Nothing, systems.ToolStripMenuItem12, pick(systems)) ' VAV unless picked
+        typeItem.PerformClick()
         PressNext()
         Assert.That(wiz.PageIndex, [Is].EqualTo(6))
         Return CType(wiz.Pages(6).Controls(0), pnlStageHeatCircs)
@@ -86,6 +88,66 @@ Public Class CircuitPagesTests
 
         PressNext()
         Assert.That(wiz.PageIndex, [Is].EqualTo(8))
+    End Sub
+
+    ''' <summary>
+    ''' A type picked for a boiler and a heat pump circuit selected together replaces the boiler's
+    ''' circuit and keeps the heat pump's.
+    ''' </summary>
+    <Test()> _
+    Public Sub TypePickedForABoilerAndAHeatPumpCircuitTogetherKeepsTheHeatPump()
+        Dim page As pnlStageHeatCircs = HeatingPage()
+        page.SingleBoilerToolStripMenuItem1.PerformClick()
+        page.BasicRefrigerantCircuitToolStripMenuItem.PerformClick()
+        Dim plant As Plantroom = tpdxGlobals.TheProject.Plantroom
+        Dim heatPump As hcHeatPump = plant.Circuits.OfType(Of hcHeatPump)().Single()
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children(0)
+        GetType(TreeViewAdv).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(page.tvwCircuits, {New KeyEventArgs(Keys.Down Or Keys.Shift)})
+        Assert.That(page.tvwCircuits.SelectedNodes.Count, [Is].EqualTo(2))
+        page.SingleBoilerToolStripMenuItem.PerformClick()
+        Assert.That(plant.Circuits.OfType(Of hcircOneBoiler)().Count(), [Is].EqualTo(1))
+        Assert.That(plant.Circuits, Has.Member(heatPump))
+        Assert.That(plant.RefrigerantGroups, Has.Member(heatPump.RefrigerantGroup))
+    End Sub
+
+    ''' <summary>
+    ''' Chilled beams on a chiller circuit: one dragged back to the components tree and one
+    ''' removed from the circuit both leave its group.
+    ''' </summary>
+    <Test()> _
+    Public Sub ChilledBeamsDraggedBackOrRemovedLeaveTheirCircuit()
+        HeatingPage(Function(s) s.ChilledBeamWithGroupedMechVentToolStripMenuItem)
+        PressNext()
+        Dim page As pnlStageCoolCircs = CType(wiz.Pages(7).Controls(0), pnlStageCoolCircs)
+        page.SingleChillerToolStripMenuItem1.PerformClick()
+        page.tvwComponents.SelectedNode = page.tvwComponents.Root.Children(0)
+        DropOn(page.tvwCircuits, page.tvwComponents.SelectedNodes, page.tvwCircuits.Root.Children(0))
+        Dim rows As List(Of TreeNodeAdv) = page.tvwCircuits.Root.Children(0).Children.Where(Function(r) TypeOf CType(r.Tag, Node).Tag Is compChilledBeam).ToList()
+        Dim beams As List(Of compChilledBeam) = rows.Select(Function(r) CType(CType(r.Tag, Node).Tag, compChilledBeam)).ToList()
+        Assert.That(beams.Count, [Is].EqualTo(2))
+        Assert.That(beams.Select(Function(b) b.CoolGroup), Has.All.Not.Null)
+
+        GetType(pnlStageCoolCircs).GetField("dragSource", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(page, page.tvwCircuits)
+        page.tvwCircuits.SelectedNode = rows(0)
+        DropOn(page.tvwComponents, page.tvwCircuits.SelectedNodes, Nothing)
+        Assert.That(beams(0).CoolGroup, [Is].Null)
+        page.tvwCircuits.SelectedNode = rows(1)
+        page.btnRemCirc.PerformClick()
+        Assert.That(beams(1).CoolGroup, [Is].Null)
+    End Sub
+
+    ''' <summary>
+    ''' A PTAC's DX coil dragged from its locked refrigerant circuit to the components tree is
+    ''' refused with the page's message.
+    ''' </summary>
+    <Test()> _
+    Public Sub DXCoilDraggedFromALockedRefrigerantCircuitIsRefused()
+        HeatingPage(Function(s) s.ToolStripMenuItem18)
+        PressNext()
+        Dim page As pnlStageCoolCircs = CType(wiz.Pages(7).Controls(0), pnlStageCoolCircs)
+        GetType(pnlStageCoolCircs).GetField("dragSource", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(page, page.tvwCircuits)
+        page.tvwCircuits.SelectedNode = page.tvwCircuits.Root.Children.Single(Function(r) TypeOf CType(r.Tag, Node).Tag Is RefGroup).Children(0)
+        Assert.That(MessagesWhile(Sub() DropOn(page.tvwComponents, page.tvwCircuits.SelectedNodes, Nothing)), [Is].EqualTo({Label("LBL_CannotModifyContentsOfASHRAECircuits")}))
     End Sub
 
     <Test()> _
